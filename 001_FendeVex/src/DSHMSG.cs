@@ -1,0 +1,20 @@
+using System;
+
+namespace FendeVex
+{
+    public struct DSHMSG
+    {
+        public int stream;
+        public int function;
+        public int wbit;
+        public int length;
+        public IntPtr buffer;
+
+        public int error;
+        public int next;
+        public int txtp;
+        public int txtc;
+        public int work1;
+        public int work2;
+    };
+}

@@ -1,0 +1,8 @@
+namespace FendeVex
+{
+    public struct T_ICODE_NAME
+    {
+        public int icode;
+        public string iname;
+    }
+}

@@ -4,9 +4,15 @@ using System.Runtime.InteropServices;
 
 namespace FendeVex
 {
-    class comm_lib
+    public class comm_lib
     {
         public static int dvno = 1;
+
+        public const int STREAM_S1 = 1, STREAM_S2 = 2, STREAM_S3 = 3;
+        public const int FUNCTION_F1 = 1, FUNCTION_F2 = 2, FUNCTION_F13 = 13, FUNCTION_F14 = 14;
+        public const int FUNCTION_F23 = 23, FUNCTION_F24 = 24, FUNCTION_F43 = 43, FUNCTION_F44 = 44;
+        public const int PRIMARY_MSG = 0, SECONDARY_MSG = 1; // W-bit: 1 = a request that waits for its reply
+        public const int NO_LIMIT = 0;
 
         public static void set_dshmsg(ref DSHMSG smsg, int s, int f, int w, IntPtr buff, int len)
         {

@@ -24,11 +24,11 @@ namespace FendeVex
 
             //set S10F1 sample data
             ei = API.DSH_EncodeS10F1(buff, BUFF_SIZE, TID, TERM_TEXT, ref size);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 sm.length = size;
                 ei = HSMS.D_SendRequest(comm_lib.dvno, ref sm, ref trid_send);
-                if (ei == CON.COK)
+                if (ei == INFO.EI_OK)
                 {
                     formMain.OutLog("----- S10F1 sent");
                     formMain.OutLog("      tid       = " + TID.ToString());
@@ -58,7 +58,7 @@ namespace FendeVex
             IntPtr temp_int = Marshal.AllocCoTaskMem(256);
             ei = API.DSH_DecodeS10F1(smsg.buffer, smsg.length, ref tid, temp_int, 256);
             
-            if(ei==CON.COK)
+            if(ei==INFO.EI_OK)
             {
                 formMain.OutLog("----- S10F1 rcvd");
                 formMain.OutLog("      tid       = " + tid.ToString());
@@ -99,7 +99,7 @@ namespace FendeVex
             int ack=0;
 
             ei = API.DSH_DecodeS10F2(smsg.buffer, smsg.length, ref ack);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 formMain.OutLog("----- S10F2 rcvd");
                 formMain.OutLog("      ack  = " + ack.ToString());

@@ -30,11 +30,11 @@ namespace FendeVex
             LIB.DshInitTRCP_ACT_INFO(ref info, RMNSSPEC, RMNSCMD);
 
             ei = API.DSH_EncodeS15F3(buff, BUFF_SIZE, ref info, ref size);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 sm.length = size;
                 ei = HSMS.D_SendRequest(comm_lib.dvno, ref sm, ref trid_send);
-                if (ei == CON.COK)
+                if (ei == INFO.EI_OK)
                 {
                     disp_S15F3("S15F3 sent", RMNSSPEC, RMNSCMD);
                 }
@@ -63,7 +63,7 @@ namespace FendeVex
             INFO.TRCP_ACT_INFO info = new INFO.TRCP_ACT_INFO();
 
             ei = API.DSH_DecodeS15F3(smsg.buffer, smsg.length, ref info);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 disp_S15F3("S15F3 rcvd", Marshal.PtrToStringAnsi(info.rmnsspec), info.rmnscmd);
                 LIB.DshFreeTRCP_ACT_INFO(ref info);
@@ -105,7 +105,7 @@ namespace FendeVex
             INFO.TRCP_ERR_INFO errlist = new INFO.TRCP_ERR_INFO();
 
             ei = API.DSH_DecodeS15F4(smsg.buffer, smsg.length, ref errlist);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 disp_TRCP_ERR("S15F4 rcvd", ref errlist);
             }

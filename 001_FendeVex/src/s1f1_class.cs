@@ -1,9 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
 
-using INFO;
-using DSHMSG = INFO.TDSHMSG;
-using DGemPro;
 
 namespace FendeVex
 {

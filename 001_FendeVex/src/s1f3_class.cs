@@ -23,12 +23,12 @@ namespace FendeVex
             comm_lib.set_dshmsg(ref sm, 1,3, 1, buff, BUFF_SIZE);
 
             ei = API.DSH_EncodeS1F3(buff, BUFF_SIZE, svid_list, SV_COUNT, ref size);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 sm.length = size;
                 ei = HSMS.D_SendRequest(comm_lib.dvno, ref sm, ref trid_send);
                 formMain.OutLog("----- S1F3 sent ei = " + ei.ToString());
-                if (ei == CON.COK)
+                if (ei == INFO.EI_OK)
                 {
                     disp_vid_list("S1F3 sent", svid_list, SV_COUNT);
                 }
@@ -59,7 +59,7 @@ namespace FendeVex
             INFO.TV_VALUE_LIST list = new INFO.TV_VALUE_LIST();
 
             ei = API.DSH_DecodeS1F3(smsg.buffer, smsg.length, vid_list, 256, ref cnt);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 disp_vid_list("S1F3_rcvd", vid_list, cnt);
 
@@ -69,12 +69,12 @@ namespace FendeVex
                 LIB.DshPutTV_VALUE_LIST(ref list, svid_list[1], 41, 1, comm_lib.copy_int_to_ptr(temp_int, VAL_SV_ControlState));
 
                 ei = API.DSH_EncodeS1F4(buff, BUFF_SIZE, ref list, ref size);
-                if (ei == CON.COK)
+                if (ei == INFO.EI_OK)
                 {
 
                     sm.length = size;
                     ei = HSMS.D_SendResponse(ref sm, trid);
-                    if (ei == CON.COK)
+                    if (ei == INFO.EI_OK)
                     {
                         disp_v_value_list("S1F4 sent", ref list);
                     }
@@ -118,7 +118,7 @@ namespace FendeVex
             INFO.TV_VALUE_LIST list = new INFO.TV_VALUE_LIST();
 
             ei = API.DSH_DecodeS1F4(smsg.buffer, smsg.length, ref list);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 disp_v_value_list("S1F4 rcvd", ref list);
             }

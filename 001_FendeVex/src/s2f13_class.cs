@@ -1,9 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
 
-using INFO;
-using DSHMSG = INFO.TDSHMSG;
-using DGemPro;
 
 namespace FendeVex
 {
@@ -66,20 +63,20 @@ namespace FendeVex
 			comm_lib.set_dshmsg(ref rsp_msg, comm_lib.STREAM_S2, comm_lib.FUNCTION_F14,
 								comm_lib.PRIMARY_MSG, buf, BUFF_SIZE); 
 
-			INFO.TV_VALUE_LIST vv_list = new TV_VALUE_LIST();
+			INFO.TV_VALUE_LIST vv_list = new INFO.TV_VALUE_LIST();
 
 			ei = API.DSH_DecodeS2F13Ext(smsg.buffer, smsg.length, vid_list, 256, ref vid_count);
 			if(ei == 0) {
 				disp_vid_list("S2F13_rcvd", vid_list, vid_count);
 
 				LIB.DshInitTV_VALUE_LIST(ref vv_list, EC_COUNT);
-				LIB.DshPutTV_VALUE_LIST(ref vv_list, ecid_list[0], (UInt16)comm_lib.TYPE_A, 
+				LIB.DshPutTV_VALUE_LIST(ref vv_list, ecid_list[0], (UInt16)HSMS.ICODE_A, 
 								  LIB.DshGetStrByteSize(VAL_EC_Mdln), VAL_EC_Mdln);
 
-				LIB.DshPutTV_VALUE_LIST(ref vv_list, ecid_list[1], (UInt16)comm_lib.TYPE_U1,
+				LIB.DshPutTV_VALUE_LIST(ref vv_list, ecid_list[1], (UInt16)HSMS.ICODE_U1,
 							  1, comm_lib.copy_int_to_ptr(buf32, VAL_EC_InitControlState));
 
-				LIB.DshPutTV_VALUE_LIST(ref vv_list, ecid_list[2], (UInt16)comm_lib.TYPE_U2,
+				LIB.DshPutTV_VALUE_LIST(ref vv_list, ecid_list[2], (UInt16)HSMS.ICODE_U2,
 							  1, comm_lib.copy_int_to_ptr(buf32, VAL_EC_InitCommState));
 
 				ei = API.DSH_EncodeS2F14(buf, BUFF_SIZE, ref vv_list, ref msg_size);
@@ -112,7 +109,7 @@ namespace FendeVex
 
 		private static void send_s2f13_error_rsp(ref DSHMSG rmsg, int trid)
 		{
-			HSMS.D_PutItem(ref rmsg, (int)comm_lib.TYPE_L, IntPtr.Zero, 0);
+			HSMS.D_PutItem(ref rmsg, (int)HSMS.ICODE_L, IntPtr.Zero, 0);
 			int ei = HSMS.D_SendResponse(ref rmsg, trid);
 			formMain.OutLog("     sent L-0, ei = " + ei);
 		}

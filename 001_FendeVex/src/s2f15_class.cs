@@ -34,11 +34,11 @@ namespace FendeVex
             LIB.DshPutTV_VALUE_LIST(ref list, ecid_list[2], 42, 1, comm_lib.copy_int_to_ptr(inptr, VAL_EC_InitCommState));
 
             ei = API.DSH_EncodeS2F15(buff, BUFF_SIZE, ref list, ref size);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 sm.length = size;
                 ei = HSMS.D_SendRequest(comm_lib.dvno, ref sm, ref trid_send);
-                if (ei == CON.COK)
+                if (ei == INFO.EI_OK)
                 {
                     disp_v_value_list("S2F15 sent", ref list);
                 }
@@ -71,16 +71,16 @@ namespace FendeVex
             formMain.OutLog("----- S2F15 rcvd");
 
             ei = API.DSH_DecodeS2F15(smsg.buffer, smsg.length, ref list);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 disp_v_value_list("S2F15 rcvd", ref list);
 
                 ei = API.DSH_EncodeS2F16(buff, BUFF_SIZE, ACK, ref size);
-                if (ei == CON.COK)
+                if (ei == INFO.EI_OK)
                 {
                     rm.length = size;
                     ei = HSMS.D_SendResponse(ref rm, trid);
-                    if (ei == CON.COK)
+                    if (ei == INFO.EI_OK)
                     {
                         formMain.OutLog("----- S2F16 sent");
                         formMain.OutLog("      ACK = " + ACK.ToString());
@@ -121,7 +121,7 @@ namespace FendeVex
 
             //parse
             ei = API.DSH_DecodeS2F16(smsg.buffer, smsg.length, ref ack);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 formMain.OutLog("----- S2F16 rcvd");
                 formMain.OutLog("      ack  = " + ack.ToString());

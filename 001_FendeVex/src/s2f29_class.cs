@@ -115,11 +115,11 @@ namespace FendeVex
 
 				LIB.DshPutTEC_NAME_LIST(ref ecnl,
 					ecid_list[0], NAME_EC_Mdln,
-					API.DVF_ASCII, MIN_EC_Mdln, MAX_EC_Mdln, DEF_EC_Mdln, UNITS_EC_Mdln);
+					HSMS.ICODE_A, MIN_EC_Mdln, MAX_EC_Mdln, DEF_EC_Mdln, UNITS_EC_Mdln);
 
 				LIB.DshPutTEC_NAME_LIST(ref ecnl,
 					ecid_list[1], NAME_EC_InitControlState,
-					API.DVF_U1, comm_lib.copy_int_to_ptr(num_ptr, MIN_EC_InitControlState), comm_lib.copy_int_to_ptr(num_ptr, MAX_EC_InitControlState), comm_lib.copy_int_to_ptr(num_ptr, DEF_EC_InitControlState), UNITS_EC_InitControlState);
+					HSMS.ICODE_U1, comm_lib.copy_int_to_ptr(num_ptr, MIN_EC_InitControlState), comm_lib.copy_int_to_ptr(num_ptr, MAX_EC_InitControlState), comm_lib.copy_int_to_ptr(num_ptr, DEF_EC_InitControlState), UNITS_EC_InitControlState);
 
 				LIB.DshPutTEC_NAME_LIST(ref ecnl,
 					ecid_list[2], NAME_EC_InitCommState,

@@ -3,14 +3,6 @@ using System.Runtime.InteropServices;
 using System.Windows.Forms;
 
 
-using Dsh;
-using DEF;
-using LIB;
-using INFO;
-using HSMS;
-using API;
-using ConfigLib;
-using StringLib;
 
 namespace FendeVex
 {

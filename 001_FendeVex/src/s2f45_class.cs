@@ -58,11 +58,11 @@ namespace FendeVex
             LIB.DshFreeTLIMIT_INFO(ref info);
             
             ei = API.DSH_EncodeS2F45(buff, BUFF_SIZE, ref list, ref size);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 sm.length = size;
                 ei = HSMS.D_SendRequest(comm_lib.dvno, ref sm, ref trid_send);
-                if (ei == CON.COK)
+                if (ei == INFO.EI_OK)
                 {
                     disp_S2F45("S2F45 sent", ref list);
                 }
@@ -90,7 +90,7 @@ namespace FendeVex
             INFO.TLIMIT_LIST list = new INFO.TLIMIT_LIST();
 
             ei = API.DSH_DecodeS2F45(smsg.buffer, smsg.length, ref list);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 disp_S2F45("S2F45 rcvd", ref list);
             }
@@ -139,7 +139,7 @@ namespace FendeVex
             INFO.TLIMIT_ERR_LIST err_list = new INFO.TLIMIT_ERR_LIST();
 
             ei = API.DSH_DecodeS2F46(smsg.buffer, smsg.length, ref err_list);
-            if (ei == CON.COK)
+            if (ei == INFO.EI_OK)
             {
                 disp_TLIMIT_ERR("S2F46 rcvd", ref err_list);
             }

@@ -3,14 +3,6 @@ using System.Runtime.InteropServices;
 using System.Windows.Forms;
 
 
-using Dsh;
-using DEF;
-using LIB;
-using INFO;
-using HSMS;
-using API;
-using ConfigLib;
-using StringLib;
 
 namespace FendeVex
 {
@@ -57,7 +49,7 @@ namespace FendeVex
 
 			///// set TPORT_PARA - "PARA1"-"PVAL100"
 			LIB.DshPutTPORT_INFO(ref info, PARA_NAME, 
-							DEF.PVAL_FMT.ASCII, LIB.DshGetStrByteSize(PARA_VAL), PARA_VAL);
+							HSMS.ICODE_A, LIB.DshGetStrByteSize(PARA_VAL), PARA_VAL);
 
 			
 			

@@ -74,7 +74,7 @@ Public Class formMain
     End Sub
 
     Private Sub formMain_FormClosed(ByVal sender As System.Object, _
-                                    ByVal e As System.Windows.Forms.FormClosedEventArgs)
+                                    ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         ' The poll thread is stopped before the driver it polls, and the log is closed before the
         ' driver stops.
         p_thread.stop_poll()
@@ -84,12 +84,16 @@ Public Class formMain
         HSMS.D_StopDriver()
     End Sub
 
-    Private Sub menuEQ_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-
+    Private Sub menuEQ_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuEQ.Click
+        menuEQ.Checked = True
+        menuHost.Checked = False
+        comm_side = EQ_MODE
     End Sub
 
-    Private Sub menuHost_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-
+    Private Sub menuHost_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuHost.Click
+        menuEQ.Checked = False
+        menuHost.Checked = True
+        comm_side = HOST_MODE
     End Sub
 
     Shared Function get_side() As Integer
@@ -216,7 +220,7 @@ Public Class formMain
             ' each one.
             txtLog.Visible = False
             Dim i As Integer = 0
-            While (i <= (LogList.Items.Count - 2))
+            While (i < LogList.Items.Count)
                 txtLog.AppendText(LogList.Items(i).ToString())
                 i += 1
             End While
@@ -224,7 +228,7 @@ Public Class formMain
         End If
     End Sub
 
-    Private Sub menuErase_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub menuErase_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuErase.Click
         ' The box and LogList are cleared together so the next trim rebuilds from the same lines.
         txtLog.Clear()
         LogList.Items.Clear()
@@ -234,227 +238,231 @@ Public Class formMain
         s1f1_class.send_req()
     End Sub
 
-    Private Sub btnS1F3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS1F3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS1F3.Click
         s1f3_class.send_req()
     End Sub
 
-    Private Sub btnS1F11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS1F11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS1F11.Click
         s1f11_class.send_req()
     End Sub
 
-    Private Sub btnS1F13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS1F13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS1F13.Click
         s1f13_class.send_req()
     End Sub
 
-    Private Sub btnS1F15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS1F15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS1F15.Click
         s1f15_class.send_req()
     End Sub
 
-    Private Sub btnS1F17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS1F17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS1F17.Click
         s1f17_class.send_req()
     End Sub
 
-    Private Sub btnS2F13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F13.Click
         s2f13_class.send_req()
     End Sub
 
-    Private Sub btnS2F15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F15.Click
         s2f15_class.send_req()
     End Sub
 
-    Private Sub btnS2F23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F23.Click
         s2f23_class.send_req()
     End Sub
 
-    Private Sub btnS2F29_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F29_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F29.Click
         s2f29_class.send_req()
     End Sub
 
-    Private Sub btnS2F31_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F31_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F31.Click
         s2f31_class.send_req()
     End Sub
 
-    Private Sub btnS2F33_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F33_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F33.Click
         s2f33_class.send_req()
     End Sub
 
-    Private Sub btnS2F35_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F35_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F35.Click
         s2f35_class.send_req()
     End Sub
 
-    Private Sub btnS2F37_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F37_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F37.Click
         s2f37_class.send_req()
     End Sub
 
-    Private Sub btnS2F41_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F41_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F41.Click
         s2f41_class.send_req()
     End Sub
 
-    Private Sub btnS2F43_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F43_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F43.Click
         s2f43_class.send_req()
     End Sub
 
-    Private Sub btnS2F45_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F45_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F45.Click
         s2f45_class.send_req()
     End Sub
 
-    Private Sub btnS2F47_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F47_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F47.Click
         s2f47_class.send_req()
     End Sub
 
-    Private Sub btnS2F49_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS2F49_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS2F49.Click
         s2f49_class.send_req()
     End Sub
 
-    Private Sub btnS3F17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS3F17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS3F17.Click
         s3f17_class.send_req()
     End Sub
 
-    Private Sub btnS3F23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS3F23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS3F23.Click
         s3f23_class.send_req()
     End Sub
 
-    Private Sub btnS3F25_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS3F25_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS3F25.Click
         s3f25_class.send_req()
     End Sub
 
-    Private Sub btnS3F27_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS3F27_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS3F27.Click
         s3f27_class.send_req()
     End Sub
 
-    Private Sub btnS5F1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS5F1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS5F1.Click
         s5f1_class.send_req()
     End Sub
 
-    Private Sub btnS5F3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS5F3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS5F3.Click
         s5f3_class.send_req()
     End Sub
 
-    Private Sub btnS6F1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS5F5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS5F5.Click
+        s5f5_class.send_req()
+    End Sub
+
+    Private Sub btnS6F1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS6F1.Click
         s6f1_class.send_req()
     End Sub
 
-    Private Sub btnS6F11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS6F11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS6F11.Click
         s6f11_class.send_req()
     End Sub
 
-    Private Sub btnS6F15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS6F15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS6F15.Click
         s6f15_class.send_req()
     End Sub
 
-    Private Sub btnS6F19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS6F19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS6F19.Click
         s6f19_class.send_req()
     End Sub
 
-    Private Sub btnS6F23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS6F23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS6F23.Click
         s6f23_class.send_req()
     End Sub
 
-    Private Sub btnS7F1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS7F1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS7F1.Click
         s7f1_class.send_req()
     End Sub
 
-    Private Sub btnS7F3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS7F3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS7F3.Click
         s7f3_class.send_req()
     End Sub
 
-    Private Sub btnS7F5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS7F5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS7F5.Click
         s7f5_class.send_req()
     End Sub
 
-    Private Sub btnS7F17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS7F17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS7F17.Click
         s7f17_class.send_req()
     End Sub
 
-    Private Sub btnS7F19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS7F19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS7F19.Click
         s7f19_class.send_req()
     End Sub
 
-    Private Sub btnS7F23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS7F23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS7F23.Click
         s7f23_class.send_req()
     End Sub
 
-    Private Sub btnS7F25_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS7F25_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS7F25.Click
         s7f25_class.send_req()
     End Sub
 
-    Private Sub btnS7F27_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS7F27_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS7F27.Click
         s7f27_class.send_req()
     End Sub
 
-    Private Sub btnS7F29_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS7F29_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS7F29.Click
         s7f29_class.send_req()
     End Sub
 
-    Private Sub btnS10F1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS10F1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS10F1.Click
         s10f1_class.send_req()
     End Sub
 
-    Private Sub btnS10F3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS10F3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS10F3.Click
         s10f3_class.send_req()
     End Sub
 
-    Private Sub btnS10F5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS10F5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS10F5.Click
         s10f5_class.send_req()
     End Sub
 
-    Private Sub btnS14F9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS14F9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS14F9.Click
         s14f9_class.send_req()
     End Sub
 
-    Private Sub btnS14F11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS14F11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS14F11.Click
         s14f11_class.send_req()
     End Sub
 
-    Private Sub btnS15F3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS15F3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS15F3.Click
         s15f3_class.send_req()
     End Sub
 
-    Private Sub btnS15F5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS15F5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS15F5.Click
         s15f5_class.send_req()
     End Sub
 
-    Private Sub btnS15F7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS15F7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS15F7.Click
         s15f7_class.send_req()
     End Sub
 
-    Private Sub btnS15F9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS15F9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS15F9.Click
         s15f9_class.send_req()
     End Sub
 
-    Private Sub btnS15F13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS15F13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS15F13.Click
         s15f13_class.send_req()
     End Sub
 
-    Private Sub btnS15F17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS15F17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS15F17.Click
         s15f17_class.send_req()
     End Sub
 
-    Private Sub btnS16F5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS16F5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS16F5.Click
         s16f5_class.send_req()
     End Sub
 
-    Private Sub btnS16F11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS16F11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS16F11.Click
         s16f11_class.send_req()
     End Sub
 
-    Private Sub btnS16F15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS16F15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS16F15.Click
         s16f15_class.send_req()
     End Sub
 
-    Private Sub btnS16F17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS16F17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS16F17.Click
         s16f17_class.send_req()
     End Sub
 
-    Private Sub btnS16F19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS16F19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS16F19.Click
         s16f19_class.send_req()
     End Sub
 
-    Private Sub btnS16F21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS16F21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS16F21.Click
         s16f21_class.send_req()
     End Sub
 
-    Private Sub btnS16F27_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnS16F27_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS16F27.Click
         s16f27_class.send_req()
     End Sub
 

@@ -389,19 +389,19 @@ Friend Class s14f11_class
     [LIB].DshPutTCJ_ATTR_INFO(info, 3, DC_PLAN)
 
     ' \JA material out status
-    [LIB].DshInitVOID_LIST(vidata, 1)
+    [LIB].DshInitTVOID_LIST(vidata, 1)
     stat_out_info = New TMTRL_OUT_STAT
     [LIB].DshInitTMTRL_OUT_STAT(stat_out_info, 3, CARID, 25)
     For i = 0 To 24
       [LIB].DshPutTMTRL_OUT_STAT(stat_out_info, (i + 1))
     Next
     ptr = Marshal.AllocCoTaskMem(Marshal.SizeOf(stat_out_info))
-    [LIB].DshPutVOID_LIST_TMTRL_OUT_STAT(vidata, stat_out_info)
+    [LIB].DshPutTVOID_LIST_TMTRL_OUT_STAT(vidata, stat_out_info)
     [LIB].DshPutTCJ_ATTR_INFO(info, 4, vidata)
-    [LIB].DshFreeVOID_LIST_TMTRL_OUT_STAT(vidata)
+    [LIB].DshFreeTVOID_LIST_TMTRL_OUT_STAT(vidata)
 
     ' \JA material out spec
-    [LIB].DshInitVOID_LIST(vidata, 1)
+    [LIB].DshInitTVOID_LIST(vidata, 1)
     out_info = New TMTRL_OUT_SPEC()
     [LIB].DshInitTMTRL_OUT_SPEC(out_info, CARID, 25, CARID2, 25)
     For i = 0 To 24
@@ -410,9 +410,9 @@ Friend Class s14f11_class
     For i = 0 To 24
       [LIB].DshPutTMTRL_OUT_SPECDst(out_info, (i + 50))
     Next
-    [LIB].DshPutVOID_LIST_TMTRL_OUT_SPEC(vidata, out_info)
+    [LIB].DshPutTVOID_LIST_TMTRL_OUT_SPEC(vidata, out_info)
     [LIB].DshPutTCJ_ATTR_INFO(info, 5, vidata)
-    [LIB].DshFreeVOID_LIST_TMTRL_OUT_SPEC(vidata)
+    [LIB].DshFreeTVOID_LIST_TMTRL_OUT_SPEC(vidata)
 
     ' \JA pause event list
     [LIB].DshInitTPAUSE_EVENT(pause_info, 1)
@@ -421,14 +421,14 @@ Friend Class s14f11_class
     [LIB].DshFreeTPAUSE_EVENT(pause_info)
 
     ' \JA control spec. list
-    [LIB].DshInitVOID_LIST(vidata, 1)
+    [LIB].DshInitTVOID_LIST(vidata, 1)
     ctrl_spec = New TCTRL_SPEC()
     [LIB].DshInitTCTRL_SPEC(ctrl_spec, PJID, 1, 1)
     [LIB].DshPutTCTRL_RULE(ctrl_spec, "RULE_NAME", 16, 10, "CTRL VALUE")
     [LIB].DshPutTOUT_RULE(ctrl_spec, 5, 16, 11, "OUT_VALUE")
-    [LIB].DshPutVOID_LIST_TCTRL_SPEC(vidata, ctrl_spec)
+    [LIB].DshPutTVOID_LIST_TCTRL_SPEC(vidata, ctrl_spec)
     [LIB].DshPutTCJ_ATTR_INFO(info, 7, vidata)
-    [LIB].DshFreeVOID_LIST_TCTRL_SPEC(vidata)
+    [LIB].DshFreeTVOID_LIST_TCTRL_SPEC(vidata)
 
     ' \JA object mgmt
     ' \JA '0': Operator order manager

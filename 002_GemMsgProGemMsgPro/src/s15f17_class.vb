@@ -205,7 +205,7 @@ Class s15f17_class
     End Sub
     ''' <summary>
     ''' Logs a function 18 structure in four parts: q_count and the body; the single section at
-    ''' m_secnm when r_count is above 0; the s_count sections in secnm_list; then the ack and
+    ''' m_secnm when r_count is above 0; the m_count sections in secnm_list; then the ack and
     ''' the errors.
     ''' </summary>
     Private Shared Sub disp_TRCP_ERR(title As String, ByRef erinfo As TRCP_S15F18_INFO)
@@ -248,14 +248,14 @@ Class s15f17_class
             End If
         End If
 
-        OutLog("    s_count   = " & erinfo.s_count.ToString)
-        If erinfo.s_count > 0 Then
-            ReDim Sub_ERR_array(0 To erinfo.s_count - 1)
-            ' secnm_list holds s_count pointers, one per TRCP_SECNM, and each section carries
+        OutLog("    s_count   = " & erinfo.m_count.ToString)
+        If erinfo.m_count > 0 Then
+            ReDim Sub_ERR_array(0 To erinfo.m_count - 1)
+            ' secnm_list holds m_count pointers, one per TRCP_SECNM, and each section carries
             ' its own attribute list.
-            Marshal.Copy(erinfo.secnm_list, Sub_ERR_array, 0, erinfo.s_count)
+            Marshal.Copy(erinfo.secnm_list, Sub_ERR_array, 0, erinfo.m_count)
 
-            For i = 0 To erinfo.s_count - 1
+            For i = 0 To erinfo.m_count - 1
                 SubErrList = New TRCP_SECNM
                 SubErrList = CType(Marshal.PtrToStructure(Sub_ERR_array(i), GetType(TRCP_SECNM)), TRCP_SECNM)
                 OutLog("         rcpseqnum  = " & Marshal.PtrToStringAnsi(SubErrList.rcpsecnm))

@@ -78,7 +78,7 @@ Class s16f27_class
         '
         ei = DSH_EncodeS16F27(buffp, BUFF_SIZE, info, doc_length)
 
-        If ei = DSH_OK Then
+        If ei = EI_OK Then
 
             '   Length を設定してからSendする
             smsg.length = doc_length
@@ -86,7 +86,7 @@ Class s16f27_class
             '   Send
             ei = D_SendRequest(dvno, smsg, trid_send)
 
-            If ei = DSH_OK Then
+            If ei = EI_OK Then
 
                 disp_S16F27("S16F27 sent", info)
 
@@ -122,7 +122,7 @@ Class s16f27_class
         '   Decode works
         '
         ei = DSH_DecodeS16F27(smsg.buffer, smsg.length, info)
-        If ei = DSH_OK Then
+        If ei = EI_OK Then
 
             disp_S16F27("S16F27 rcvd", info)
 
@@ -176,7 +176,7 @@ Class s16f27_class
         Dim erinfo As TCJ_CMD_ERR_INFO = Nothing
 
         ei = DSH_DecodeS16F28(smsg.buffer, smsg.length, erinfo)
-        If ei = DSH_OK Then
+        If ei = EI_OK Then
 
             disp_TCJ_CMD_ERR("S16F28 rcvd", erinfo)
 

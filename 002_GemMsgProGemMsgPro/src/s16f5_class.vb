@@ -81,7 +81,7 @@ Class s16f5_class
         '
         ei = DSH_EncodeS16F5(buffp, BUFF_SIZE, info, doc_length)
 
-        If ei = DSH_OK Then
+        If ei = EI_OK Then
 
             '   Length を設定してからSendする
             smsg.length = doc_length
@@ -89,7 +89,7 @@ Class s16f5_class
             '   Send
             ei = D_SendRequest(dvno, smsg, trid_send)
 
-            If ei = DSH_OK Then
+            If ei = EI_OK Then
 
                 disp_S16F5("S16F5 sent", info)
 
@@ -125,7 +125,7 @@ Class s16f5_class
         '   Decode works
         '
         ei = DSH_DecodeS16F5(smsg.buffer, smsg.length, info)
-        If ei = DSH_OK Then
+        If ei = EI_OK Then
 
             disp_S16F5("S16F5 rcvd", info)
 
@@ -184,7 +184,7 @@ Class s16f5_class
         Dim erinfo As TPRJ_CMD_ERR_INFO = Nothing
 
         ei = DSH_DecodeS16F6(smsg.buffer, smsg.length, erinfo)
-        If ei = DSH_OK Then
+        If ei = EI_OK Then
 
             disp_TPRJ_CMD_ERR("S16F6 rcvd", erinfo)
 

@@ -60,7 +60,7 @@ Class s1f11_class
         ei = DSH_EncodeS1F11(buffp, BUFF_SIZE, svid_list, SV_COUNT, doc_length)
 
         ' Nothing is sent when encoding fails; the buffer is still freed below.
-        If ei = DSH_OK Then
+        If ei = EI_OK Then
 
             '   Length を設定してからSendする
             smsg.length = doc_length
@@ -69,7 +69,7 @@ Class s1f11_class
             ei = D_SendRequest(dvno, smsg, trid_send)
             formMain.OutLog("----- S1F11 sent ei = " & ei.ToString())
 
-            If ei = DSH_OK Then
+            If ei = EI_OK Then
 
                 disp_vid_list("S1F11 sent", svid_list, SV_COUNT)
 
@@ -117,7 +117,7 @@ Class s1f11_class
         Dim srp As New TSV_NAME_LIST()
         ei = DSH_DecodeS1F11(smsg.buffer, smsg.length, svid, Max, count)
 
-        If ei = DSH_OK Then
+        If ei = EI_OK Then
 
 
             disp_vid_list("S1F11_rcvd", svid, count)
@@ -135,12 +135,12 @@ Class s1f11_class
             ' S1F12 send
             ' コード化してる.
             ei = DSH_EncodeS1F12(buffp, BUFF_SIZE, srp, length)
-            If ei = DSH_OK Then
+            If ei = EI_OK Then
 
                 rmsg.length = length
                 ei = D_SendResponse(rmsg, trid)
 
-                If ei = DSH_OK Then
+                If ei = EI_OK Then
 
                     disp_v_name_list("S1F12 sent", srp)
 
@@ -179,7 +179,7 @@ Class s1f11_class
     '---------------------------------------------------------------------------
     Private Shared Sub send_s1f11_error_rsp(ByRef rmsg As DSHMSG, ByVal trid As Integer)
 
-        Call D_PutItem(rmsg, 0, IntPtr.Zero, 0)
+        Call HSMS.D_PutItem(rmsg, 0, IntPtr.Zero, 0)
 
         Dim ei As Integer = D_SendResponse(rmsg, trid)
 
@@ -203,7 +203,7 @@ Class s1f11_class
         '   Decode
         '
         ei = DSH_DecodeS1F12(smsg.buffer, smsg.length, name_list)
-        If ei = DSH_OK Then
+        If ei = EI_OK Then
 
             disp_v_name_list("S1F12 rcvd", name_list)
 

@@ -48,10 +48,10 @@ Public Class s1f13_class
 
         End If
 
-        ' Only used when ei is DSH_OK; on an encode error nothing is sent.
+        ' Only used when ei is EI_OK; on an encode error nothing is sent.
         smsg.length = length
 
-        If ei = DSH_OK Then
+        If ei = EI_OK Then
 
             '   Send
             ei = D_SendRequest(dvno, smsg, trid_send)
@@ -90,11 +90,11 @@ Public Class s1f13_class
             '-- decodeup S1F13 if HOST
             ei = DSH_DecodeS1F13_FromHost(smsg.buffer, smsg.length)
 
-            If (ei = DSH_OK) Then
+            If (ei = EI_OK) Then
 
                 '   encode up S1F14
                 ei = DSH_EncodeS1F14_ToHost(rmsg.buffer, BUFF_SIZE, ACK, MDLN, SOFTREV, length)
-                If ei = DSH_OK Then
+                If ei = EI_OK Then
 
                     formMain.OutLog("      ack     = " & ACK.ToString())
                     formMain.OutLog("      mdln    = " & MDLN)
@@ -111,7 +111,7 @@ Public Class s1f13_class
             ei = DSH_EncodeS1F14_ToEQ(rmsg.buffer, BUFF_SIZE, ACK, length)
 
 
-            If ei = DSH_OK Then
+            If ei = EI_OK Then
 
                 formMain.OutLog("      ack     = " & ACK.ToString())
 
@@ -128,7 +128,7 @@ Public Class s1f13_class
         rmsg.length = length
 
         ' No S1F14 is sent if decoding or encoding failed; the function then returns that error.
-        If (ei = DSH_OK) Then
+        If (ei = EI_OK) Then
 
             '   Send
             ei = D_SendResponse(rmsg, trid)
@@ -158,7 +158,7 @@ Public Class s1f13_class
 
             ' Decode
             ei = DSH_DecodeS1F14_FromHost(smsg.buffer, smsg.length, ack_code)
-            If ei = DSH_OK Then
+            If ei = EI_OK Then
 
                 formMain.OutLog("      ack     = " & ack_code.ToString())
 

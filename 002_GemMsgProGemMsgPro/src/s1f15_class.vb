@@ -74,7 +74,7 @@ Public Class s1f15_class
         formMain.OutLog("----- S1F16 rcvd ei = " & ei.ToString())
 
         ' ack_code is meaningful only when decoding succeeded.
-        If ei = DSH_OK Then
+        If ei = EI_OK Then
 
             formMain.OutLog("      ack = " & ack_code.ToString())
 

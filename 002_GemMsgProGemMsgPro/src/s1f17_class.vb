@@ -75,7 +75,7 @@ Public Class s1f17_class
         formMain.OutLog("----- S1F18 rcvd ei = " & ei.ToString())
 
         ' S1F18 rcvd
-        If ei = DSH_OK Then
+        If ei = EI_OK Then
 
             formMain.OutLog("      ack = " & ack_code.ToString())
 

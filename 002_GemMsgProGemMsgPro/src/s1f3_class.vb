@@ -94,11 +94,11 @@ Friend Class s1f3_class
             [LIB].DshInitTV_VALUE_LIST(var_list, SV_COUNT)
             ' A text value passes its byte size as the count, while the numeric items below
             ' pass a count of 1.
-            [LIB].DshPutTV_VALUE_LIST(var_list, svid_list(0), CONST_FMT.CHAR_TYPE, [LIB].DshGetStrByteSize(VAL_SV_Clock), VAL_SV_Clock)
+            [LIB].DshPutTV_VALUE_LIST(var_list, svid_list(0), HSMS.ICODE_A, [LIB].DshGetStrByteSize(VAL_SV_Clock), VAL_SV_Clock)
             ' Position 2 carries CommunicationState as UINT2 and position 1 carries
             ' ControlState as UINT1. They are put in the order 0, 2, 1.
-            [LIB].DshPutTV_VALUE_LIST(var_list, svid_list(2), CONST_FMT.UINT2_TYPE, 1, comm_lib.copy_int_to_ptr(tmp_val, VAL_SV_CommunicationState))
-            [LIB].DshPutTV_VALUE_LIST(var_list, svid_list(1), CONST_FMT.UINT1_TYPE, 1, comm_lib.copy_int_to_ptr(tmp_val, VAL_SV_ControlState))
+            [LIB].DshPutTV_VALUE_LIST(var_list, svid_list(2), HSMS.ICODE_U2, 1, comm_lib.copy_int_to_ptr(tmp_val, VAL_SV_CommunicationState))
+            [LIB].DshPutTV_VALUE_LIST(var_list, svid_list(1), HSMS.ICODE_U1, 1, comm_lib.copy_int_to_ptr(tmp_val, VAL_SV_ControlState))
             ei = API.DSH_EncodeS1F4(pbuff, BUFF_SIZE, var_list, out_length)
             If ei = 0 Then
                 rspmsg.length = out_length
@@ -129,7 +129,7 @@ Friend Class s1f3_class
     Private Shared Sub send_s1f3_error_rsp(ByRef rmsg As DSHMSG, ByVal trid As Integer)
         ' rmsg already carries stream 1, function 4 from set_dshmsg, so only a zero-length
         ' list item is added before sending.
-        HSMS.D_PutItem(rmsg, CONST_FMT.LIST_TYPE, IntPtr.Zero, 0)
+        HSMS.D_PutItem(rmsg, HSMS.ICODE_L, IntPtr.Zero, 0)
         Dim ei As Integer = HSMS.D_SendResponse(rmsg, trid)
         formMain.OutLog("     sent L-0, ei = " & ei.ToString())
     End Sub

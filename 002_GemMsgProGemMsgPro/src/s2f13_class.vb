@@ -86,11 +86,11 @@ Friend Class s2f13_class
             ' The list is sized for EC_COUNT entries and exactly three Put calls follow, so
             ' these two must stay equal.
             [LIB].DshInitTV_VALUE_LIST(var_list, EC_COUNT)
-            [LIB].DshPutTV_VALUE_LIST(var_list, ecid_list(0), CONST_FMT.CHAR_TYPE, [LIB].DshGetStrByteSize(VAL_EC_Mdln), VAL_EC_Mdln)
+            [LIB].DshPutTV_VALUE_LIST(var_list, ecid_list(0), HSMS.ICODE_A, [LIB].DshGetStrByteSize(VAL_EC_Mdln), VAL_EC_Mdln)
             ' ecid_list(1) carries VAL_EC_InitControlState as UINT1 and ecid_list(2) carries
             ' VAL_EC_InitCommState as UINT2, the same pairing s2f15_class uses.
-            [LIB].DshPutTV_VALUE_LIST(var_list, ecid_list(1), CONST_FMT.UINT1_TYPE, 1, comm_lib.copy_int_to_ptr(tmp_val, VAL_EC_InitControlState))
-            [LIB].DshPutTV_VALUE_LIST(var_list, ecid_list(2), CONST_FMT.UINT2_TYPE, 1, comm_lib.copy_int_to_ptr(tmp_val, VAL_EC_InitCommState))
+            [LIB].DshPutTV_VALUE_LIST(var_list, ecid_list(1), HSMS.ICODE_U1, 1, comm_lib.copy_int_to_ptr(tmp_val, VAL_EC_InitControlState))
+            [LIB].DshPutTV_VALUE_LIST(var_list, ecid_list(2), HSMS.ICODE_U2, 1, comm_lib.copy_int_to_ptr(tmp_val, VAL_EC_InitCommState))
             ' The reply always lists the fixed ecid_list values, whatever ids were received.
             ei = API.DSH_EncodeS2F14(pbuff, BUFF_SIZE, var_list, out_length)
             If ei = 0 Then
@@ -121,7 +121,7 @@ Friend Class s2f13_class
     Private Shared Sub send_s2f13_error_rsp(ByRef rmsg As DSHMSG, ByVal trid As Integer)
         ' rmsg already holds stream 2, function 14 from set_dshmsg, so only a zero-length list
         ' item is appended.
-        HSMS.D_PutItem(rmsg, CONST_FMT.LIST_TYPE, IntPtr.Zero, 0)
+        HSMS.D_PutItem(rmsg, HSMS.ICODE_L, IntPtr.Zero, 0)
         Dim ei As Integer = HSMS.D_SendResponse(rmsg, trid)
         formMain.OutLog("     sent L-0, ei = " & ei.ToString())
     End Sub

@@ -42,9 +42,9 @@ Friend Class s2f15_class
         ' These are the same ids, formats and values that s2f13_class returns in S2F14. Change
         ' both together.
         [LIB].DshInitTV_VALUE_LIST(var_list, EC_COUNT)
-        [LIB].DshPutTV_VALUE_LIST(var_list, ecid_list(0), CONST_FMT.CHAR_TYPE, [LIB].DshGetStrByteSize(VAL_EC_Mdln), VAL_EC_Mdln)
-        [LIB].DshPutTV_VALUE_LIST(var_list, ecid_list(1), CONST_FMT.UINT1_TYPE, 1, comm_lib.copy_int_to_ptr(tmp_val, VAL_EC_InitControlState))
-        [LIB].DshPutTV_VALUE_LIST(var_list, ecid_list(2), CONST_FMT.UINT2_TYPE, 1, comm_lib.copy_int_to_ptr(tmp_val, VAL_EC_InitCommState))
+        [LIB].DshPutTV_VALUE_LIST(var_list, ecid_list(0), HSMS.ICODE_A, [LIB].DshGetStrByteSize(VAL_EC_Mdln), VAL_EC_Mdln)
+        [LIB].DshPutTV_VALUE_LIST(var_list, ecid_list(1), HSMS.ICODE_U1, 1, comm_lib.copy_int_to_ptr(tmp_val, VAL_EC_InitControlState))
+        [LIB].DshPutTV_VALUE_LIST(var_list, ecid_list(2), HSMS.ICODE_U2, 1, comm_lib.copy_int_to_ptr(tmp_val, VAL_EC_InitCommState))
         ei = API.DSH_EncodeS2F15(pbuff, BUFF_SIZE, var_list, out_length)
 
         If ei = 0 Then

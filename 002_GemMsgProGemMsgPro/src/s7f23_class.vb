@@ -5,7 +5,15 @@ Imports System.Runtime.InteropServices
 ''' codes, each with its own parameters, and S7F24 answers with an ack.
 ''' </summary>
 Class s7f23_class
+    ''' <summary>
+    ''' Capacity in bytes given both to set_dshmsg and to the encoder, so an encoded body has to fit
+    ''' in 4096 bytes or the encoder fails.
+    ''' </summary>
     Const BUFF_SIZE = 4096
+    ''' <summary>
+    ''' Transaction id passed to D_SendRequest on every send from this class; one shared value for
+    ''' all callers.
+    ''' </summary>
     Shared trid_send As Integer = 0
     Shared PPID As String = "PPID100"
     Shared MDLN As String = "MDLN100"

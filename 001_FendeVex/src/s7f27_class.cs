@@ -161,7 +161,7 @@ namespace FendeVex
 				for (int i=0; i<list.err_count; i++)
 				{
 					pvs_info = (INFO.TPP_PVS_INFO)(Marshal.PtrToStructure(eptr[i], typeof(INFO.TPP_PVS_INFO)));
-					formMain.OutLog("        " + (i + 1).ToString() + ". ackc7a   = " + pvs_info.errw7.ToString());
+					formMain.OutLog("        " + (i + 1).ToString() + ". ackc7a   = " + pvs_info.ackc7a.ToString());
 					formMain.OutLog("           seq num  = " + pvs_info.seqnum.ToString());
 					formMain.OutLog("           errw7    = " + Marshal.PtrToStringAnsi(pvs_info.errw7));
 				}

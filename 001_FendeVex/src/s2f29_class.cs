@@ -117,13 +117,14 @@ namespace FendeVex
 					ecid_list[0], NAME_EC_Mdln,
 					HSMS.ICODE_A, MIN_EC_Mdln, MAX_EC_Mdln, DEF_EC_Mdln, UNITS_EC_Mdln);
 
+				// min, max and nominal each in its own slot of num_ptr (all three are read after the calls)
 				LIB.DshPutTEC_NAME_LIST(ref ecnl,
 					ecid_list[1], NAME_EC_InitControlState,
-					HSMS.ICODE_U1, comm_lib.copy_int_to_ptr(num_ptr, MIN_EC_InitControlState), comm_lib.copy_int_to_ptr(num_ptr, MAX_EC_InitControlState), comm_lib.copy_int_to_ptr(num_ptr, DEF_EC_InitControlState), UNITS_EC_InitControlState);
+					HSMS.ICODE_U1, comm_lib.copy_int_to_ptr(num_ptr, MIN_EC_InitControlState), comm_lib.copy_int_to_ptr(IntPtr.Add(num_ptr, 4), MAX_EC_InitControlState), comm_lib.copy_int_to_ptr(IntPtr.Add(num_ptr, 8), DEF_EC_InitControlState), UNITS_EC_InitControlState);
 
 				LIB.DshPutTEC_NAME_LIST(ref ecnl,
 					ecid_list[2], NAME_EC_InitCommState,
-					42, comm_lib.copy_int_to_ptr(num_ptr, MIN_EC_InitCommState), comm_lib.copy_int_to_ptr(num_ptr, MAX_EC_InitCommState), comm_lib.copy_int_to_ptr(num_ptr, DEF_EC_InitCommState), UNITS_EC_InitCommState);
+					42, comm_lib.copy_int_to_ptr(num_ptr, MIN_EC_InitCommState), comm_lib.copy_int_to_ptr(IntPtr.Add(num_ptr, 4), MAX_EC_InitCommState), comm_lib.copy_int_to_ptr(IntPtr.Add(num_ptr, 8), DEF_EC_InitCommState), UNITS_EC_InitCommState);
 
 				ei = API.DSH_EncodeS2F30(buffer, BUFF_SIZE, ref ecnl, ref buff_len);
 				if (ei == 0) {

@@ -12,20 +12,20 @@ Class s3f17_class
 
     ' The following codes define the variables as part of S3F17
     Private Shared trid_send As Integer ' Current TRID for S3F17
-    Private Shared CARID As String ' CARID
-    Private Shared PORTID As Integer ' PORTID
-    Private Shared ATR_COUNT As Integer
-    Private Shared MAX_SLOT As Integer
+    Private Shared CARID As String = "CAR100" ' CARID
+    Private Shared PORTID As Integer = 1 ' PORTID
+    Private Shared ATR_COUNT As Integer = 1
+    Private Shared MAX_SLOT As Integer = 25
 
-    Private Shared MAX_SLOT_PTR As IntPtr
+    Private Shared MAX_SLOT_PTR As IntPtr = New IntPtr(MAX_SLOT)
 
     ' The following codes define the variables as part of S3F18.
-    Private Shared lotid_tab() As String
-    Private Shared substid_tab() As String
+    Private Shared lotid_tab(24) As String
+    Private Shared substid_tab(24) As String
     Private Shared CAACK As Integer
-    Private Shared CANAK As Integer
-    Private Shared ERR_CODE As Integer
-    Private Shared ERR_TEXT As String
+    Private Shared CANAK As Integer = 1
+    Private Shared ERR_CODE As Integer = 3
+    Private Shared ERR_TEXT As String = "ERROR-100"
 
     ''' <summary>
     ''' Writes slots 0 to 24, so both tables need at least 25 elements. Values run from "LOTID-0" to
@@ -190,7 +190,7 @@ Class s3f17_class
         ret = HSMS.D_SendResponse(wmsg, trid)
 
         ' Logged after the send, whether or not D_SendResponse succeeded.
-        disp_TCACT_ERR("S3F17 sent", caerinfo)
+        disp_TCACT_ERR("S3F18 sent", caerinfo)
 
         ' Free the working memory
         Runtime.InteropServices.Marshal.FreeCoTaskMem(wbuf)
@@ -223,7 +223,7 @@ Class s3f17_class
             ' should not need to decode the SML-2 message any longer. Instead, the returned information
             ' from the fetch-able data should be fine to carry out the operation needed. In this example,
             ' the returned data is simply being displayed.
-            disp_TCACT_ERR("S3F17 rcvd", caerinfo)
+            disp_TCACT_ERR("S3F18 rcvd", caerinfo)
 
         Else
 
@@ -233,8 +233,8 @@ Class s3f17_class
             ' The user should be aware of the proper structure of S3F18 message, and
             ' should take proper error handling.
 
-            formMain.OutLog("----- S3F17 rcvd")
-            formMain.OutLog("      DSH_DecodeS3F17()")
+            formMain.OutLog("----- S3F18 rcvd")
+            formMain.OutLog("      DSH_DecodeS3F18()")
 
         End If
 

@@ -112,7 +112,7 @@ namespace FendeVex {
             API.DSH_EncodeS16F12(buff_, BUFF_SIZE, ref erinfo, ref size);
             smsg_.length = size;
             ei = HSMS.D_SendResponse(ref smsg_, trid);
-            disp_TPRJ_ERR_INFO("S16F24 sent", ref erinfo);
+            disp_TPRJ_ERR_INFO("S16F12 sent", ref erinfo);
 
             LIB.DshFreeTPRJ_INFO(ref info);                 // 受信した構造体解放
             System.Runtime.InteropServices.Marshal.FreeCoTaskMem(buff_);        // バッファー解放

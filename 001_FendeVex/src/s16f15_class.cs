@@ -99,7 +99,7 @@ namespace FendeVex {
                 IntPtr[] prj_list = new IntPtr[info.prj_count];
                 Marshal.Copy(info.prj_list, prj_list, 0, info.prj_count);
                 for(int k = 0; k < info.prj_count; k++) {
-                    LIB.DshPutTPRJ_ERR_PRJID(ref erinfo, prj_list[k]);
+                    LIB.DshPutTPRJ_ERR_PRJID(ref erinfo, ((INFO.TPRJ_INFO)Marshal.PtrToStructure(prj_list[k], typeof(INFO.TPRJ_INFO))).prjobid);
                 }
             }
 

@@ -135,7 +135,7 @@ namespace FendeVex
 
             ret = HSMS.D_SendResponse(ref rmsg, trid);
 
-            disp_TPRJ_ERR_INFO("S16F24 sent", ref erinfo);
+            disp_TPRJ_ERR_INFO("S16F18 sent", ref erinfo);
 
             Marshal.FreeCoTaskMem(buffer);
             LIB.DshFreeTPRJ_ERR_INFO(ref erinfo);

@@ -78,7 +78,7 @@ namespace FendeVex
             smsg_send.length = (int)outlen;
             rc = HSMS.D_SendResponse(ref smsg_send, trid);
 
-            disp_TPRJ_STATE("S16F24 sent", ref rspinfo);
+            disp_TPRJ_STATE("S16F20 sent", ref rspinfo);
 
             Marshal.FreeCoTaskMem(buffer);
             LIB.DshFreeTPRJ_STATE_LIST(ref rspinfo);

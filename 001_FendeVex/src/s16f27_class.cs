@@ -105,7 +105,7 @@ namespace FendeVex
 			rmsg.length = buff_len;
 
 			ei = HSMS.D_SendResponse(ref rmsg, trid);
-			disp_TCJ_CMD_ERR("S16F24 sent", ref sinfo);
+			disp_TCJ_CMD_ERR("S16F28 sent", ref sinfo);
 
 			// free buffers and etc
 			Marshal.FreeCoTaskMem(buffer);

@@ -94,7 +94,7 @@ Class s16f11_class
         DSH_EncodeS16F12(buff_s, BUFF_SIZE, erinfo, ret_err)
         repmsg.length = ret_err
         recv_req = D_SendResponse(repmsg, trid)
-        disp_TPRJ_ERR_INFO("S16F24 sent", erinfo)
+        disp_TPRJ_ERR_INFO("S16F12 sent", erinfo)
         ' prj_info is freed only after the reply has been encoded and logged, so its prjobid stays
         ' readable while erinfo refers to it.
         DshFreeTPRJ_INFO(prj_info)

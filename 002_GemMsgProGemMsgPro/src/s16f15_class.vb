@@ -138,7 +138,7 @@ Class s16f15_class
 			Marshal.Copy(prj_list.prj_list, list, 0, prj_list.prj_count)
 			Dim ix As Integer
 			For ix = 0 To prj_list.prj_count - 1
-				[LIB].DshPutTPRJ_ERR_PRJID(err_info, list(ix))
+				[LIB].DshPutTPRJ_ERR_PRJID(err_info, CType(Marshal.PtrToStructure(list(ix), GetType(TPRJ_INFO)), TPRJ_INFO).prjobid)
 			Next
 		End If
 		' bufflen is set by the encoder and becomes the reply length.
@@ -200,7 +200,6 @@ Class s16f15_class
 		Dim ix_prj As Integer
 		Dim ix_car As Integer
 		Dim ix_slot As Integer
-		Dim ix_rcp As Integer
 		Dim ix_par As Integer
 		Dim ix_ce As Integer
 
@@ -258,21 +257,18 @@ Class s16f15_class
 				formMain.OutLog("      rcp para count = " & rcp_info.para_count.ToString)
 
 				If (rcp_info.para_count > 0) Then
-					For ix_rcp = 0 To rcp_info.para_count - 1
 						Dim rcppara(rcp_info.para_count - 1) As IntPtr
 						Marshal.Copy(rcp_info.para_list, rcppara, 0, rcp_info.para_count)
 
 						For ix_par = 0 To rcp_info.para_count - 1
 							Dim para As TRCP_PARA = CType(Marshal.PtrToStructure(rcppara(ix_par), GetType(TRCP_PARA)), TRCP_PARA)
-							formMain.OutLog("        " & CStr((ix_rcp + 1)) & ". rcpparnm  = " & Marshal.PtrToStringAnsi(para.rcpparnm))
+							formMain.OutLog("        " & CStr((ix_par + 1)) & ". rcpparnm  = " & Marshal.PtrToStringAnsi(para.rcpparnm))
 
 							' par_fmt tells dsh_edit_vdval how to render rcpparval as text into
 							' cpval.
 							[LIB].dsh_edit_vdval(cpval, para.par_fmt, para.rcpparval, 0)
 							formMain.OutLog("           cpval     = " & Marshal.PtrToStringAnsi(cpval))
 						Next
-
-					Next
 
 				End If
 

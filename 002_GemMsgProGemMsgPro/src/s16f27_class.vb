@@ -158,7 +158,7 @@ Class s16f27_class
 
         ei = D_SendResponse(rmsg, trid)
 
-        disp_TCJ_CMD_ERR("S16F24 sent", erinfo)
+        disp_TCJ_CMD_ERR("S16F28 sent", erinfo)
 
         Marshal.FreeCoTaskMem(buffp)
         ' Freed after disp_TCJ_CMD_ERR, which reads through erinfo.err_info.

@@ -166,7 +166,7 @@ Class s16f5_class
 
         ei = D_SendResponse(rmsg, trid)
 
-        disp_TPRJ_CMD_ERR("S16F24 sent", erinfo)
+        disp_TPRJ_CMD_ERR("S16F6 sent", erinfo)
 
         Marshal.FreeCoTaskMem(buffp)
         ' Freed after disp_TPRJ_CMD_ERR, which still reads erinfo.err_list.

@@ -75,6 +75,7 @@ namespace FendeVex
             }
 
             INFO.TOBJ_ERR_INFO erinfo = new INFO.TOBJ_ERR_INFO();
+            erinfo.objack = ack;
             DSHMSG dmsg = new DSHMSG();
             IntPtr rmsg = Marshal.AllocCoTaskMem(BUFF_SIZE);
 
@@ -135,7 +136,6 @@ namespace FendeVex
 
                     INFO.TCJ_TEXT_INFO text;
                     IntPtr[] ppd;
-                    int stat;
                     INFO.TMTRL_OUT_STAT mtrlstat;
                     IntPtr[] pdt;
                     int[] pi;
@@ -181,8 +181,7 @@ namespace FendeVex
                             }
                             break;
                         case 3:
-                            stat = comm_lib.copy_ptr_to_int(attr.attrdata);
-                            formMain.OutLog("          plan     = " + stat.ToString());
+                            formMain.OutLog("          plan     = " + Marshal.PtrToStringAnsi(attr.attrdata));
                             break;
                         case 4:         // TMTRL_OUT_STAT
                             mtrlstat = new INFO.TMTRL_OUT_STAT();
@@ -291,14 +290,14 @@ namespace FendeVex
                                     if (cs.out_rule_count > 0)
                                     {
                                         pod = new IntPtr[cs.out_rule_count];
-                                        Marshal.Copy(cs.ctrl_rule_list, pod, 0, cs.out_rule_count);
+                                        Marshal.Copy(cs.out_rule_list, pod, 0, cs.out_rule_count);
 
                                         for (k = 0; k < cs.out_rule_count; k++)
                                         {
                                             or = (INFO.TOUT_RULE)Marshal.PtrToStructure(pod[k], typeof(INFO.TOUT_RULE));
                                             formMain.OutLog("            " + (k + 1).ToString() + ". status = "
                                                             + or.status.ToString());
-                                            LIB.dsh_edit_vdval(dval, cr.fmt, or.value, 0);
+                                            LIB.dsh_edit_vdval(dval, or.fmt, or.value, 0);
                                             formMain.OutLog("               value  = " + Marshal.PtrToStringAnsi(dval));
                                         }
                                     }
@@ -315,7 +314,7 @@ namespace FendeVex
                             if (ps.prj_count > 0)
                             {
                                 pdp = new IntPtr[ps.prj_count];
-                                Marshal.Copy(ps.state_list, pdp, 0, ps.prj_count);
+                                Marshal.Copy(ps.prj_list, pdp, 0, ps.prj_count);
                                 pip = new int[ps.prj_count];
                                 Marshal.Copy(ps.state_list, pip, 0, ps.prj_count);
                                 for (j = 0; j < ps.prj_count; j++)

@@ -86,6 +86,7 @@ namespace FendeVex
 
                         // encode S14F10
                         INFO.TOBJ_ERR_INFO erinfo = new INFO.TOBJ_ERR_INFO();
+                        erinfo.objack = ack;
                         DSHMSG rsmsg = new DSHMSG();
                         IntPtr ptmsg = Marshal.AllocCoTaskMem(BUFF_SIZE);
 
@@ -160,7 +161,6 @@ namespace FendeVex
 
                                         INFO.TCJ_TEXT_INFO txinfo = new INFO.TCJ_TEXT_INFO();
                                         IntPtr [] ptext;
-                                        int ival;
                                         INFO.TMTRL_OUT_STAT mos_info = new INFO.TMTRL_OUT_STAT();
                                         IntPtr [] ptmos;
                                         int [] inos;
@@ -216,8 +216,7 @@ namespace FendeVex
                                                 break;
                                         //----- dc plan -----
                                         case 3:
-                                                ival = comm_lib.copy_ptr_to_int(oinfo.attrdata);
-                                                formMain.OutLog("          plan     = " + ival.ToString());
+                                                formMain.OutLog("          plan     = " + Marshal.PtrToStringAnsi(oinfo.attrdata));
                                                 break;
                                         //----- material out status -----
                                         case 4:
@@ -369,7 +368,7 @@ namespace FendeVex
                                                                 if (ctrl_spec.out_rule_count > 0) {
                                                                         // copy to pointer
                                                                         ptorule = new IntPtr[ctrl_spec.out_rule_count];
-                                                                        Marshal.Copy(ctrl_spec.ctrl_rule_list,
+                                                                        Marshal.Copy(ctrl_spec.out_rule_list,
                                                                                      ptorule,
                                                                                      0,
                                                                                      ctrl_spec.out_rule_count);
@@ -379,7 +378,7 @@ namespace FendeVex
                                                                                             ptorule [i2], typeof(INFO.TOUT_RULE));
                                                                                 formMain.OutLog("            " + (i2 + 1).ToString()
                                                                                             + ". status = " + out_rule.status.ToString());
-                                                                                LIB.dsh_edit_vdval(ptvalue, ctrl_rule.fmt, out_rule.value, 0);
+                                                                                LIB.dsh_edit_vdval(ptvalue, out_rule.fmt, out_rule.value, 0);
                                                                                 formMain.OutLog("               value  = " + Marshal.PtrToStringAnsi(
                                                                                                         ptvalue));
                                                                         }
@@ -403,7 +402,7 @@ namespace FendeVex
 
                                                 if (pst_list.prj_count > 0) {
                                                         ptpst = new IntPtr[pst_list.prj_count];
-                                                        Marshal.Copy(pst_list.state_list,
+                                                        Marshal.Copy(pst_list.prj_list,
                                                                      ptpst, 0, pst_list.prj_count);
                                                         ipst = new int[pst_list.prj_count];
                                                         Marshal.Copy(pst_list.state_list,

@@ -91,7 +91,7 @@ namespace FendeVex
 
             rm.length = size;
             ei = HSMS.D_SendResponse(ref rm, trid);
-            disp_TRCP_ERR("S15F24 sent", ref erinfo);
+            disp_TRCP_ERR("S15F4 sent", ref erinfo);
 
             Marshal.FreeCoTaskMem(buff);
             LIB.DshFreeTRCP_ERR_INFO(ref erinfo);
@@ -112,7 +112,7 @@ namespace FendeVex
             else
             {
                 formMain.OutLog("----- S15F4 rcvd");
-                formMain.OutLog("      DSH_DecodeS15F3()");
+                formMain.OutLog("      DSH_DecodeS15F4()");
             }
 
             return ei;

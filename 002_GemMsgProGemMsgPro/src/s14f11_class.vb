@@ -74,6 +74,7 @@ Friend Class s14f11_class
     End If
 
     erinfo = New TOBJ_ERR_INFO
+    erinfo.objack = rtn
     rpymsg = New DSHMSG()
     rpytext = Marshal.AllocCoTaskMem(BUFF_SIZE)
     comm_lib.set_dshmsg(rpymsg, 14, 12, 0, rpytext, BUFF_SIZE)
@@ -175,8 +176,7 @@ Friend Class s14f11_class
             Exit Select
           Case 3
             '\JA output data collection plan
-            Dim plan As Integer = comm_lib.copy_ptr_to_int(attrinfo.attrdata)
-            formMain.OutLog("          plan     = " & plan.ToString())
+            formMain.OutLog("          plan     = " & Marshal.PtrToStringAnsi(attrinfo.attrdata))
             Exit Select
           Case 4
             '\JA output material stat list
@@ -272,11 +272,11 @@ Friend Class s14f11_class
                 formMain.OutLog("          out rule count = " & ctrlspec.out_rule_count.ToString())
                 If ctrlspec.out_rule_count > 0 Then
                   Dim outrule As IntPtr() = New IntPtr(ctrlspec.out_rule_count - 1) {}
-                  Marshal.Copy(ctrlspec.ctrl_rule_list, outrule, 0, ctrlspec.out_rule_count)
+                  Marshal.Copy(ctrlspec.out_rule_list, outrule, 0, ctrlspec.out_rule_count)
                   For m = 0 To ctrlspec.out_rule_count - 1
                     toutrule = DirectCast(Marshal.PtrToStructure(outrule(m), GetType(TOUT_RULE)), TOUT_RULE)
                     formMain.OutLog("            " & (m + 1).ToString() & ". status = " & toutrule.status.ToString())
-                    [LIB].dsh_edit_vdval(text, tctrlrule.fmt, toutrule.value, 0)
+                    [LIB].dsh_edit_vdval(text, toutrule.fmt, toutrule.value, 0)
                     formMain.OutLog("               value  = " & Marshal.PtrToStringAnsi(text))
                   Next
                 End If
@@ -295,7 +295,7 @@ Friend Class s14f11_class
             formMain.OutLog("        prj count =" & prjstate.prj_count)
             If prjstate.prj_count > 0 Then
               Dim prjobid_list As IntPtr() = New IntPtr(prjstate.prj_count - 1) {}
-              Marshal.Copy(prjstate.state_list, prjobid_list, 0, prjstate.prj_count)
+              Marshal.Copy(prjstate.prj_list, prjobid_list, 0, prjstate.prj_count)
               Dim prj_state As Integer() = New Integer(prjstate.prj_count - 1) {}
               Marshal.Copy(prjstate.state_list, prj_state, 0, prjstate.prj_count)
               For j = 0 To prjstate.prj_count - 1

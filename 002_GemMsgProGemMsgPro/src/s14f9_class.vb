@@ -75,6 +75,7 @@ Friend Class s14f9_class
     End If
 
     erinfo = New TOBJ_ERR_INFO
+    erinfo.objack = rtn
     rpymsg = New DSHMSG()
     rpytext = Marshal.AllocCoTaskMem(BUFF_SIZE)
     comm_lib.set_dshmsg(rpymsg, 14, 10, 0, rpytext, BUFF_SIZE)
@@ -176,8 +177,7 @@ Friend Class s14f9_class
             Exit Select
           Case 3
             '\JA output data collection plan
-            Dim plan As Integer = comm_lib.copy_ptr_to_int(attrinfo.attrdata)
-            formMain.OutLog("          plan     = " & plan.ToString())
+            formMain.OutLog("          plan     = " & Marshal.PtrToStringAnsi(attrinfo.attrdata))
             Exit Select
           Case 4
             '\JA output material stat list
@@ -296,7 +296,7 @@ Friend Class s14f9_class
             formMain.OutLog("        prj count =" & prjstate.prj_count)
             If prjstate.prj_count > 0 Then
               Dim prjobid_list As IntPtr() = New IntPtr(prjstate.prj_count - 1) {}
-              Marshal.Copy(prjstate.state_list, prjobid_list, 0, prjstate.prj_count)
+              Marshal.Copy(prjstate.prj_list, prjobid_list, 0, prjstate.prj_count)
               Dim prj_state As Integer() = New Integer(prjstate.prj_count - 1) {}
               Marshal.Copy(prjstate.state_list, prj_state, 0, prjstate.prj_count)
               For j = 0 To prjstate.prj_count - 1

@@ -160,7 +160,7 @@ Class s15f13_class
         ret = D_SendResponse(rsmsg, trid)
         ' Logged before the free below, because the display follows the err_list pointers
         ' inside erinfo.
-        disp_TRCP_ERR("S15F24 sent", erinfo)
+        disp_TRCP_ERR("S15F14 sent", erinfo)
 
         ' Free the allocated memory
         Marshal.FreeCoTaskMem(buff)
@@ -187,7 +187,7 @@ Class s15f13_class
             disp_TRCP_ERR("S15F14 rcvd", ertp)
         Else
             OutLog("----- S15F14 rcvd")
-            OutLog("      DSH_DecodeS15F13()")
+            OutLog("      DSH_DecodeS15F14()")
         End If
 
 

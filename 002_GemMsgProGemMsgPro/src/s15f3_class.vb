@@ -130,7 +130,7 @@ Class s15f3_class
         rsmsg.length = rlen
         ' Response Send
         ret = D_SendResponse(rsmsg, trid)
-        disp_TRCP_ERR("S15F24 sent", erinfo)
+        disp_TRCP_ERR("S15F4 sent", erinfo)
 
         ' Free the allocated memory
         Marshal.FreeCoTaskMem(rbuff)
@@ -158,7 +158,7 @@ Class s15f3_class
             disp_TRCP_ERR("S15F4 rcvd", ertp)
         Else
             OutLog("----- S15F4 rcvd")
-            OutLog("      DSH_DecodeS15F3()")
+            OutLog("      DSH_DecodeS15F4()")
         End If
 
         Return (ret)

@@ -127,7 +127,7 @@ Class s15f5_class
         rsmsg.length = rlen
         ' Response Send
         ret = D_SendResponse(rsmsg, trid)
-        disp_TRCP_ERR("S15F24 sent", erinfo)
+        disp_TRCP_ERR("S15F6 sent", erinfo)
 
         ' Free the allocated memory
         Marshal.FreeCoTaskMem(rbuff)
@@ -157,7 +157,7 @@ Class s15f5_class
             disp_TRCP_ERR("S15F6 rcvd", ertp)
         Else
             OutLog("----- S15F6 rcvd")
-            OutLog("      DSH_DecodeS15F5()")
+            OutLog("      DSH_DecodeS15F6()")
         End If
 
         Return (ret)

@@ -1,6 +1,7 @@
 /*
  * Stand-in for SyvoLinMsgPro.dll, the SECS-II message library: C mirrors of the INFO structures
- * (001_FendeVex/src/INFO.cs) and the SECS-II item writer and reader the encoders/decoders share.
+ * (001_FendeVex/src/INFO.cs) and the SECS-II item writer and reader, list helpers and whole bodies the
+ * encoders/decoders share.
  * Memory rules: every pointer of a structure is zero or its own malloc'd block; lists are blocks of
  * pointers to malloc'd elements; values are host-order element blocks (A/J with a trailing NUL).
  */
@@ -799,6 +800,15 @@ void sw_ascii(SECS_W *w, const char *s);			/* A item of strlen(s) bytes (NULL: e
 void sw_item(SECS_W *w, int fmt, int count, const void *data);	/* count host-order elements (A/J: bytes; L: header only) */
 void sw_num(SECS_W *w, int fmt, int64_t v);			/* one element of a numeric format, v converted to it */
 int sw_end(SECS_W *w, int *msg_len);				/* sets *msg_len, returns DSH_OK or the error */
+void sw_bad(SECS_W *w);						/* a bad argument: err DSH_ERR_PARAM if none yet */
+void sw_value(SECS_W *w, int fmt, int asize, const void *v);	/* a value item; format L goes as L,0 */
+void sw_strs(SECS_W *w, int n, char **list);			/* L,n <A> (a bad list: sw_bad) */
+void sw_ints(SECS_W *w, int fmt, int n, const int32_t *list);	/* L,n <fmt> of host ints (a bad list: sw_bad) */
+int sw_paras(SECS_W *w, int n, void **list);			/* L,n {L,2 <A name> <value>} of TRCP_PARA (or TPORT_PARA, TRCMD_PARA,
+								   TCTRL_RULE: its layout); a bad list or an L value with items:
+								   sw_bad and DSH_ERR_PARAM */
+int sw_ack_errs(SECS_W *w, int fmt, int ack, int n, void **list); /* L,2 <fmt ack> L,n {L,2 <U4 ERRCODE> <A ERRTEXT>} of TERR_INFO;
+								   a bad list: sw_bad and DSH_ERR_PARAM */
 
 /* Reader: items from buf[pos..len); after an error every call returns 0/NULL/-1. */
 typedef struct {
@@ -811,6 +821,15 @@ int sr_list(SECS_R *r);						/* L item's count (error if not L) */
 char *sr_ascii(SECS_R *r);					/* A or J item as a malloc'd string */
 uint32_t sr_u32(SECS_R *r);					/* one element of B, BOOLEAN, U*, I* */
 int32_t sr_i32(SECS_R *r);
+int64_t sr_num(SECS_R *r, int *fmt);				/* the same, sign-extended for I*, its format in *fmt */
+void sr_list_n(SECS_R *r, int n);				/* an L header that must hold n items */
+void *sr_value(SECS_R *r, int *fmt, int *asize);		/* a value item as sr_item; a non-empty L doesn't fit */
+char **sr_strs(SECS_R *r, int32_t *count);			/* L,n <A> as a block of n malloc'd strings; NULL (count 0) on error */
+int32_t *sr_ints(SECS_R *r, int32_t *count);			/* L,n of integer items as an int block; NULL (count 0) on error */
+void **sr_paras(SECS_R *r, int32_t *count);			/* sw_paras' list (count set where the list is, also on error) */
+void **sr_ack_errs(SECS_R *r, int32_t *ack, int32_t *count);	/* sw_ack_errs' body; NULL (count 0) on error */
+void sr_copy(SECS_R *r, char *dst, const char *s, int max);	/* unless r failed, s into dst (NULL: not copied) of max bytes
+								   (0: sized by the caller); too long: DSH_ERR_BUFF */
 void *sr_item(SECS_R *r, int *fmt, int *count);			/* any item: malloc'd value block (rule 4); L: header only, NULL */
 int sr_peek(SECS_R *r);						/* next item's format (reads nothing), -1 at the end or after an error */
 int sr_end(SECS_R *r);						/* DSH_OK if no error and all read, else the error */
@@ -818,5 +837,31 @@ int sr_end(SECS_R *r);						/* DSH_OK if no error and all read, else the error *
 int sx_elem_size(int fmt);					/* bytes per element, 0 for L or unknown */
 void **sx_list_new(int n, size_t elem_size);			/* max(n,1) slots, the first n each a zeroed malloc'd element; NULL if out of memory */
 void sx_list_free(void **list, int n);				/* frees the elements and the block */
+void *sx_block_new(int n, size_t elem_size);			/* a zeroed block of max(n,1) elements */
+void sx_values_free(void **list, int n);			/* a TV_VALUE list with its values */
+void sx_paras_free(void **list, int n);				/* a TRCP_PARA list with its names and values */
+void sx_errs_free(void **list, int n);				/* a TERR_INFO list with its texts */
+
+/* Whole bodies shared by several messages */
+int sx_enc_empty(int *msg_len);					/* header only */
+int sx_dec_empty(int msg_len);
+int sx_enc_num(void *buffer, int buff_size, int fmt, int64_t v, int *msg_len);	/* <fmt v> */
+int sx_dec_num(const void *buffer, int msg_len, int fmt, int32_t *v);	/* one integer item; fmt -1: any of B, BOOLEAN, I*, U* */
+int sx_enc_str(void *buffer, int buff_size, const char *s, int *msg_len);	/* <A s> */
+int sx_dec_str(const void *buffer, int msg_len, char *dst, int max);	/* <A> or <J> into dst as sr_copy */
+int sx_enc_strs(void *buffer, int buff_size, const TPPID_LIST *list, int *msg_len);	/* L,n <A> (TPRJ_DEQ_INFO: the same layout) */
+int sx_dec_strs(const void *buffer, int msg_len, TPPID_LIST *list);
+int sx_enc_str2(void *buffer, int buff_size, const char *a, const char *b, int *msg_len);	/* L,2 <A a> <A b> */
+int sx_enc_str_num(void *buffer, int buff_size, const char *s, int fmt, int64_t v, int *msg_len);	/* L,2 <A s> <fmt v> */
+int sx_dec_str_num(const void *buffer, int msg_len, char **s, int32_t *v);	/* *s malloc'd */
+int sx_enc_ack_errs(void *buffer, int buff_size, const TCACT_ERR_INFO *erinfo, int *msg_len);	/* sw_ack_errs with U1 (TRCP_ERR_INFO:
+								   the same layout) */
+int sx_dec_ack_errs(const void *buffer, int msg_len, TCACT_ERR_INFO *erinfo);
+
+/* bodies of stream 1 that other messages reuse (syvolin_s1.c) */
+int DSH_EncodeS1F3(void *buffer, int buff_size, const uint32_t *vid_list, int count, int *msg_len);
+int DSH_DecodeS1F3(const void *buffer, int msg_len, uint32_t *vid_list, int max_count, int *vid_count);
+int DSH_EncodeS1F4(void *buffer, int buff_size, const TV_VALUE_LIST *val_list, int *msg_len);
+int DSH_DecodeS1F4(const void *buffer, int msg_len, TV_VALUE_LIST *val_list);
 
 #endif

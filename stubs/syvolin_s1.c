@@ -8,17 +8,6 @@
 
 #define MDLN_MAX	20	/* MDLN and SOFTREV: A[20] at most (SEMI E5) */
 
-/* frees a TV_VALUE list of n elements and what they hold */
-static void free_tv_values(void **list, int n)
-{
-	int i;
-
-	for (i = 0; list && i < n; i++)
-		if (list[i])
-			free(((TV_VALUE *)list[i])->value);
-	sx_list_free(list, n);
-}
-
 /* frees a TSV_NAME list of n elements and their strings */
 static void free_sv_names(void **list, int n)
 {
@@ -32,21 +21,6 @@ static void free_sv_names(void **list, int n)
 	sx_list_free(list, n);
 }
 
-/* reads an L header that must hold n items */
-static void want_list(SECS_R *r, int n)
-{
-	if (sr_list(r) != n && !r->err)
-		r->err = DSH_ERR_DECODE;
-}
-
-/* the equipment's L,2 <A MDLN> <A SOFTREV> */
-static void put_mdln(SECS_W *w, const char *mdln, const char *softrev)
-{
-	sw_list(w, 2);
-	sw_ascii(w, mdln);
-	sw_ascii(w, softrev);
-}
-
 /* reads L,2 <A MDLN> <A SOFTREV> as the rest of the body; on success copies them into the
    caller's buffers (MDLN_MAX + 1 bytes each; NULL: not copied) */
 static int get_mdln_end(SECS_R *r, char *mdln, char *softrev)
@@ -54,7 +28,7 @@ static int get_mdln_end(SECS_R *r, char *mdln, char *softrev)
 	char *s[2];
 	int i, e;
 
-	want_list(r, 2);
+	sr_list_n(r, 2);
 	for (i = 0; i < 2; i++) {
 		s[i] = sr_ascii(r);
 		if (!r->err && strlen(s[i]) > MDLN_MAX)
@@ -71,36 +45,10 @@ static int get_mdln_end(SECS_R *r, char *mdln, char *softrev)
 	return e;
 }
 
-/* a body of one <B ACK> item (S1F16, S1F18) */
-static int enc_ack(void *buffer, int buff_size, int ack, int *msg_len)
-{
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	sw_num(&w, ICODE_B, ack);
-	return sw_end(&w, msg_len);
-}
-
-static int dec_ack(const void *buffer, int msg_len, int *ack)
-{
-	SECS_R r;
-	int a, e;
-
-	sr_init(&r, buffer, msg_len);
-	a = sr_i32(&r);
-	if ((e = sr_end(&r)) == DSH_OK && ack)
-		*ack = a;
-	return e;
-}
-
 /* S1F2 On Line Data from the equipment: L,2 <A MDLN> <A SOFTREV> */
 int DSH_EncodeS1F2_ToHost(void *buffer, int buff_size, const char *mdln, const char *softrev, int *msg_len)
 {
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	put_mdln(&w, mdln, softrev);
-	return sw_end(&w, msg_len);
+	return sx_enc_str2(buffer, buff_size, mdln, softrev, msg_len);
 }
 
 /* S1F2 from the host: L,0 */
@@ -118,7 +66,7 @@ int DSH_DecodeS1F2_FromHost(const void *buffer, int msg_len)
 	SECS_R r;
 
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 0);
+	sr_list_n(&r, 0);
 	return sr_end(&r);
 }
 
@@ -134,14 +82,11 @@ int DSH_DecodeS1F2_FromEQ(const void *buffer, int msg_len, char *mdln, char *sof
 int DSH_EncodeS1F3(void *buffer, int buff_size, const uint32_t *vid_list, int count, int *msg_len)
 {
 	SECS_W w;
-	int i;
 
 	if (count < 0 || (count > 0 && !vid_list))
 		return DSH_ERR_PARAM;
 	sw_init(&w, buffer, buff_size);
-	sw_list(&w, count);
-	for (i = 0; i < count; i++)
-		sw_item(&w, ICODE_U4, 1, &vid_list[i]);
+	sw_ints(&w, ICODE_U4, count, (const int32_t *)vid_list);
 	return sw_end(&w, msg_len);
 }
 
@@ -181,7 +126,7 @@ int DSH_EncodeS1F4(void *buffer, int buff_size, const TV_VALUE_LIST *val_list, i
 	for (i = 0; i < val_list->count; i++) {
 		if (!(v = val_list->vv_list[i]))
 			return DSH_ERR_PARAM;
-		sw_item(&w, v->format, v->format == ICODE_L ? 0 : v->asize, v->value);
+		sw_value(&w, v->format, v->asize, v->value);
 	}
 	return sw_end(&w, msg_len);
 }
@@ -202,12 +147,10 @@ int DSH_DecodeS1F4(const void *buffer, int msg_len, TV_VALUE_LIST *val_list)
 		return DSH_ERR_PARAM;
 	for (i = 0; i < n && !r.err; i++) {
 		v = list[i];
-		v->value = sr_item(&r, &v->format, &v->asize);
-		if (v->format == ICODE_L && v->asize > 0)
-			r.err = DSH_ERR_DECODE;
+		v->value = sr_value(&r, &v->format, &v->asize);
 	}
 	if ((e = sr_end(&r)) != DSH_OK) {
-		free_tv_values(list, n);
+		sx_values_free(list, n);
 		return e;
 	}
 	val_list->count = n;
@@ -263,7 +206,7 @@ int DSH_DecodeS1F12(const void *buffer, int msg_len, TSV_NAME_LIST *list)
 		return DSH_ERR_PARAM;
 	for (i = 0; i < n && !r.err; i++) {
 		v = names[i];
-		want_list(&r, 3);
+		sr_list_n(&r, 3);
 		v->svid = sr_u32(&r);
 		v->name = sr_ascii(&r);
 		v->units = sr_ascii(&r);
@@ -302,7 +245,9 @@ int DSH_EncodeS1F14_ToHost(void *buffer, int buff_size, int ack, const char *mdl
 	sw_init(&w, buffer, buff_size);
 	sw_list(&w, 2);
 	sw_num(&w, ICODE_B, ack);
-	put_mdln(&w, mdln, softrev);
+	sw_list(&w, 2);
+	sw_ascii(&w, mdln);
+	sw_ascii(&w, softrev);
 	return sw_end(&w, msg_len);
 }
 
@@ -323,9 +268,9 @@ int DSH_DecodeS1F14_FromHost(const void *buffer, int msg_len, int *ack)
 	int a, e;
 
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 2);
+	sr_list_n(&r, 2);
 	a = sr_i32(&r);
-	want_list(&r, 0);
+	sr_list_n(&r, 0);
 	if ((e = sr_end(&r)) == DSH_OK && ack)
 		*ack = a;
 	return e;
@@ -337,7 +282,7 @@ int DSH_DecodeS1F14_FromEQ(const void *buffer, int msg_len, int *ack, char *mdln
 	int a, e;
 
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 2);
+	sr_list_n(&r, 2);
 	a = sr_i32(&r);
 	if ((e = get_mdln_end(&r, mdln, softrev)) == DSH_OK && ack)
 		*ack = a;
@@ -347,21 +292,21 @@ int DSH_DecodeS1F14_FromEQ(const void *buffer, int msg_len, int *ack, char *mdln
 /* S1F16 OFF-LINE Acknowledge: <B OFLACK> */
 int DSH_EncodeS1F16(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ack(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS1F16(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 /* S1F18 ON-LINE Acknowledge: <B ONLACK> */
 int DSH_EncodeS1F18(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ack(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS1F18(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }

@@ -9,189 +9,6 @@
 
 #define SPEC_MAX	128	/* bytes (NUL included) of a string a decoder copies into the caller's buffer */
 
-/* ---- shared pieces ---- */
-
-/* reads an L header that must hold n items */
-static void want_list(SECS_R *r, int n)
-{
-	if (sr_list(r) != n && !r->err)
-		r->err = DSH_ERR_DECODE;
-}
-
-static void free_strs(char **list, int n)
-{
-	int i;
-
-	for (i = 0; list && i < n; i++)
-		free(list[i]);
-	free(list);
-}
-
-/* L,n <A> as a block of n malloc'd strings */
-static char **get_strs(SECS_R *r, int *count)
-{
-	int n = sr_list(r), i;
-	char **list;
-
-	*count = 0;
-	if (r->err)
-		return NULL;
-	if (!(list = calloc(n > 0 ? n : 1, sizeof(char *)))) {
-		r->err = DSH_ERR_PARAM;
-		return NULL;
-	}
-	for (i = 0; i < n && !r->err; i++)
-		list[i] = sr_ascii(r);
-	if (r->err) {
-		free_strs(list, n);
-		return NULL;
-	}
-	*count = n;
-	return list;
-}
-
-static void put_strs(SECS_W *w, int n, char **list)
-{
-	int i;
-
-	if (n < 0 || (n > 0 && !list))
-		n = 0;
-	sw_list(w, n);
-	for (i = 0; i < n; i++)
-		sw_ascii(w, list[i]);
-}
-
-/* L,n <fmt> of n host ints (flat block) */
-static void put_ints(SECS_W *w, int fmt, int n, const int32_t *list)
-{
-	int i;
-
-	if (n < 0 || (n > 0 && !list))
-		n = 0;
-	sw_list(w, n);
-	for (i = 0; i < n; i++)
-		sw_num(w, fmt, list[i]);
-}
-
-static int32_t *get_ints(SECS_R *r, int *count)
-{
-	int n = sr_list(r), i;
-	int32_t *list;
-
-	*count = 0;
-	if (r->err)
-		return NULL;
-	if (!(list = malloc((n > 0 ? n : 1) * sizeof(int32_t)))) {
-		r->err = DSH_ERR_PARAM;
-		return NULL;
-	}
-	for (i = 0; i < n; i++)
-		list[i] = sr_i32(r);
-	if (r->err) {
-		free(list);
-		return NULL;
-	}
-	*count = n;
-	return list;
-}
-
-/* a value item: asize elements of fmt (format L goes as L,0) */
-static void put_value(SECS_W *w, int fmt, int asize, const void *value)
-{
-	sw_item(w, fmt, fmt == ICODE_L ? 0 : asize, value);
-}
-
-/* a value item as a malloc'd block (rule 4); a non-empty L doesn't fit */
-static void *get_value(SECS_R *r, int32_t *fmt, int32_t *asize)
-{
-	int f, n;
-	void *v = sr_item(r, &f, &n);
-
-	if (f == ICODE_L && n > 0 && !r->err)
-		r->err = DSH_ERR_DECODE;
-	if (r->err) {
-		free(v);
-		return NULL;
-	}
-	*fmt = f;
-	*asize = n;
-	return v;
-}
-
-/* copies string s into the caller's buffer of SPEC_MAX bytes */
-static void copy_out(SECS_R *r, char *dst, const char *s)
-{
-	if (r->err)
-		return;
-	if (strlen(s) >= SPEC_MAX)
-		r->err = DSH_ERR_BUFF;
-	else if (dst)
-		strcpy(dst, s);
-}
-
-/* ---- ERRCODE/ERRTEXT lists (TERR_INFO elements) ---- */
-
-static void free_errs(void **list, int n)
-{
-	int i;
-
-	for (i = 0; list && i < n; i++)
-		if (list[i])
-			free(((TERR_INFO *)list[i])->errtext);
-	sx_list_free(list, n);
-}
-
-/* L,2 <U1 ack> L,p {L,2 <U4 ERRCODE> <A ERRTEXT>} */
-static int put_ack_errs(SECS_W *w, int ack, int n, void **list)
-{
-	TERR_INFO *e;
-	int i;
-
-	if (n < 0 || (n > 0 && !list))
-		return DSH_ERR_PARAM;
-	sw_list(w, 2);
-	sw_num(w, ICODE_U1, ack);
-	sw_list(w, n);
-	for (i = 0; i < n; i++) {
-		if (!(e = list[i]))
-			return DSH_ERR_PARAM;
-		sw_list(w, 2);
-		sw_num(w, ICODE_U4, e->errcode);
-		sw_ascii(w, e->errtext);
-	}
-	return DSH_OK;
-}
-
-static void **get_ack_errs(SECS_R *r, int32_t *ack, int32_t *count)
-{
-	void **list;
-	TERR_INFO *e;
-	int i, n;
-
-	*count = 0;
-	want_list(r, 2);
-	*ack = sr_i32(r);
-	n = sr_list(r);
-	if (r->err)
-		return NULL;
-	if (!(list = sx_list_new(n, sizeof(TERR_INFO)))) {
-		r->err = DSH_ERR_PARAM;
-		return NULL;
-	}
-	for (i = 0; i < n && !r->err; i++) {
-		e = list[i];
-		want_list(r, 2);
-		e->errcode = sr_i32(r);
-		e->errtext = sr_ascii(r);
-	}
-	if (r->err) {
-		free_errs(list, n);
-		return NULL;
-	}
-	*count = n;
-	return list;
-}
-
 /* ---- E94 control job attributes (TOBJ_ATTR_INFO, attrdata by attrid_index as in LIB) ---- */
 
 static const char *const cj_attr_names[] = {
@@ -219,12 +36,7 @@ static void free_ctrl_spec(TCTRL_SPEC *s)
 	int i;
 
 	free(s->prjobid);
-	for (i = 0; s->ctrl_rule_list && i < s->ctrl_rule_count; i++)
-		if (s->ctrl_rule_list[i]) {
-			free(((TCTRL_RULE *)s->ctrl_rule_list[i])->name);
-			free(((TCTRL_RULE *)s->ctrl_rule_list[i])->value);
-		}
-	sx_list_free(s->ctrl_rule_list, s->ctrl_rule_count);
+	sx_paras_free(s->ctrl_rule_list, s->ctrl_rule_count);
 	for (i = 0; s->out_rule_list && i < s->out_rule_count; i++)
 		if (s->out_rule_list[i])
 			free(((TOUT_RULE *)s->out_rule_list[i])->value);
@@ -241,7 +53,7 @@ static void free_attr_data(int index, void *p)
 		return;
 	switch (index) {
 	case 1: case 2:
-		free_strs(((TCJ_TEXT_INFO *)p)->text_list, ((TCJ_TEXT_INFO *)p)->text_count);
+		sx_list_free((void **)((TCJ_TEXT_INFO *)p)->text_list, ((TCJ_TEXT_INFO *)p)->text_count);
 		break;
 	case 4: case 5: case 7:
 		for (i = 0; v->void_list && i < v->count; i++)
@@ -259,7 +71,7 @@ static void free_attr_data(int index, void *p)
 		free(((TPAUSE_EVENT *)p)->ceid_list);
 		break;
 	case 9:
-		free_strs(((TPRJ_STATE_LIST *)p)->prj_list, ((TPRJ_STATE_LIST *)p)->prj_count);
+		sx_list_free((void **)((TPRJ_STATE_LIST *)p)->prj_list, ((TPRJ_STATE_LIST *)p)->prj_count);
 		free(((TPRJ_STATE_LIST *)p)->state_list);
 		break;
 	case 8: case 10: case 11:
@@ -298,7 +110,7 @@ static int put_attr_data(SECS_W *w, int index, void *p)
 		sw_ascii(w, p);
 		break;
 	case 1: case 2:		/* L,n <A CARRIERID / PRJOBID> */
-		put_strs(w, p ? ((TCJ_TEXT_INFO *)p)->text_count : 0, p ? ((TCJ_TEXT_INFO *)p)->text_list : NULL);
+		sw_strs(w, p ? ((TCJ_TEXT_INFO *)p)->text_count : 0, p ? ((TCJ_TEXT_INFO *)p)->text_list : NULL);
 		break;
 	case 4:			/* L,n {L,3 <U1 status> <A CARRIERID> L,m <U1 SLOTID>} */
 		sw_list(w, n = void_count(v));
@@ -309,7 +121,7 @@ static int put_attr_data(SECS_W *w, int index, void *p)
 			sw_list(w, 3);
 			sw_num(w, ICODE_U1, s->mtrl_status);
 			sw_ascii(w, s->carid);
-			put_ints(w, ICODE_U1, s->slot_count, s->slotid_list);
+			sw_ints(w, ICODE_U1, s->slot_count, s->slotid_list);
 		}
 		break;
 	case 5:			/* L,n {L,2 {L,2 <A src> L,m <U1>} {L,2 <A dst> L,k <U1>}} */
@@ -321,14 +133,14 @@ static int put_attr_data(SECS_W *w, int index, void *p)
 			sw_list(w, 2);
 			sw_list(w, 2);
 			sw_ascii(w, s->src_carid);
-			put_ints(w, ICODE_U1, s->src_slot_count, s->src_slotid_list);
+			sw_ints(w, ICODE_U1, s->src_slot_count, s->src_slotid_list);
 			sw_list(w, 2);
 			sw_ascii(w, s->dst_carid);
-			put_ints(w, ICODE_U1, s->dst_slot_count, s->dst_slotid_list);
+			sw_ints(w, ICODE_U1, s->dst_slot_count, s->dst_slotid_list);
 		}
 		break;
 	case 6:			/* L,n <U4 CEID> */
-		put_ints(w, ICODE_U4, p ? ((TPAUSE_EVENT *)p)->ce_count : 0, p ? (int32_t *)((TPAUSE_EVENT *)p)->ceid_list : NULL);
+		sw_ints(w, ICODE_U4, p ? ((TPAUSE_EVENT *)p)->ce_count : 0, p ? (int32_t *)((TPAUSE_EVENT *)p)->ceid_list : NULL);
 		break;
 	case 7:			/* L,n {L,3 <A PRJOBID> L,m {L,2 <A name> <value>} L,k {L,2 <U1 status> <value>}} */
 		sw_list(w, n = void_count(v));
@@ -339,15 +151,8 @@ static int put_attr_data(SECS_W *w, int index, void *p)
 				return DSH_ERR_PARAM;
 			sw_list(w, 3);
 			sw_ascii(w, s->prjobid);
-			sw_list(w, s->ctrl_rule_count);
-			for (j = 0; j < s->ctrl_rule_count; j++) {
-				TCTRL_RULE *c = s->ctrl_rule_list[j];
-				if (!c)
-					return DSH_ERR_PARAM;
-				sw_list(w, 2);
-				sw_ascii(w, c->name);
-				put_value(w, c->fmt, c->asize, c->value);
-			}
+			if (sw_paras(w, s->ctrl_rule_count, s->ctrl_rule_list) != DSH_OK)
+				return DSH_ERR_PARAM;
 			sw_list(w, s->out_rule_count);
 			for (j = 0; j < s->out_rule_count; j++) {
 				TOUT_RULE *o = s->out_rule_list[j];
@@ -355,7 +160,7 @@ static int put_attr_data(SECS_W *w, int index, void *p)
 					return DSH_ERR_PARAM;
 				sw_list(w, 2);
 				sw_num(w, ICODE_U1, o->status);
-				put_value(w, o->fmt, o->asize, o->value);
+				sw_value(w, o->fmt, o->asize, o->value);
 			}
 		}
 		break;
@@ -424,12 +229,12 @@ static void *get_attr_data(SECS_R *r, int index)
 	case 1: case 2:
 		if (!(p = calloc(1, sizeof(TCJ_TEXT_INFO))))
 			break;
-		((TCJ_TEXT_INFO *)p)->text_list = get_strs(r, &((TCJ_TEXT_INFO *)p)->text_count);
+		((TCJ_TEXT_INFO *)p)->text_list = sr_strs(r, &((TCJ_TEXT_INFO *)p)->text_count);
 		return p;
 	case 6:
 		if (!(p = calloc(1, sizeof(TPAUSE_EVENT))))
 			break;
-		((TPAUSE_EVENT *)p)->ceid_list = (uint32_t *)get_ints(r, &((TPAUSE_EVENT *)p)->ce_count);
+		((TPAUSE_EVENT *)p)->ceid_list = (uint32_t *)sr_ints(r, &((TPAUSE_EVENT *)p)->ce_count);
 		return p;
 	case 9:
 		{
@@ -439,15 +244,15 @@ static void *get_attr_data(SECS_R *r, int index)
 			n = sr_list(r);
 			if (r->err)
 				return p;
-			s->prj_list = calloc(n > 0 ? n : 1, sizeof(char *));
-			s->state_list = malloc((n > 0 ? n : 1) * sizeof(int32_t));
+			s->prj_list = sx_block_new(n, sizeof(char *));
+			s->state_list = sx_block_new(n, sizeof(int32_t));
 			if (!s->prj_list || !s->state_list) {
 				r->err = DSH_ERR_PARAM;
 				return p;
 			}
 			s->prj_count = n;
 			for (i = 0; i < n && !r->err; i++) {
-				want_list(r, 2);
+				sr_list_n(r, 2);
 				s->prj_list[i] = sr_ascii(r);
 				s->state_list[i] = sr_i32(r);
 			}
@@ -468,34 +273,24 @@ static void *get_attr_data(SECS_R *r, int index)
 		for (i = 0; i < n && !r->err; i++) {
 			if (index == 4) {
 				TMTRL_OUT_STAT *s = v->void_list[i];
-				want_list(r, 3);
+				sr_list_n(r, 3);
 				s->mtrl_status = sr_i32(r);
 				s->carid = sr_ascii(r);
-				s->slotid_list = get_ints(r, &s->slot_count);
+				s->slotid_list = sr_ints(r, &s->slot_count);
 			} else if (index == 5) {
 				TMTRL_OUT_SPEC *s = v->void_list[i];
-				want_list(r, 2);
-				want_list(r, 2);
+				sr_list_n(r, 2);
+				sr_list_n(r, 2);
 				s->src_carid = sr_ascii(r);
-				s->src_slotid_list = get_ints(r, &s->src_slot_count);
-				want_list(r, 2);
+				s->src_slotid_list = sr_ints(r, &s->src_slot_count);
+				sr_list_n(r, 2);
 				s->dst_carid = sr_ascii(r);
-				s->dst_slotid_list = get_ints(r, &s->dst_slot_count);
+				s->dst_slotid_list = sr_ints(r, &s->dst_slot_count);
 			} else {
 				TCTRL_SPEC *s = v->void_list[i];
-				want_list(r, 3);
+				sr_list_n(r, 3);
 				s->prjobid = sr_ascii(r);
-				m = sr_list(r);
-				if (!r->err && !(s->ctrl_rule_list = sx_list_new(m, sizeof(TCTRL_RULE))))
-					r->err = DSH_ERR_PARAM;
-				if (!r->err)
-					s->ctrl_rule_count = m;
-				for (j = 0; j < s->ctrl_rule_count && !r->err; j++) {
-					TCTRL_RULE *c = s->ctrl_rule_list[j];
-					want_list(r, 2);
-					c->name = sr_ascii(r);
-					c->value = get_value(r, &c->fmt, &c->asize);
-				}
+				s->ctrl_rule_list = sr_paras(r, &s->ctrl_rule_count);
 				m = sr_list(r);
 				if (!r->err && !(s->out_rule_list = sx_list_new(m, sizeof(TOUT_RULE))))
 					r->err = DSH_ERR_PARAM;
@@ -503,9 +298,9 @@ static void *get_attr_data(SECS_R *r, int index)
 					s->out_rule_count = m;
 				for (j = 0; j < s->out_rule_count && !r->err; j++) {
 					TOUT_RULE *o = s->out_rule_list[j];
-					want_list(r, 2);
+					sr_list_n(r, 2);
 					o->status = sr_i32(r);
-					o->value = get_value(r, &o->fmt, &o->asize);
+					o->value = sr_value(r, &o->fmt, &o->asize);
 				}
 			}
 		}
@@ -531,7 +326,7 @@ static void **get_attrs(SECS_R *r, int32_t *count)
 	}
 	for (i = 0; i < n && !r->err; i++) {
 		a = list[i];
-		want_list(r, 2);
+		sr_list_n(r, 2);
 		a->attrid = sr_ascii(r);
 		if (r->err)
 			break;
@@ -579,7 +374,7 @@ static int dec_cj(const void *buffer, int msg_len, TCJ_INFO *info, int with_type
 	if (!info)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, with_type ? 3 : 2);
+	sr_list_n(&r, with_type ? 3 : 2);
 	spec = sr_ascii(&r);
 	if (with_type)
 		type = sr_ascii(&r);
@@ -613,7 +408,7 @@ static int enc_obj_ack(void *buffer, int buff_size, const TCJ_INFO *info, const 
 	if (with_spec)
 		sw_ascii(&w, info->objspec);
 	if (put_attrs(&w, info->attr_count, info->attr_list) != DSH_OK
-	    || put_ack_errs(&w, erinfo->objack, erinfo->err_count, erinfo->err_list) != DSH_OK)
+	    || sw_ack_errs(&w, ICODE_U1, erinfo->objack, erinfo->err_count, erinfo->err_list) != DSH_OK)
 		return DSH_ERR_PARAM;
 	return sw_end(&w, msg_len);
 }
@@ -629,16 +424,15 @@ static int dec_obj_ack(const void *buffer, int msg_len, TOBJ_S14_ERR_INFO *erinf
 	if (!erinfo)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, with_spec ? 3 : 2);
+	sr_list_n(&r, with_spec ? 3 : 2);
 	if (with_spec)
 		spec = sr_ascii(&r);
 	attrs = get_attrs(&r, &na);
-	if (!r.err)
-		errs = get_ack_errs(&r, &ack, &ne);
+	errs = sr_ack_errs(&r, &ack, &ne);
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free(spec);
 		free_attrs(attrs, na);
-		free_errs(errs, ne);
+		sx_errs_free(errs, ne);
 		return e;
 	}
 	erinfo->objspec = spec;
@@ -697,123 +491,39 @@ int DSH_DecodeS14F12(const void *buffer, int msg_len, TOBJ_S14_ERR_INFO *erinfo)
 /* ---- stream 15 ---- */
 
 /* RMACK replies (S15F4, S15F6, S15F14): L,2 <U1 RMACK> L,p {L,2 <U4 ERRCODE> <A ERRTEXT>} */
-static int enc_rmack(void *buffer, int buff_size, const TRCP_ERR_INFO *erinfo, int *msg_len)
-{
-	SECS_W w;
-
-	if (!erinfo)
-		return DSH_ERR_PARAM;
-	sw_init(&w, buffer, buff_size);
-	if (put_ack_errs(&w, erinfo->rmack, erinfo->err_count, erinfo->err_list) != DSH_OK)
-		return DSH_ERR_PARAM;
-	return sw_end(&w, msg_len);
-}
-
-static int dec_rmack(const void *buffer, int msg_len, TRCP_ERR_INFO *erinfo)
-{
-	SECS_R r;
-	void **errs;
-	int32_t ack = 0, n = 0;
-	int e;
-
-	if (!erinfo)
-		return DSH_ERR_PARAM;
-	sr_init(&r, buffer, msg_len);
-	errs = get_ack_errs(&r, &ack, &n);
-	if ((e = sr_end(&r)) != DSH_OK) {
-		free_errs(errs, n);
-		return e;
-	}
-	erinfo->rmack = ack;
-	erinfo->err_count = n;
-	erinfo->err_list = errs;
-	return DSH_OK;
-}
-
-/* one <A> item as the whole body (S15F7 OBJSPEC, S15F9 RCPSPEC) */
-static int enc_spec(void *buffer, int buff_size, const char *spec, int *msg_len)
-{
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	sw_ascii(&w, spec);
-	return sw_end(&w, msg_len);
-}
-
-static int dec_spec(const void *buffer, int msg_len, char *spec)
-{
-	SECS_R r;
-	char *s;
-	int e;
-
-	sr_init(&r, buffer, msg_len);
-	s = sr_ascii(&r);
-	sr_end(&r);
-	copy_out(&r, spec, s);
-	e = r.err;
-	free(s);
-	return e;
-}
 
 /* S15F3 Recipe Namespace Action Request: L,2 <A RMNSSPEC> <U1 RMNSCMD> */
 int DSH_EncodeS15F3(void *buffer, int buff_size, const TRCP_ACT_INFO *info, int *msg_len)
 {
-	SECS_W w;
-
 	if (!info)
 		return DSH_ERR_PARAM;
-	sw_init(&w, buffer, buff_size);
-	sw_list(&w, 2);
-	sw_ascii(&w, info->rmnsspec);
-	sw_num(&w, ICODE_U1, info->rmnscmd);
-	return sw_end(&w, msg_len);
+	return sx_enc_str_num(buffer, buff_size, info->rmnsspec, ICODE_U1, info->rmnscmd, msg_len);
 }
 
 int DSH_DecodeS15F3(const void *buffer, int msg_len, TRCP_ACT_INFO *info)
 {
-	SECS_R r;
-	char *spec;
-	int32_t cmd;
-	int e;
-
 	if (!info)
 		return DSH_ERR_PARAM;
-	sr_init(&r, buffer, msg_len);
-	want_list(&r, 2);
-	spec = sr_ascii(&r);
-	cmd = sr_i32(&r);
-	if ((e = sr_end(&r)) != DSH_OK) {
-		free(spec);
-		return e;
-	}
-	info->rmnsspec = spec;
-	info->rmnscmd = cmd;
-	return DSH_OK;
+	return sx_dec_str_num(buffer, msg_len, &info->rmnsspec, &info->rmnscmd);
 }
 
 /* S15F4 Recipe Namespace Action Acknowledge */
 int DSH_EncodeS15F4(void *buffer, int buff_size, const TRCP_ERR_INFO *erinfo, int *msg_len)
 {
-	return enc_rmack(buffer, buff_size, erinfo, msg_len);
+	return sx_enc_ack_errs(buffer, buff_size, (const TCACT_ERR_INFO *)erinfo, msg_len);
 }
 
 int DSH_DecodeS15F4(const void *buffer, int msg_len, TRCP_ERR_INFO *erinfo)
 {
-	return dec_rmack(buffer, msg_len, erinfo);
+	return sx_dec_ack_errs(buffer, msg_len, (TCACT_ERR_INFO *)erinfo);
 }
 
 /* S15F5 Recipe Namespace Rename Request: L,2 <A RMNSSPEC> <A RMNEWNS> */
 int DSH_EncodeS15F5(void *buffer, int buff_size, const TRCP_RENAME_INFO *info, int *msg_len)
 {
-	SECS_W w;
-
 	if (!info)
 		return DSH_ERR_PARAM;
-	sw_init(&w, buffer, buff_size);
-	sw_list(&w, 2);
-	sw_ascii(&w, info->rmnsspec);
-	sw_ascii(&w, info->rmnewns);
-	return sw_end(&w, msg_len);
+	return sx_enc_str2(buffer, buff_size, info->rmnsspec, info->rmnewns, msg_len);
 }
 
 /* into the caller's buffers of SPEC_MAX bytes each */
@@ -824,12 +534,12 @@ int DSH_DecodeS15F5Ext(const void *buffer, int msg_len, char *rmnsspec, char *rm
 	int e;
 
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 2);
+	sr_list_n(&r, 2);
 	spec = sr_ascii(&r);
 	newns = sr_ascii(&r);
 	sr_end(&r);
-	copy_out(&r, rmnsspec, spec);
-	copy_out(&r, rmnewns, newns);
+	sr_copy(&r, rmnsspec, spec, SPEC_MAX);
+	sr_copy(&r, rmnewns, newns, SPEC_MAX);
 	e = r.err;
 	free(spec);
 	free(newns);
@@ -839,24 +549,24 @@ int DSH_DecodeS15F5Ext(const void *buffer, int msg_len, char *rmnsspec, char *rm
 /* S15F6 Recipe Namespace Rename Acknowledge */
 int DSH_EncodeS15F6(void *buffer, int buff_size, const TRCP_ERR_INFO *erinfo, int *msg_len)
 {
-	return enc_rmack(buffer, buff_size, erinfo, msg_len);
+	return sx_enc_ack_errs(buffer, buff_size, (const TCACT_ERR_INFO *)erinfo, msg_len);
 }
 
 int DSH_DecodeS15F6(const void *buffer, int msg_len, TRCP_ERR_INFO *erinfo)
 {
-	return dec_rmack(buffer, msg_len, erinfo);
+	return sx_dec_ack_errs(buffer, msg_len, (TCACT_ERR_INFO *)erinfo);
 }
 
 /* S15F7 Recipe Space Request: <A OBJSPEC> */
 int DSH_EncodeS15F7(void *buffer, int buff_size, const char *objspec, int *msg_len)
 {
-	return enc_spec(buffer, buff_size, objspec, msg_len);
+	return sx_enc_str(buffer, buff_size, objspec, msg_len);
 }
 
 /* into the caller's buffer of SPEC_MAX bytes */
 int DSH_DecodeS15F7(const void *buffer, int msg_len, char *objspec)
 {
-	return dec_spec(buffer, msg_len, objspec);
+	return sx_dec_str(buffer, msg_len, objspec, SPEC_MAX);
 }
 
 /* S15F8 Recipe Space Data: L,2 <U4 RMSPACE> L,2 <U1 RMACK> L,p errors */
@@ -869,7 +579,7 @@ int DSH_EncodeS15F8(void *buffer, int buff_size, const TRCP_S15F8_INFO *erinfo, 
 	sw_init(&w, buffer, buff_size);
 	sw_list(&w, 2);
 	sw_num(&w, ICODE_U4, erinfo->rmspace);
-	if (put_ack_errs(&w, erinfo->rmack, erinfo->err_count, erinfo->err_list) != DSH_OK)
+	if (sw_ack_errs(&w, ICODE_U1, erinfo->rmack, erinfo->err_count, erinfo->err_list) != DSH_OK)
 		return DSH_ERR_PARAM;
 	return sw_end(&w, msg_len);
 }
@@ -884,12 +594,11 @@ int DSH_DecodeS15F8(const void *buffer, int msg_len, TRCP_S15F8_INFO *erinfo)
 	if (!erinfo)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 2);
+	sr_list_n(&r, 2);
 	space = sr_i32(&r);
-	if (!r.err)
-		errs = get_ack_errs(&r, &ack, &n);
+	errs = sr_ack_errs(&r, &ack, &n);
 	if ((e = sr_end(&r)) != DSH_OK) {
-		free_errs(errs, n);
+		sx_errs_free(errs, n);
 		return e;
 	}
 	erinfo->rmspace = space;
@@ -902,13 +611,13 @@ int DSH_DecodeS15F8(const void *buffer, int msg_len, TRCP_S15F8_INFO *erinfo)
 /* S15F9 Recipe Status Request: <A RCPSPEC> */
 int DSH_EncodeS15F9(void *buffer, int buff_size, const char *rcpspec, int *msg_len)
 {
-	return enc_spec(buffer, buff_size, rcpspec, msg_len);
+	return sx_enc_str(buffer, buff_size, rcpspec, msg_len);
 }
 
 /* into the caller's buffer of SPEC_MAX bytes at least */
 int DSH_DecodeS15F9(const void *buffer, int msg_len, char *rcpspec)
 {
-	return dec_spec(buffer, msg_len, rcpspec);
+	return sx_dec_str(buffer, msg_len, rcpspec, SPEC_MAX);
 }
 
 /* S15F10 Recipe Status Data: L,3 <U1 RCPSTAT> <A RCPVERS> L,2 <U1 RMACK> L,p errors */
@@ -922,7 +631,7 @@ int DSH_EncodeS15F10(void *buffer, int buff_size, const TRCP_S15F10_INFO *erinfo
 	sw_list(&w, 3);
 	sw_num(&w, ICODE_U1, erinfo->rcpstat);
 	sw_ascii(&w, erinfo->rcpver);
-	if (put_ack_errs(&w, erinfo->rmack, erinfo->err_count, erinfo->err_list) != DSH_OK)
+	if (sw_ack_errs(&w, ICODE_U1, erinfo->rmack, erinfo->err_count, erinfo->err_list) != DSH_OK)
 		return DSH_ERR_PARAM;
 	return sw_end(&w, msg_len);
 }
@@ -938,14 +647,13 @@ int DSH_DecodeS15F10(const void *buffer, int msg_len, TRCP_S15F10_INFO *erinfo)
 	if (!erinfo)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 3);
+	sr_list_n(&r, 3);
 	stat = sr_i32(&r);
 	ver = sr_ascii(&r);
-	if (!r.err)
-		errs = get_ack_errs(&r, &ack, &n);
+	errs = sr_ack_errs(&r, &ack, &n);
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free(ver);
-		free_errs(errs, n);
+		sx_errs_free(errs, n);
 		return e;
 	}
 	erinfo->rcpstat = stat;
@@ -956,41 +664,21 @@ int DSH_DecodeS15F10(const void *buffer, int msg_len, TRCP_S15F10_INFO *erinfo)
 	return DSH_OK;
 }
 
-static void free_paras(void **list, int n)
-{
-	int i;
-
-	for (i = 0; list && i < n; i++)
-		if (list[i]) {
-			free(((TRCP_PARA *)list[i])->rcpparnm);
-			free(((TRCP_PARA *)list[i])->rcpparval);
-		}
-	sx_list_free(list, n);
-}
-
 /* S15F13 Recipe Create Request: L,5 <U4 DATAID> <BOOLEAN RCPUPDT> <A RCPSPEC>
    L,m {L,2 <A RCPATTRID> <RCPATTRDATA>} <A RCPBODY>; DATAID goes as 0 and is not returned */
 int DSH_EncodeS15F13(void *buffer, int buff_size, const TRCP_INFO *info, int updt_flag, int *msg_len)
 {
 	SECS_W w;
-	TRCP_PARA *p;
-	int i;
 
-	if (!info || info->para_count < 0 || (info->para_count > 0 && !info->para_list))
+	if (!info)
 		return DSH_ERR_PARAM;
 	sw_init(&w, buffer, buff_size);
 	sw_list(&w, 5);
 	sw_num(&w, ICODE_U4, 0);
 	sw_num(&w, ICODE_BOOLEAN, updt_flag != 0);
 	sw_ascii(&w, info->rcpspec);
-	sw_list(&w, info->para_count);
-	for (i = 0; i < info->para_count; i++) {
-		if (!(p = info->para_list[i]))
-			return DSH_ERR_PARAM;
-		sw_list(&w, 2);
-		sw_ascii(&w, p->rcpparnm);
-		put_value(&w, p->par_fmt, p->par_size, p->rcpparval);
-	}
+	if (sw_paras(&w, info->para_count, info->para_list) != DSH_OK)
+		return DSH_ERR_PARAM;
 	sw_ascii(&w, info->rcpbody);
 	return sw_end(&w, msg_len);
 }
@@ -1001,29 +689,21 @@ int DSH_DecodeS15F13(const void *buffer, int msg_len, TRCP_INFO *info, int *updt
 	char *spec, *body = NULL;
 	void **list = NULL;
 	int32_t updt;
-	int i, n, e;
+	int n, e;
 
 	if (!info)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 5);
+	sr_list_n(&r, 5);
 	sr_i32(&r);
 	updt = sr_i32(&r);
 	spec = sr_ascii(&r);
-	n = sr_list(&r);
-	if (!r.err && !(list = sx_list_new(n, sizeof(TRCP_PARA))))
-		r.err = DSH_ERR_PARAM;
-	for (i = 0; i < n && !r.err; i++) {
-		TRCP_PARA *p = list[i];
-		want_list(&r, 2);
-		p->rcpparnm = sr_ascii(&r);
-		p->rcpparval = get_value(&r, &p->par_fmt, &p->par_size);
-	}
+	list = sr_paras(&r, &n);
 	body = sr_ascii(&r);
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free(spec);
 		free(body);
-		free_paras(list, n);
+		sx_paras_free(list, n);
 		return e;
 	}
 	info->rcpspec = spec;
@@ -1038,48 +718,27 @@ int DSH_DecodeS15F13(const void *buffer, int msg_len, TRCP_INFO *info, int *updt
 /* S15F14 Recipe Create Acknowledge */
 int DSH_EncodeS15F14(void *buffer, int buff_size, const TRCP_ERR_INFO *erinfo, int *msg_len)
 {
-	return enc_rmack(buffer, buff_size, erinfo, msg_len);
+	return sx_enc_ack_errs(buffer, buff_size, (const TCACT_ERR_INFO *)erinfo, msg_len);
 }
 
 int DSH_DecodeS15F14(const void *buffer, int msg_len, TRCP_ERR_INFO *erinfo)
 {
-	return dec_rmack(buffer, msg_len, erinfo);
+	return sx_dec_ack_errs(buffer, msg_len, (TCACT_ERR_INFO *)erinfo);
 }
 
 /* S15F17 Recipe Retrieve Request: L,2 <A RCPSPEC> <B RCPSECCODE> */
 int DSH_EncodeS15F17(void *buffer, int buff_size, const TRCP_RETRIEVE_INFO *info, int *msg_len)
 {
-	SECS_W w;
-
 	if (!info)
 		return DSH_ERR_PARAM;
-	sw_init(&w, buffer, buff_size);
-	sw_list(&w, 2);
-	sw_ascii(&w, info->rcpspec);
-	sw_num(&w, ICODE_B, info->seccode);
-	return sw_end(&w, msg_len);
+	return sx_enc_str_num(buffer, buff_size, info->rcpspec, ICODE_B, info->seccode, msg_len);
 }
 
 int DSH_DecodeS15F17(const void *buffer, int msg_len, TRCP_RETRIEVE_INFO *info)
 {
-	SECS_R r;
-	char *spec;
-	int32_t code;
-	int e;
-
 	if (!info)
 		return DSH_ERR_PARAM;
-	sr_init(&r, buffer, msg_len);
-	want_list(&r, 2);
-	spec = sr_ascii(&r);
-	code = sr_i32(&r);
-	if ((e = sr_end(&r)) != DSH_OK) {
-		free(spec);
-		return e;
-	}
-	info->rcpspec = spec;
-	info->seccode = code;
-	return DSH_OK;
+	return sx_dec_str_num(buffer, msg_len, &info->rcpspec, &info->seccode);
 }
 
 /* TRCP_SECNM: L,2 <A RCPSECNM> L,g {L,2 <A RCPATTRID> <RCPATTRDATA>} */
@@ -1098,7 +757,7 @@ static int put_secnm(SECS_W *w, const TRCP_SECNM *s)
 			return DSH_ERR_PARAM;
 		sw_list(w, 2);
 		sw_ascii(w, a->attrid);
-		put_value(w, a->format, a->asize, a->attrdata);
+		sw_value(w, a->format, a->asize, a->attrdata);
 	}
 	return DSH_OK;
 }
@@ -1133,9 +792,9 @@ static void get_secnm_body(SECS_R *r, TRCP_SECNM *s)
 	s->attr_count = n;
 	for (i = 0; i < n && !r->err; i++) {
 		TRCP_ATTR *a = s->attr_list[i];
-		want_list(r, 2);
+		sr_list_n(r, 2);
 		a->attrid = sr_ascii(r);
-		a->attrdata = get_value(r, &a->format, &a->asize);
+		a->attrdata = sr_value(r, &a->format, &a->asize);
 	}
 }
 
@@ -1152,7 +811,7 @@ static void free_s15f18(TRCP_S15F18_INFO *x)
 		if (x->secnm_list[i])
 			free_secnm(x->secnm_list[i]);
 	sx_list_free(x->secnm_list, x->m_count);
-	free_errs(x->err_list, x->err_count);
+	sx_errs_free(x->err_list, x->err_count);
 }
 
 /* S15F18 Recipe Retrieve Data: L,2 L,q {L,r {RCPSECNM L,g attrs} <A RCPBODY> L,m {L,2 RCPSECNM L,a attrs}}
@@ -1184,7 +843,7 @@ int DSH_EncodeS15F18(void *buffer, int buff_size, const TRCP_S15F18_INFO *erinfo
 				return DSH_ERR_PARAM;
 	} else
 		sw_list(&w, 0);
-	if (put_ack_errs(&w, erinfo->rmack, erinfo->err_count, erinfo->err_list) != DSH_OK)
+	if (sw_ack_errs(&w, ICODE_U1, erinfo->rmack, erinfo->err_count, erinfo->err_list) != DSH_OK)
 		return DSH_ERR_PARAM;
 	return sw_end(&w, msg_len);
 }
@@ -1199,7 +858,7 @@ int DSH_DecodeS15F18(const void *buffer, int msg_len, TRCP_S15F18_INFO *erinfo)
 		return DSH_ERR_PARAM;
 	memset(&x, 0, sizeof(x));
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 2);
+	sr_list_n(&r, 2);
 	n = sr_list(&r);
 	if (n != 0 && n != 3 && !r.err)
 		r.err = DSH_ERR_DECODE;
@@ -1222,12 +881,11 @@ int DSH_DecodeS15F18(const void *buffer, int msg_len, TRCP_S15F18_INFO *erinfo)
 		if (!r.err)
 			x.m_count = n;
 		for (i = 0; i < x.m_count && !r.err; i++) {
-			want_list(&r, 2);
+			sr_list_n(&r, 2);
 			get_secnm_body(&r, x.secnm_list[i]);
 		}
 	}
-	if (!r.err)
-		x.err_list = get_ack_errs(&r, &x.rmack, &x.err_count);
+	x.err_list = sr_ack_errs(&r, &x.rmack, &x.err_count);
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free_s15f18(&x);
 		return e;

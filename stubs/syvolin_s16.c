@@ -8,38 +8,6 @@
 
 /* ---- freeing what the decoders allocate (as LIB's DshFree members do) ---- */
 
-static void free_strs(char **list, int n)
-{
-	int i;
-
-	for (i = 0; list && i < n; i++)
-		free(list[i]);
-	free(list);
-}
-
-static void free_errs(void **list, int n)
-{
-	int i;
-
-	for (i = 0; list && i < n; i++)
-		if (list[i])
-			free(((TERR_INFO *)list[i])->errtext);
-	sx_list_free(list, n);
-}
-
-static void free_paras(void **list, int n)
-{
-	TRCP_PARA *p;
-	int i;
-
-	for (i = 0; list && i < n; i++)
-		if ((p = list[i])) {
-			free(p->rcpparnm);
-			free(p->rcpparval);
-		}
-	sx_list_free(list, n);
-}
-
 static void free_car(TCAR_INFO *c)
 {
 	TSLOT_INFO *s;
@@ -67,11 +35,11 @@ static void free_prj(TPRJ_INFO *p)
 		if (p->car_list[i])
 			free_car(p->car_list[i]);
 	sx_list_free(p->car_list, p->car_count);
-	free_strs(p->mid_list, p->mid_count);
+	sx_list_free((void **)p->mid_list, p->mid_count);
 	if (rcp) {
 		free(rcp->rcpspec);
 		free(rcp->rcpbody);
-		free_paras(rcp->para_list, rcp->para_count);
+		sx_paras_free(rcp->para_list, rcp->para_count);
 		free(rcp);
 	}
 	free(p->pause_ceid_list);
@@ -92,7 +60,7 @@ static void free_prjs(void **list, int n)
 /* a new zeroed block for n elements of size es (one at least) */
 static void *new_block(SECS_R *r, int n, size_t es)
 {
-	void *p = calloc(n > 0 ? n : 1, es);
+	void *p = sx_block_new(n, es);
 
 	if (!p && !r->err)
 		r->err = DSH_ERR_PARAM;
@@ -111,150 +79,6 @@ static void **new_list(SECS_R *r, int n, size_t es)
 	return list;
 }
 
-/* a value of fmt with size elements; L goes as L,0 (a parameter holds no nested items) */
-static void w_value(SECS_W *w, int fmt, int size, const void *val)
-{
-	sw_item(w, fmt, fmt == ICODE_L ? 0 : size, val);
-}
-
-static void *r_value(SECS_R *r, int *fmt, int *size)
-{
-	void *v = sr_item(r, fmt, size);
-
-	if (*fmt == ICODE_L && *size > 0 && !r->err)
-		r->err = DSH_ERR_DECODE;
-	if (*fmt == ICODE_L)
-		*size = 0;
-	return v;
-}
-
-/* L,2 <name> <value> */
-static void w_para(SECS_W *w, const char *name, int fmt, int size, const void *val)
-{
-	sw_list(w, 2);
-	sw_ascii(w, name);
-	w_value(w, fmt, size, val);
-}
-
-/* L,n of TRCP_PARA */
-static void w_paras(SECS_W *w, int n, void **list)
-{
-	TRCP_PARA *p;
-	int i;
-
-	if (n < 0 || (n > 0 && !list)) {
-		w->err = w->err ? w->err : DSH_ERR_PARAM;
-		return;
-	}
-	sw_list(w, n);
-	for (i = 0; i < n; i++) {
-		if (!(p = list[i])) {
-			w->err = w->err ? w->err : DSH_ERR_PARAM;
-			return;
-		}
-		w_para(w, p->rcpparnm, p->par_fmt, p->par_size, p->rcpparval);
-	}
-}
-
-static void r_paras(SECS_R *r, int *count, void ***list)
-{
-	TRCP_PARA *p;
-	int i, n = sr_list(r);
-
-	if (!(*list = new_list(r, n, sizeof(TRCP_PARA))))
-		return;
-	*count = n;
-	for (i = 0; i < n && !r->err; i++) {
-		p = (*list)[i];
-		if (sr_list(r) != 2 && !r->err)
-			r->err = DSH_ERR_DECODE;
-		p->rcpparnm = sr_ascii(r);
-		p->rcpparval = r_value(r, &p->par_fmt, &p->par_size);
-	}
-}
-
-/* L,n of L,2 <ERRCODE> <ERRTEXT> */
-static void w_errs(SECS_W *w, int n, void **list)
-{
-	TERR_INFO *e;
-	int i;
-
-	if (n < 0 || (n > 0 && !list)) {
-		w->err = w->err ? w->err : DSH_ERR_PARAM;
-		return;
-	}
-	sw_list(w, n);
-	for (i = 0; i < n; i++) {
-		if (!(e = list[i])) {
-			w->err = w->err ? w->err : DSH_ERR_PARAM;
-			return;
-		}
-		sw_list(w, 2);
-		sw_num(w, ICODE_U4, (uint32_t)e->errcode);
-		sw_ascii(w, e->errtext);
-	}
-}
-
-static void r_err(SECS_R *r, TERR_INFO *e)
-{
-	if (sr_list(r) != 2 && !r->err)
-		r->err = DSH_ERR_DECODE;
-	e->errcode = sr_i32(r);
-	e->errtext = sr_ascii(r);
-}
-
-static void r_errs(SECS_R *r, int *count, void ***list)
-{
-	int i, n = sr_list(r);
-
-	if (!(*list = new_list(r, n, sizeof(TERR_INFO))))
-		return;
-	*count = n;
-	for (i = 0; i < n && !r->err; i++)
-		r_err(r, (*list)[i]);
-}
-
-/* L,2 <ACKA> L,n <errors> */
-static void w_status(SECS_W *w, int acka, int n, void **list)
-{
-	sw_list(w, 2);
-	sw_num(w, ICODE_BOOLEAN, acka != 0);
-	w_errs(w, n, list);
-}
-
-static void r_status(SECS_R *r, int32_t *acka, int *count, void ***list)
-{
-	if (sr_list(r) != 2 && !r->err)
-		r->err = DSH_ERR_DECODE;
-	*acka = sr_i32(r);
-	r_errs(r, count, list);
-}
-
-/* L,n <PRJOBID> */
-static void w_strs(SECS_W *w, int n, char **list)
-{
-	int i;
-
-	if (n < 0 || (n > 0 && !list)) {
-		w->err = w->err ? w->err : DSH_ERR_PARAM;
-		return;
-	}
-	sw_list(w, n);
-	for (i = 0; i < n; i++)
-		sw_ascii(w, list[i]);
-}
-
-static void r_strs(SECS_R *r, int *count, char ***list)
-{
-	int i, n = sr_list(r);
-
-	if (r->err || !(*list = new_block(r, n, sizeof(char *))))
-		return;
-	*count = n;
-	for (i = 0; i < n && !r->err; i++)
-		(*list)[i] = sr_ascii(r);
-}
-
 /* a process job: L,6 (L,7 with DATAID first, as in S16F11)
    <PRJOBID> <MF> L,n <material> L,3 <PRRECIPEMETHOD> <RCPSPEC> L,m <params> <PRPROCESSSTART> L,q <PRPAUSEEVENT>
    material: carriers L,2 <CARRIERID> L,j <SLOTID>, or MIDs <MID> */
@@ -267,7 +91,7 @@ static void w_prj(SECS_W *w, const TPRJ_INFO *p, int dataid)
 
 	if (p->car_count < 0 || p->mid_count < 0 || p->ceid_count < 0 || (p->car_count > 0 && (!p->car_list || p->mid_count > 0))
 	    || (p->mid_count > 0 && !p->mid_list) || (p->ceid_count > 0 && !p->pause_ceid_list)) {
-		w->err = w->err ? w->err : DSH_ERR_PARAM;
+		sw_bad(w);
 		return;
 	}
 	sw_list(w, dataid ? 7 : 6);
@@ -279,7 +103,7 @@ static void w_prj(SECS_W *w, const TPRJ_INFO *p, int dataid)
 		sw_list(w, p->car_count);
 		for (i = 0; i < p->car_count; i++) {
 			if (!(c = p->car_list[i]) || c->slot_count < 0 || (c->slot_count > 0 && !c->slot_list)) {
-				w->err = w->err ? w->err : DSH_ERR_PARAM;
+				sw_bad(w);
 				return;
 			}
 			sw_list(w, 2);
@@ -287,25 +111,23 @@ static void w_prj(SECS_W *w, const TPRJ_INFO *p, int dataid)
 			sw_list(w, c->slot_count);
 			for (k = 0; k < c->slot_count; k++) {
 				if (!(s = c->slot_list[k])) {
-					w->err = w->err ? w->err : DSH_ERR_PARAM;
+					sw_bad(w);
 					return;
 				}
 				sw_num(w, ICODE_U1, s->slotid);
 			}
 		}
 	} else
-		w_strs(w, p->mid_count, p->mid_list);
+		sw_strs(w, p->mid_count, p->mid_list);
 	sw_list(w, 3);
 	sw_num(w, ICODE_U1, p->prrecipemethod);
 	sw_ascii(w, rcp ? rcp->rcpspec : NULL);
 	if (rcp)
-		w_paras(w, rcp->para_count, rcp->para_list);
+		sw_paras(w, rcp->para_count, rcp->para_list);
 	else
 		sw_list(w, 0);
 	sw_num(w, ICODE_BOOLEAN, p->prprocessstart != 0);
-	sw_list(w, p->ceid_count);
-	for (i = 0; i < p->ceid_count; i++)
-		sw_num(w, ICODE_U4, p->pause_ceid_list[i]);
+	sw_ints(w, ICODE_U4, p->ceid_count, (const int32_t *)p->pause_ceid_list);
 }
 
 static void r_prj(SECS_R *r, TPRJ_INFO *p, int dataid)
@@ -315,8 +137,7 @@ static void r_prj(SECS_R *r, TPRJ_INFO *p, int dataid)
 	TSLOT_INFO *s;
 	int i, k, n;
 
-	if (sr_list(r) != (dataid ? 7 : 6) && !r->err)
-		r->err = DSH_ERR_DECODE;
+	sr_list_n(r, dataid ? 7 : 6);
 	if (dataid)
 		sr_u32(r);
 	p->prjobid = sr_ascii(r);
@@ -334,8 +155,7 @@ static void r_prj(SECS_R *r, TPRJ_INFO *p, int dataid)
 		p->car_count = n;
 		for (i = 0; i < n && !r->err; i++) {
 			c = p->car_list[i];
-			if (sr_list(r) != 2 && !r->err)
-				r->err = DSH_ERR_DECODE;
+			sr_list_n(r, 2);
 			c->carid = sr_ascii(r);
 			k = sr_list(r);
 			if (!(c->slot_list = new_list(r, k, sizeof(TSLOT_INFO))))
@@ -347,20 +167,14 @@ static void r_prj(SECS_R *r, TPRJ_INFO *p, int dataid)
 			}
 		}
 	}
-	if (sr_list(r) != 3 && !r->err)
-		r->err = DSH_ERR_DECODE;
+	sr_list_n(r, 3);
 	p->prrecipemethod = sr_i32(r);
 	if (!(rcp = p->rcp_info = new_block(r, 1, sizeof(TRCP_INFO))))
 		return;
 	rcp->rcpspec = sr_ascii(r);
-	r_paras(r, &rcp->para_count, &rcp->para_list);
+	rcp->para_list = sr_paras(r, &rcp->para_count);
 	p->prprocessstart = sr_i32(r);
-	n = sr_list(r);
-	if (r->err || !(p->pause_ceid_list = new_block(r, n, sizeof(uint32_t))))
-		return;
-	p->ceid_count = n;
-	for (i = 0; i < n; i++)
-		p->pause_ceid_list[i] = sr_u32(r);
+	p->pause_ceid_list = (uint32_t *)sr_ints(r, &p->ceid_count);
 }
 
 /* ---- S16F5 / S16F6 process job command ---- */
@@ -377,7 +191,7 @@ int DSH_EncodeS16F5(void *buffer, int buff_size, const TPRJ_CMD_INFO *info, int 
 	sw_num(&w, ICODE_U4, 0);
 	sw_ascii(&w, info->prjobid);
 	sw_ascii(&w, info->cmd);
-	w_paras(&w, info->cp_count, info->cp_list);
+	sw_paras(&w, info->cp_count, info->cp_list);
 	return sw_end(&w, msg_len);
 }
 
@@ -390,16 +204,15 @@ int DSH_DecodeS16F5(const void *buffer, int msg_len, TPRJ_CMD_INFO *info)
 	if (!info)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 4 && !r.err)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 4);
 	sr_u32(&r);
 	x.prjobid = sr_ascii(&r);
 	x.cmd = sr_ascii(&r);
-	r_paras(&r, &x.cp_count, &x.cp_list);
+	x.cp_list = sr_paras(&r, &x.cp_count);
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free(x.prjobid);
 		free(x.cmd);
-		free_paras(x.cp_list, x.cp_count);
+		sx_paras_free(x.cp_list, x.cp_count);
 		return e;
 	}
 	*info = x;
@@ -416,7 +229,7 @@ int DSH_EncodeS16F6(void *buffer, int buff_size, const TPRJ_CMD_ERR_INFO *erinfo
 	sw_init(&w, buffer, buff_size);
 	sw_list(&w, 2);
 	sw_ascii(&w, erinfo->prjobid);
-	w_status(&w, erinfo->acka, erinfo->err_count, erinfo->err_list);
+	sw_ack_errs(&w, ICODE_BOOLEAN, erinfo->acka != 0, erinfo->err_count, erinfo->err_list);
 	return sw_end(&w, msg_len);
 }
 
@@ -429,13 +242,12 @@ int DSH_DecodeS16F6(const void *buffer, int msg_len, TPRJ_CMD_ERR_INFO *erinfo)
 	if (!erinfo)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 2 && !r.err)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 2);
 	x.prjobid = sr_ascii(&r);
-	r_status(&r, &x.acka, &x.err_count, &x.err_list);
+	x.err_list = sr_ack_errs(&r, &x.acka, &x.err_count);
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free(x.prjobid);
-		free_errs(x.err_list, x.err_count);
+		sx_errs_free(x.err_list, x.err_count);
 		return e;
 	}
 	*erinfo = x;
@@ -484,7 +296,7 @@ int DSH_EncodeS16F12(void *buffer, int buff_size, const TPRJ_ERR_INFO *erinfo, i
 	sw_init(&w, buffer, buff_size);
 	sw_list(&w, 2);
 	sw_ascii(&w, erinfo->prj_count == 1 ? erinfo->prj_list[0] : NULL);
-	w_status(&w, erinfo->acka, erinfo->err_count, erinfo->err_list);
+	sw_ack_errs(&w, ICODE_BOOLEAN, erinfo->acka != 0, erinfo->err_count, erinfo->err_list);
 	return sw_end(&w, msg_len);
 }
 
@@ -497,16 +309,15 @@ int DSH_DecodeS16F12(const void *buffer, int msg_len, TPRJ_ERR_INFO *erinfo)
 	if (!erinfo)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 2 && !r.err)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 2);
 	if ((x.prj_list = new_block(&r, 1, sizeof(char *)))) {
 		x.prj_count = 1;
 		x.prj_list[0] = sr_ascii(&r);
 	}
-	r_status(&r, &x.acka, &x.err_count, &x.err_list);
+	x.err_list = sr_ack_errs(&r, &x.acka, &x.err_count);
 	if ((e = sr_end(&r)) != DSH_OK) {
-		free_strs(x.prj_list, x.prj_count);
-		free_errs(x.err_list, x.err_count);
+		sx_list_free((void **)x.prj_list, x.prj_count);
+		sx_errs_free(x.err_list, x.err_count);
 		return e;
 	}
 	*erinfo = x;
@@ -544,8 +355,7 @@ int DSH_DecodeS16F15(const void *buffer, int msg_len, TPRJ_LIST *list)
 	if (!list)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 2 && !r.err)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 2);
 	sr_u32(&r);
 	n = sr_list(&r);
 	if ((x.prj_list = new_list(&r, n, sizeof(TPRJ_INFO))))
@@ -569,8 +379,8 @@ static int encode_prj_err(void *buffer, int buff_size, const TPRJ_ERR_INFO *erin
 		return DSH_ERR_PARAM;
 	sw_init(&w, buffer, buff_size);
 	sw_list(&w, 2);
-	w_strs(&w, erinfo->prj_count, erinfo->prj_list);
-	w_status(&w, erinfo->acka, erinfo->err_count, erinfo->err_list);
+	sw_strs(&w, erinfo->prj_count, erinfo->prj_list);
+	sw_ack_errs(&w, ICODE_BOOLEAN, erinfo->acka != 0, erinfo->err_count, erinfo->err_list);
 	return sw_end(&w, msg_len);
 }
 
@@ -583,13 +393,12 @@ static int decode_prj_err(const void *buffer, int msg_len, TPRJ_ERR_INFO *erinfo
 	if (!erinfo)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 2 && !r.err)
-		r.err = DSH_ERR_DECODE;
-	r_strs(&r, &x.prj_count, &x.prj_list);
-	r_status(&r, &x.acka, &x.err_count, &x.err_list);
+	sr_list_n(&r, 2);
+	x.prj_list = sr_strs(&r, &x.prj_count);
+	x.err_list = sr_ack_errs(&r, &x.acka, &x.err_count);
 	if ((e = sr_end(&r)) != DSH_OK) {
-		free_strs(x.prj_list, x.prj_count);
-		free_errs(x.err_list, x.err_count);
+		sx_list_free((void **)x.prj_list, x.prj_count);
+		sx_errs_free(x.err_list, x.err_count);
 		return e;
 	}
 	*erinfo = x;
@@ -611,31 +420,12 @@ int DSH_DecodeS16F16(const void *buffer, int msg_len, TPRJ_ERR_INFO *erinfo)
 /* S16F17: L,n <PRJOBID> */
 int DSH_EncodeS16F17(void *buffer, int buff_size, const TPRJ_DEQ_INFO *info, int *msg_len)
 {
-	SECS_W w;
-
-	if (!info)
-		return DSH_ERR_PARAM;
-	sw_init(&w, buffer, buff_size);
-	w_strs(&w, info->prj_count, info->prj_list);
-	return sw_end(&w, msg_len);
+	return sx_enc_strs(buffer, buff_size, (const TPPID_LIST *)info, msg_len);
 }
 
 int DSH_DecodeS16F17(const void *buffer, int msg_len, TPRJ_DEQ_INFO *info)
 {
-	SECS_R r;
-	TPRJ_DEQ_INFO x = { 0 };
-	int e;
-
-	if (!info)
-		return DSH_ERR_PARAM;
-	sr_init(&r, buffer, msg_len);
-	r_strs(&r, &x.prj_count, &x.prj_list);
-	if ((e = sr_end(&r)) != DSH_OK) {
-		free_strs(x.prj_list, x.prj_count);
-		return e;
-	}
-	*info = x;
-	return DSH_OK;
+	return sx_dec_strs(buffer, msg_len, (TPPID_LIST *)info);
 }
 
 int DSH_EncodeS16F18(void *buffer, int buff_size, const TPRJ_ERR_INFO *erinfo, int *msg_len)
@@ -653,16 +443,12 @@ int DSH_DecodeS16F18(const void *buffer, int msg_len, TPRJ_ERR_INFO *erinfo)
 /* S16F19: header only */
 int DSH_EncodeS16F19(void *buffer, int buff_size, int *msg_len)
 {
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	return sw_end(&w, msg_len);
+	return sx_enc_empty(msg_len);
 }
 
 int DSH_DecodeS16F19(const void *buffer, int msg_len)
 {
-	(void)buffer;
-	return msg_len == 0 ? DSH_OK : DSH_ERR_DECODE;
+	return sx_dec_empty(msg_len);
 }
 
 /* S16F20: L,m L,2 <PRJOBID> <PRSTATE> */
@@ -696,13 +482,12 @@ int DSH_DecodeS16F20(const void *buffer, int msg_len, TPRJ_STATE_LIST *erinfo)
 	if (!r.err && (x.prj_list = new_block(&r, n, sizeof(char *))) && (x.state_list = new_block(&r, n, sizeof(int32_t))))
 		x.prj_count = n;
 	for (i = 0; i < x.prj_count && !r.err; i++) {
-		if (sr_list(&r) != 2 && !r.err)
-			r.err = DSH_ERR_DECODE;
+		sr_list_n(&r, 2);
 		x.prj_list[i] = sr_ascii(&r);
 		x.state_list[i] = sr_i32(&r);
 	}
 	if ((e = sr_end(&r)) != DSH_OK) {
-		free_strs(x.prj_list, x.prj_count);
+		sx_list_free((void **)x.prj_list, x.prj_count);
 		free(x.state_list);
 		return e;
 	}
@@ -715,40 +500,23 @@ int DSH_DecodeS16F20(const void *buffer, int msg_len, TPRJ_STATE_LIST *erinfo)
 /* S16F21: header only */
 int DSH_EncodeS16F21(void *buffer, int buff_size, int *msg_len)
 {
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	return sw_end(&w, msg_len);
+	return sx_enc_empty(msg_len);
 }
 
 int DSH_DecodeS16F21(const void *buffer, int msg_len)
 {
-	(void)buffer;
-	return msg_len == 0 ? DSH_OK : DSH_ERR_DECODE;
+	return sx_dec_empty(msg_len);
 }
 
 /* S16F22: <PRJOBSPACE U2> */
 int DSH_EncodeS16F22(void *buffer, int buff_size, int prjobspace, int *msg_len)
 {
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	sw_num(&w, ICODE_U2, prjobspace);
-	return sw_end(&w, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_U2, prjobspace, msg_len);
 }
 
 int DSH_DecodeS16F22(const void *buffer, int msg_len, int *prjobspace)
 {
-	SECS_R r;
-	int v, e;
-
-	sr_init(&r, buffer, msg_len);
-	v = sr_i32(&r);
-	if ((e = sr_end(&r)) != DSH_OK)
-		return e;
-	if (prjobspace)
-		*prjobspace = v;
-	return DSH_OK;
+	return sx_dec_num(buffer, msg_len, -1, prjobspace);
 }
 
 /* ---- S16F27 / S16F28 control job command ---- */
@@ -766,9 +534,11 @@ int DSH_EncodeS16F27(void *buffer, int buff_size, const TCJ_CMD_INFO *info, int 
 	sw_list(&w, 3);
 	sw_ascii(&w, info->ctljobid);
 	sw_num(&w, ICODE_U1, info->cmd);
-	if (p)
-		w_para(&w, p->cpname, p->cpval_fmt, p->cpval_size, p->cpval);
-	else
+	if (p) {
+		sw_list(&w, 2);
+		sw_ascii(&w, p->cpname);
+		sw_value(&w, p->cpval_fmt, p->cpval_size, p->cpval);
+	} else
 		sw_list(&w, 0);
 	return sw_end(&w, msg_len);
 }
@@ -783,8 +553,7 @@ int DSH_DecodeS16F27(const void *buffer, int msg_len, TCJ_CMD_INFO *info)
 	if (!info)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 3 && !r.err)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 3);
 	x.ctljobid = sr_ascii(&r);
 	x.cmd = sr_i32(&r);
 	n = sr_list(&r);
@@ -792,7 +561,7 @@ int DSH_DecodeS16F27(const void *buffer, int msg_len, TCJ_CMD_INFO *info)
 		r.err = DSH_ERR_DECODE;
 	if (n == 2 && !r.err && (p = x.cp_info = new_block(&r, 1, sizeof(TCMD_PARA)))) {
 		p->cpname = sr_ascii(&r);
-		p->cpval = r_value(&r, &p->cpval_fmt, &p->cpval_size);
+		p->cpval = sr_value(&r, &p->cpval_fmt, &p->cpval_size);
 	}
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free(x.ctljobid);
@@ -837,8 +606,7 @@ int DSH_DecodeS16F28(const void *buffer, int msg_len, TCJ_CMD_ERR_INFO *erinfo)
 	if (!erinfo)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 2 && !r.err)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 2);
 	x.acka = sr_i32(&r);
 	n = sr_list(&r);
 	if (n != 0 && n != 2 && !r.err)

@@ -7,63 +7,6 @@
 #include <string.h>
 #include "syvolin.h"
 
-/* same bodies as S1F3 (L,n <id>) and S1F4 (L,n <value>), in syvolin_s1.c */
-int DSH_EncodeS1F3(void *buffer, int buff_size, const uint32_t *vid_list, int count, int *msg_len);
-int DSH_DecodeS1F3(const void *buffer, int msg_len, uint32_t *vid_list, int max_count, int *vid_count);
-int DSH_EncodeS1F4(void *buffer, int buff_size, const TV_VALUE_LIST *val_list, int *msg_len);
-int DSH_DecodeS1F4(const void *buffer, int msg_len, TV_VALUE_LIST *val_list);
-
-/* ---- one-byte acknowledge replies: <B ack> ---- */
-
-static int enc_ack(void *buffer, int buff_size, int ack, int *msg_len)
-{
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	sw_num(&w, ICODE_B, ack);
-	return sw_end(&w, msg_len);
-}
-
-static int dec_ack(const void *buffer, int msg_len, int *ack)
-{
-	SECS_R r;
-	int v, e;
-
-	if (!ack)
-		return DSH_ERR_PARAM;
-	sr_init(&r, buffer, msg_len);
-	v = sr_i32(&r);
-	if ((e = sr_end(&r)) != DSH_OK)
-		return e;
-	*ack = v;
-	return DSH_OK;
-}
-
-/* one element of an integer format (B, BOOLEAN, I*, U*), its format in *fmt */
-static int64_t rd_int(SECS_R *r, int *fmt)
-{
-	int n;
-	void *v = sr_item(r, fmt, &n);
-	int64_t x = 0;
-
-	if (r->err)
-		return 0;
-	if (n != 1 || *fmt == ICODE_L || *fmt == ICODE_A || *fmt == ICODE_J || *fmt == ICODE_F4 || *fmt == ICODE_F8)
-		r->err = DSH_ERR_DECODE;
-	else
-		switch (*fmt) {
-		case ICODE_I1: x = *(int8_t *)v; break;
-		case ICODE_I2: x = *(int16_t *)v; break;
-		case ICODE_I4: x = *(int32_t *)v; break;
-		case ICODE_I8: case ICODE_U8: x = *(int64_t *)v; break;
-		case ICODE_U2: x = *(uint16_t *)v; break;
-		case ICODE_U4: x = *(uint32_t *)v; break;
-		default: x = *(uint8_t *)v; break;
-		}
-	free(v);
-	return x;
-}
-
 /* S2F13 Equipment Constant Request: L,n <U4 ECID> */
 int DSH_EncodeS2F13Ext(void *buffer, int buff_size, const uint32_t *vid_list, int count, int *msg_len)
 {
@@ -102,7 +45,7 @@ int DSH_EncodeS2F15(void *buffer, int buff_size, const TV_VALUE_LIST *list, int 
 			return DSH_ERR_PARAM;
 		sw_list(&w, 2);
 		sw_num(&w, ICODE_U4, v->vid);
-		sw_item(&w, v->format, v->format == ICODE_L ? 0 : v->asize, v->value);
+		sw_value(&w, v->format, v->asize, v->value);
 	}
 	return sw_end(&w, msg_len);
 }
@@ -122,17 +65,12 @@ int DSH_DecodeS2F15(const void *buffer, int msg_len, TV_VALUE_LIST *list)
 		return DSH_ERR_PARAM;
 	for (i = 0; i < n && !r.err; i++) {
 		v = vl[i];
-		if (sr_list(&r) != 2 && !r.err)
-			r.err = DSH_ERR_DECODE;
+		sr_list_n(&r, 2);
 		v->vid = sr_u32(&r);
-		v->value = sr_item(&r, &v->format, &v->asize);
-		if (v->format == ICODE_L && v->asize > 0)
-			r.err = DSH_ERR_DECODE;
+		v->value = sr_value(&r, &v->format, &v->asize);
 	}
 	if ((e = sr_end(&r)) != DSH_OK) {
-		for (i = 0; vl && i < n; i++)
-			free(((TV_VALUE *)vl[i])->value);
-		sx_list_free(vl, n);
+		sx_values_free(vl, n);
 		return e;
 	}
 	list->count = n;
@@ -143,12 +81,12 @@ int DSH_DecodeS2F15(const void *buffer, int msg_len, TV_VALUE_LIST *list)
 /* S2F16 New Equipment Constant Acknowledge: <B EAC> */
 int DSH_EncodeS2F16(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ack(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS2F16(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 /* S2F23 Trace Initialize Send: L,5 <TRID> <A DSPER> <TOTSMP> <REPGSZ> L,n <U4 SVID>;
@@ -156,7 +94,6 @@ int DSH_DecodeS2F16(const void *buffer, int msg_len, int *ack)
 int DSH_EncodeS2F23(void *buffer, int buff_size, const TTRACE_INFO *info, int *msg_len)
 {
 	SECS_W w;
-	int i;
 
 	if (!info || info->format == ICODE_L || info->svid_count < 0 || (info->svid_count > 0 && !info->svid_list))
 		return DSH_ERR_PARAM;
@@ -166,9 +103,7 @@ int DSH_EncodeS2F23(void *buffer, int buff_size, const TTRACE_INFO *info, int *m
 	sw_ascii(&w, info->dsper);
 	sw_num(&w, info->tot_fmt, info->totsmp);
 	sw_num(&w, info->gsz_fmt, info->repgsz);
-	sw_list(&w, info->svid_count);
-	for (i = 0; i < info->svid_count; i++)
-		sw_item(&w, ICODE_U4, 1, &info->svid_list[i]);
+	sw_ints(&w, ICODE_U4, info->svid_count, (const int32_t *)info->svid_list);
 	return sw_end(&w, msg_len);
 }
 
@@ -178,24 +113,19 @@ int DSH_DecodeS2F23(const void *buffer, int msg_len, TTRACE_INFO *info)
 	void *trid = NULL;
 	char *dsper = NULL;
 	uint32_t *svid = NULL;
-	int fmt = 0, asize = 0, tot_fmt = 0, gsz_fmt = 0, totsmp, repgsz, i, n = 0, e;
+	int fmt = 0, asize = 0, tot_fmt = 0, gsz_fmt = 0, totsmp, repgsz, n = 0, e;
 
 	if (!info)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 5 && !r.err)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 5);
 	trid = sr_item(&r, &fmt, &asize);
 	if (!r.err && fmt == ICODE_L)
 		r.err = DSH_ERR_DECODE;
 	dsper = sr_ascii(&r);
-	totsmp = (int)rd_int(&r, &tot_fmt);
-	repgsz = (int)rd_int(&r, &gsz_fmt);
-	n = sr_list(&r);
-	if (!r.err && !(svid = malloc((n > 0 ? n : 1) * sizeof(uint32_t))))
-		r.err = DSH_ERR_PARAM;
-	for (i = 0; i < n && !r.err; i++)
-		svid[i] = sr_u32(&r);
+	totsmp = (int)sr_num(&r, &tot_fmt);
+	repgsz = (int)sr_num(&r, &gsz_fmt);
+	svid = (uint32_t *)sr_ints(&r, &n);
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free(trid);
 		free(dsper);
@@ -220,12 +150,12 @@ int DSH_DecodeS2F23(const void *buffer, int msg_len, TTRACE_INFO *info)
 /* S2F24 Trace Initialize Acknowledge: <B TIAACK> */
 int DSH_EncodeS2F24(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ack(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS2F24(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 /* S2F29 Equipment Constant Namelist Request: L,n <U4 ECID> */
@@ -301,8 +231,7 @@ int DSH_DecodeS2F30(const void *buffer, int msg_len, TEC_NAME_LIST *list)
 		return DSH_ERR_PARAM;
 	for (i = 0; i < n && !r.err; i++) {
 		t = tl[i];
-		if (sr_list(&r) != 6 && !r.err)
-			r.err = DSH_ERR_DECODE;
+		sr_list_n(&r, 6);
 		t->ecid = sr_u32(&r);
 		t->name = sr_ascii(&r);
 		t->ecmin = sr_item(&r, &f[0], &c[0]);
@@ -328,13 +257,9 @@ int DSH_DecodeS2F30(const void *buffer, int msg_len, TEC_NAME_LIST *list)
    the decoder copies it with its NUL into datime */
 int DSH_EncodeS2F31(void *buffer, int buff_size, const char *datime, int *msg_len)
 {
-	SECS_W w;
-
 	if (!datime)
 		return DSH_ERR_PARAM;
-	sw_init(&w, buffer, buff_size);
-	sw_ascii(&w, datime);
-	return sw_end(&w, msg_len);
+	return sx_enc_str(buffer, buff_size, datime, msg_len);
 }
 
 int DSH_DecodeS2F31(const void *buffer, int msg_len, char *datime)
@@ -358,12 +283,12 @@ int DSH_DecodeS2F31(const void *buffer, int msg_len, char *datime)
 /* S2F32 Date and Time Set Acknowledge: <B TIACK> */
 int DSH_EncodeS2F32(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ack(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS2F32(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 /* S2F33 and S2F35: L,2 <U4 DATAID> L,a L,2 <U4 id> L,b <U4 linked id>, a list of TRP_LINK
@@ -373,7 +298,7 @@ static int enc_links(void *buffer, int buff_size, int count, void **links, int *
 {
 	SECS_W w;
 	TRP_LINK *l;
-	int i, k;
+	int i;
 
 	if (count < 0 || (count > 0 && !links))
 		return DSH_ERR_PARAM;
@@ -386,9 +311,7 @@ static int enc_links(void *buffer, int buff_size, int count, void **links, int *
 			return DSH_ERR_PARAM;
 		sw_list(&w, 2);
 		sw_num(&w, ICODE_U4, l->rpid);
-		sw_list(&w, l->count);
-		for (k = 0; k < l->count; k++)
-			sw_item(&w, ICODE_U4, 1, &l->vid_list[k]);
+		sw_ints(&w, ICODE_U4, l->count, (const int32_t *)l->vid_list);
 	}
 	return sw_end(&w, msg_len);
 }
@@ -411,8 +334,7 @@ static int dec_links(const void *buffer, int msg_len, int *count, void ***links)
 	int i, k, n = 0, fmt, e;
 
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 2 && !r.err)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 2);
 	free(sr_item(&r, &fmt, &k));	/* DATAID */
 	if (!r.err && fmt == ICODE_L)
 		r.err = DSH_ERR_DECODE;
@@ -421,14 +343,9 @@ static int dec_links(const void *buffer, int msg_len, int *count, void ***links)
 		return DSH_ERR_PARAM;
 	for (i = 0; i < n && !r.err; i++) {
 		l = ll[i];
-		if (sr_list(&r) != 2 && !r.err)
-			r.err = DSH_ERR_DECODE;
+		sr_list_n(&r, 2);
 		l->rpid = sr_u32(&r);
-		l->count = sr_list(&r);
-		if (!r.err && !(l->vid_list = malloc((l->count > 0 ? l->count : 1) * sizeof(uint32_t))))
-			r.err = DSH_ERR_PARAM;
-		for (k = 0; k < l->count && !r.err; k++)
-			l->vid_list[k] = sr_u32(&r);
+		l->vid_list = (uint32_t *)sr_ints(&r, &l->count);
 	}
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free_links(ll, n);
@@ -457,12 +374,12 @@ int DSH_DecodeS2F33(const void *buffer, int msg_len, TRP_LIST *list)
 /* S2F34 Define Report Acknowledge: <B DRACK> */
 int DSH_EncodeS2F34(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ack(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS2F34(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 /* S2F35 Link Event Report: CEID and its RPIDs */
@@ -483,28 +400,25 @@ int DSH_DecodeS2F35(const void *buffer, int msg_len, TCE_LIST *list)
 /* S2F36 Link Event Report Acknowledge: <B LRACK> */
 int DSH_EncodeS2F36(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ack(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS2F36(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 /* S2F37 Enable/Disable Event Report: L,2 <BOOLEAN CEED> L,n <U4 CEID> */
 int DSH_EncodeS2F37(void *buffer, int buff_size, const uint32_t *list, int count, int ceed, int *msg_len)
 {
 	SECS_W w;
-	int i;
 
 	if (count < 0 || (count > 0 && !list))
 		return DSH_ERR_PARAM;
 	sw_init(&w, buffer, buff_size);
 	sw_list(&w, 2);
 	sw_num(&w, ICODE_BOOLEAN, ceed != 0);
-	sw_list(&w, count);
-	for (i = 0; i < count; i++)
-		sw_item(&w, ICODE_U4, 1, &list[i]);
+	sw_ints(&w, ICODE_U4, count, (const int32_t *)list);
 	return sw_end(&w, msg_len);
 }
 
@@ -515,9 +429,8 @@ int DSH_DecodeS2F37(const void *buffer, int msg_len, uint32_t *list, int max_cou
 	int i, n, e, fmt, c;
 
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 2 && !r.err)
-		r.err = DSH_ERR_DECODE;
-	c = (int)rd_int(&r, &fmt);
+	sr_list_n(&r, 2);
+	c = (int)sr_num(&r, &fmt);
 	if (!r.err && fmt != ICODE_BOOLEAN)
 		r.err = DSH_ERR_DECODE;
 	n = sr_list(&r);
@@ -540,10 +453,10 @@ int DSH_DecodeS2F37(const void *buffer, int msg_len, uint32_t *list, int max_cou
 /* S2F38 Enable/Disable Event Report Acknowledge: <B ERACK> */
 int DSH_EncodeS2F38(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ack(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS2F38(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }

@@ -7,38 +7,6 @@
 
 #define MAX_DEPTH	16	/* nesting of S2F49 CEPVAL lists */
 
-/* reads an L header that must hold n items */
-static void sr_list_n(SECS_R *r, int n)
-{
-	if (sr_list(r) != n && !r->err)
-		r->err = DSH_ERR_DECODE;
-}
-
-static void sw_bad(SECS_W *w)
-{
-	if (!w->err)
-		w->err = DSH_ERR_PARAM;
-}
-
-static int32_t *new_ints(int n)
-{
-	return calloc(n > 0 ? n : 1, sizeof(int32_t));
-}
-
-static char **new_strs(int n)
-{
-	return calloc(n > 0 ? n : 1, sizeof(char *));
-}
-
-static void free_strs(char **list, int n)
-{
-	int i;
-
-	for (i = 0; list && i < n; i++)
-		free(list[i]);
-	free(list);
-}
-
 /* ---- S2F42 / S2F50: L,2 <HCACK B> L,n <L,2 <CPNAME A> <CPACK|CEPACK B>> ---- */
 
 static int enc_cmd_ack(void *buffer, int buff_size, int32_t hcack, int count, char **names,
@@ -74,7 +42,7 @@ static int dec_cmd_ack(const void *buffer, int msg_len, int32_t *hcack, int32_t 
 	sr_list_n(&r, 2);
 	hc = sr_i32(&r);
 	n = sr_list(&r);
-	if (!r.err && (!(nl = new_strs(n)) || !(al = new_ints(n))))
+	if (!r.err && (!(nl = sx_block_new(n, sizeof(char *))) || !(al = sx_block_new(n, sizeof(int32_t)))))
 		r.err = DSH_ERR_PARAM;
 	for (i = 0; i < n && !r.err; i++) {
 		sr_list_n(&r, 2);
@@ -82,7 +50,7 @@ static int dec_cmd_ack(const void *buffer, int msg_len, int32_t *hcack, int32_t 
 		al[i] = sr_i32(&r);
 	}
 	if ((e = sr_end(&r)) != DSH_OK) {
-		free_strs(nl, n);
+		sx_list_free((void **)nl, n);
 		free(al);
 		return e;
 	}
@@ -117,17 +85,6 @@ int DSH_EncodeS2F41(void *buffer, int buff_size, const TRCMD_INFO *info, int *ms
 	return sw_end(&w, msg_len);
 }
 
-static void free_trcmd_paras(void **list, int n)
-{
-	int i;
-
-	for (i = 0; list && i < n; i++) {
-		free(((TRCMD_PARA *)list[i])->cpname);
-		free(((TRCMD_PARA *)list[i])->cpval);
-	}
-	sx_list_free(list, n);
-}
-
 int DSH_DecodeS2F41(const void *buffer, int msg_len, TRCMD_INFO *info)
 {
 	SECS_R r;
@@ -154,7 +111,7 @@ int DSH_DecodeS2F41(const void *buffer, int msg_len, TRCMD_INFO *info)
 	}
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free(rcmd);
-		free_trcmd_paras(list, n);
+		sx_paras_free(list, n);
 		return e;
 	}
 	info->rcmd = rcmd;
@@ -185,7 +142,7 @@ int DSH_EncodeS2F43(void *buffer, int buff_size, const TSPOOL_INFO *info, int *m
 {
 	SECS_W w;
 	TSTRE_INFO *s;
-	int i, j;
+	int i;
 
 	if (!info || info->s_count < 0 || (info->s_count > 0 && !info->stre_list))
 		return DSH_ERR_PARAM;
@@ -197,9 +154,7 @@ int DSH_EncodeS2F43(void *buffer, int buff_size, const TSPOOL_INFO *info, int *m
 			return DSH_ERR_PARAM;
 		sw_list(&w, 2);
 		sw_num(&w, ICODE_U1, s->stream);
-		sw_list(&w, s->f_count);
-		for (j = 0; j < s->f_count; j++)
-			sw_num(&w, ICODE_U1, s->func_list[j]);
+		sw_ints(&w, ICODE_U1, s->f_count, s->func_list);
 	}
 	return sw_end(&w, msg_len);
 }
@@ -218,7 +173,7 @@ int DSH_DecodeS2F43(const void *buffer, int msg_len, TSPOOL_INFO *info)
 	SECS_R r;
 	TSTRE_INFO *s;
 	void **list = NULL;
-	int i, j, n, e;
+	int i, n, e;
 
 	if (!info)
 		return DSH_ERR_PARAM;
@@ -230,11 +185,7 @@ int DSH_DecodeS2F43(const void *buffer, int msg_len, TSPOOL_INFO *info)
 		s = list[i];
 		sr_list_n(&r, 2);
 		s->stream = sr_i32(&r);
-		s->f_count = sr_list(&r);
-		if (!r.err && !(s->func_list = new_ints(s->f_count)))
-			r.err = DSH_ERR_PARAM;
-		for (j = 0; j < s->f_count && !r.err; j++)
-			s->func_list[j] = sr_i32(&r);
+		s->func_list = sr_ints(&r, &s->f_count);
 	}
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free_stre_infos(list, n);
@@ -252,7 +203,7 @@ int DSH_EncodeS2F44(void *buffer, int buff_size, const TSPOOL_ERR_INFO *erinfo, 
 {
 	SECS_W w;
 	TSTRE_ERR_INFO *s;
-	int i, j;
+	int i;
 
 	if (!erinfo || erinfo->err_count < 0 || (erinfo->err_count > 0 && !erinfo->stre_list))
 		return DSH_ERR_PARAM;
@@ -267,9 +218,7 @@ int DSH_EncodeS2F44(void *buffer, int buff_size, const TSPOOL_ERR_INFO *erinfo, 
 		sw_list(&w, 3);
 		sw_num(&w, ICODE_U1, s->stream);
 		sw_num(&w, ICODE_B, s->strack);
-		sw_list(&w, s->f_count);
-		for (j = 0; j < s->f_count; j++)
-			sw_num(&w, ICODE_U1, s->func_list[j]);
+		sw_ints(&w, ICODE_U1, s->f_count, s->func_list);
 	}
 	return sw_end(&w, msg_len);
 }
@@ -291,7 +240,7 @@ int DSH_DecodeS2F44(const void *buffer, int msg_len, TSPOOL_ERR_INFO *info)
 	TSTRE_ERR_INFO *s;
 	void **list = NULL;
 	int32_t rsack;
-	int i, j, n, e;
+	int i, n, e;
 
 	if (!info)
 		return DSH_ERR_PARAM;
@@ -306,11 +255,9 @@ int DSH_DecodeS2F44(const void *buffer, int msg_len, TSPOOL_ERR_INFO *info)
 		sr_list_n(&r, 3);
 		s->stream = sr_i32(&r);
 		s->strack = sr_i32(&r);
-		s->f_count = sr_list(&r);
-		if (!r.err && (!(s->func_list = new_ints(s->f_count)) || !(s->func_err = new_ints(s->f_count))))
+		s->func_list = sr_ints(&r, &s->f_count);
+		if (!r.err && !(s->func_err = sx_block_new(s->f_count, sizeof(int32_t))))
 			r.err = DSH_ERR_PARAM;
-		for (j = 0; j < s->f_count && !r.err; j++)
-			s->func_list[j] = sr_i32(&r);
 	}
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free_stre_errs(list, n);
@@ -521,7 +468,7 @@ int DSH_DecodeS2F46(const void *buffer, int msg_len, TLIMIT_ERR_LIST *info)
 		k = sr_list(&r);
 		if (k != 0 && k != 2 && !r.err)
 			r.err = DSH_ERR_DECODE;
-		if (!r.err && (!(v->limit_id = new_ints(1)) || !(v->limitack = new_ints(1))))
+		if (!r.err && (!(v->limit_id = sx_block_new(1, sizeof(int32_t))) || !(v->limitack = sx_block_new(1, sizeof(int32_t)))))
 			r.err = DSH_ERR_PARAM;
 		if (k == 2 && !r.err) {
 			v->lmt_count = 1;
@@ -539,42 +486,16 @@ int DSH_DecodeS2F46(const void *buffer, int msg_len, TLIMIT_ERR_LIST *info)
 	return DSH_OK;
 }
 
-/* ---- S2F47 Variable Limit Attribute Request: L,m <VID U4> ---- */
+/* ---- S2F47 Variable Limit Attribute Request: L,m <VID U4>, the body of S1F3 ---- */
 
 int DSH_EncodeS2F47(void *buffer, int buff_size, const uint32_t *vid_list, int count, int *msg_len)
 {
-	SECS_W w;
-	int i;
-
-	if (count < 0 || (count > 0 && !vid_list))
-		return DSH_ERR_PARAM;
-	sw_init(&w, buffer, buff_size);
-	sw_list(&w, count);
-	for (i = 0; i < count; i++)
-		sw_num(&w, ICODE_U4, vid_list[i]);
-	return sw_end(&w, msg_len);
+	return DSH_EncodeS1F3(buffer, buff_size, vid_list, count, msg_len);
 }
 
 int DSH_DecodeS2F47(const void *buffer, int msg_len, uint32_t *vid_list, int max_count, int *vid_count)
 {
-	SECS_R r;
-	uint32_t v;
-	int i, n, e;
-
-	sr_init(&r, buffer, msg_len);
-	n = sr_list(&r);
-	for (i = 0; i < n; i++) {
-		v = sr_u32(&r);
-		if (i < max_count && vid_list)
-			vid_list[i] = v;
-	}
-	if ((e = sr_end(&r)) != DSH_OK)
-		return e;
-	if (n > max_count || (n > 0 && !vid_list))
-		return DSH_ERR_BUFF;
-	if (vid_count)
-		*vid_count = n;
-	return DSH_OK;
+	return DSH_DecodeS1F3(buffer, msg_len, vid_list, max_count, vid_count);
 }
 
 /* ---- S2F48 Variable Limit Attribute Send:
@@ -784,7 +705,8 @@ static void get_tercmd_para(SECS_R *r, TERCMD_PARA *p, int depth)
 	if (r->err)
 		return;
 	p->cpx_count = k;
-	if (!(p->cpval_fmt = new_ints(k)) || !(p->cpval_size = new_ints(k)) || !(p->cpval = calloc(k > 0 ? k : 1, sizeof(void *)))) {
+	if (!(p->cpval_fmt = sx_block_new(k, sizeof(int32_t))) || !(p->cpval_size = sx_block_new(k, sizeof(int32_t)))
+	    || !(p->cpval = sx_block_new(k, sizeof(void *)))) {
 		r->err = DSH_ERR_PARAM;
 		return;
 	}

@@ -32,12 +32,6 @@ static int name_index(const char *const *tab, int n, const char *s)
 	return -1;
 }
 
-static void want_list(SECS_R *r, int n)
-{
-	if (sr_list(r) != n && !r->err)
-		r->err = DSH_ERR_DECODE;
-}
-
 /* one element of format B (ALCD, ALED, ACKC5) */
 static int32_t get_b(SECS_R *r)
 {
@@ -81,133 +75,8 @@ static void skip_item(SECS_R *r)
 			skip_item(r);
 }
 
-/* a block of max(n,1) zeroed char * (a string list, rule 3) */
-static char **str_list_new(int n)
-{
-	return calloc(n > 0 ? n : 1, sizeof(char *));
-}
-
-/* ---- S3F18, S3F24, S3F26: L,2 <U1 CAACK> L,n {L,2 <U4 ERRCODE> <A ERRTEXT>} ---- */
-
-static void free_errs(void **list, int n)
-{
-	int i;
-
-	for (i = 0; list && i < n; i++)
-		if (list[i])
-			free(((TERR_INFO *)list[i])->errtext);
-	sx_list_free(list, n);
-}
-
-static int enc_cact_err(void *buffer, int buff_size, const TCACT_ERR_INFO *erinfo, int *msg_len)
-{
-	SECS_W w;
-	TERR_INFO *e;
-	int i;
-
-	if (!erinfo || erinfo->err_count < 0 || (erinfo->err_count > 0 && !erinfo->err_list))
-		return DSH_ERR_PARAM;
-	sw_init(&w, buffer, buff_size);
-	sw_list(&w, 2);
-	sw_num(&w, ICODE_U1, erinfo->caack);
-	sw_list(&w, erinfo->err_count);
-	for (i = 0; i < erinfo->err_count; i++) {
-		if (!(e = erinfo->err_list[i]))
-			return DSH_ERR_PARAM;
-		sw_list(&w, 2);
-		sw_num(&w, ICODE_U4, e->errcode);
-		sw_ascii(&w, e->errtext);
-	}
-	return sw_end(&w, msg_len);
-}
-
-static int dec_cact_err(const void *buffer, int msg_len, TCACT_ERR_INFO *erinfo)
-{
-	SECS_R r;
-	TERR_INFO *e;
-	void **list = NULL;
-	int32_t caack;
-	int i, n, err;
-
-	if (!erinfo)
-		return DSH_ERR_PARAM;
-	sr_init(&r, buffer, msg_len);
-	want_list(&r, 2);
-	caack = sr_i32(&r);
-	n = sr_list(&r);
-	if (!r.err && !(list = sx_list_new(n, sizeof(TERR_INFO))))
-		return DSH_ERR_PARAM;
-	for (i = 0; i < n && !r.err; i++) {
-		e = list[i];
-		want_list(&r, 2);
-		e->errcode = sr_i32(&r);
-		e->errtext = sr_ascii(&r);
-	}
-	if ((err = sr_end(&r)) != DSH_OK) {
-		free_errs(list, n);
-		return err;
-	}
-	erinfo->caack = caack;
-	erinfo->err_count = n;
-	erinfo->err_list = list;
-	return DSH_OK;
-}
-
-/* ---- S3F23, S3F25 parameters: L,n {L,2 <A PARAMNAME> <PARAMVAL>}; TPORTG_PARA has
-   TPORT_PARA's layout ---- */
-
-static void free_params(void **list, int n)
-{
-	TPORT_PARA *p;
-	int i;
-
-	for (i = 0; list && i < n; i++)
-		if ((p = list[i])) {
-			free(p->paramname);
-			free(p->paramval);
-		}
-	sx_list_free(list, n);
-}
-
-static int put_params(SECS_W *w, int n, void **list)
-{
-	TPORT_PARA *p;
-	int i;
-
-	if (n < 0 || (n > 0 && !list))
-		return DSH_ERR_PARAM;
-	sw_list(w, n);
-	for (i = 0; i < n; i++) {
-		if (!(p = list[i]) || (p->pval_fmt == ICODE_L && p->pval_size))
-			return DSH_ERR_PARAM;	/* a non-empty L value has no items here */
-		sw_list(w, 2);
-		sw_ascii(w, p->paramname);
-		sw_item(w, p->pval_fmt, p->pval_size, p->paramval);
-	}
-	return DSH_OK;
-}
-
-static void **get_params(SECS_R *r, int32_t *count)
-{
-	TPORT_PARA *p;
-	void **list = NULL;
-	int i, n = sr_list(r);
-
-	if (!r->err && !(list = sx_list_new(n, sizeof(TPORT_PARA))))
-		r->err = DSH_ERR_PARAM;
-	if (!list)
-		n = 0;
-	for (i = 0; i < n && !r->err; i++) {
-		p = list[i];
-		want_list(r, 2);
-		p->paramname = sr_ascii(r);
-		p->paramval = sr_item(r, &p->pval_fmt, &p->pval_size);
-		if (p->pval_fmt == ICODE_L && p->pval_size && !r->err)
-			r->err = DSH_ERR_DECODE;
-	}
-	*count = n;
-	return list;
-}
+/* S3F18, S3F24, S3F26: L,2 <U1 CAACK> L,n {L,2 <U4 ERRCODE> <A ERRTEXT>};
+   S3F23, S3F25 parameters: L,n {L,2 <A PARAMNAME> <PARAMVAL>} (sw_paras, sr_paras) */
 
 /* ---- S3F17 Carrier Action Request:
    L,5 <U4 DATAID> <A CARRIERACTION> <A CARRIERSPEC> <U1 PTN> L,n {L,2 <A CATTRID> <CATTRDATA>};
@@ -239,7 +108,8 @@ static TCACT_CONTENT *get_content(SECS_R *r)
 
 	if (r->err)
 		return NULL;
-	if (!(c = calloc(1, sizeof(*c))) || !(c->lotid = str_list_new(n)) || !(c->substid = str_list_new(n))) {
+	if (!(c = calloc(1, sizeof(*c))) || !(c->lotid = sx_block_new(n, sizeof(char *)))
+	    || !(c->substid = sx_block_new(n, sizeof(char *)))) {
 		if (c)
 			free(c->lotid);
 		free(c);
@@ -248,7 +118,7 @@ static TCACT_CONTENT *get_content(SECS_R *r)
 	}
 	c->count = n;
 	for (i = 0; i < n && !r->err; i++) {
-		want_list(r, 2);
+		sr_list_n(r, 2);
 		c->lotid[i] = sr_ascii(r);
 		c->substid[i] = sr_ascii(r);
 	}
@@ -305,7 +175,7 @@ int DSH_DecodeS3F17(const void *buffer, int msg_len, TCACT_INFO *info)
 		return DSH_ERR_PARAM;
 	memset(&t, 0, sizeof(t));
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 5);
+	sr_list_n(&r, 5);
 	t.dataid = sr_u32(&r);
 	t.caction = sr_ascii(&r);
 	t.carspec = sr_ascii(&r);
@@ -317,7 +187,7 @@ int DSH_DecodeS3F17(const void *buffer, int msg_len, TCACT_INFO *info)
 		t.cp_count = 0;
 	for (i = 0; i < t.cp_count && !r.err; i++) {
 		p = t.cp_list[i];
-		want_list(&r, 2);
+		sr_list_n(&r, 2);
 		p->cattrid = sr_ascii(&r);
 		p->attr_index = name_index(cact_attrs, sizeof(cact_attrs) / sizeof(*cact_attrs), p->cattrid);
 		if (p->attr_index == CA_CONTENTMAP)
@@ -338,12 +208,12 @@ int DSH_DecodeS3F17(const void *buffer, int msg_len, TCACT_INFO *info)
 
 int DSH_EncodeS3F18(void *buffer, int buff_size, const TCACT_ERR_INFO *erinfo, int *msg_len)
 {
-	return enc_cact_err(buffer, buff_size, erinfo, msg_len);
+	return sx_enc_ack_errs(buffer, buff_size, erinfo, msg_len);
 }
 
 int DSH_DecodeS3F18(const void *buffer, int msg_len, TCACT_ERR_INFO *info)
 {
-	return dec_cact_err(buffer, msg_len, info);
+	return sx_dec_ack_errs(buffer, msg_len, info);
 }
 
 /* ---- S3F23 Port Group Action Request: L,3 <A PGRPACTION> <A PORTGRPNAME> L,n {params} ---- */
@@ -359,7 +229,7 @@ int DSH_EncodeS3F23(void *buffer, int buff_size, const TPORTG_INFO *info, int *m
 	sw_list(&w, 3);
 	sw_ascii(&w, info->portgrpaction);
 	sw_ascii(&w, info->portgrpname);
-	if ((e = put_params(&w, info->pn_count, info->pn_list)) != DSH_OK)
+	if ((e = sw_paras(&w, info->pn_count, info->pn_list)) != DSH_OK)
 		return e;
 	return sw_end(&w, msg_len);
 }
@@ -374,14 +244,14 @@ int DSH_DecodeS3F23(const void *buffer, int msg_len, TPORTG_INFO *info)
 		return DSH_ERR_PARAM;
 	memset(&t, 0, sizeof(t));
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 3);
+	sr_list_n(&r, 3);
 	t.portgrpaction = sr_ascii(&r);
 	t.portgrpname = sr_ascii(&r);
-	t.pn_list = get_params(&r, &t.pn_count);
+	t.pn_list = sr_paras(&r, &t.pn_count);
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free(t.portgrpaction);
 		free(t.portgrpname);
-		free_params(t.pn_list, t.pn_count);
+		sx_paras_free(t.pn_list, t.pn_count);
 		return e;
 	}
 	*info = t;
@@ -390,12 +260,12 @@ int DSH_DecodeS3F23(const void *buffer, int msg_len, TPORTG_INFO *info)
 
 int DSH_EncodeS3F24(void *buffer, int buff_size, const TCACT_ERR_INFO *erinfo, int *msg_len)
 {
-	return enc_cact_err(buffer, buff_size, erinfo, msg_len);
+	return sx_enc_ack_errs(buffer, buff_size, erinfo, msg_len);
 }
 
 int DSH_DecodeS3F24(const void *buffer, int msg_len, TCACT_ERR_INFO *info)
 {
-	return dec_cact_err(buffer, msg_len, info);
+	return sx_dec_ack_errs(buffer, msg_len, info);
 }
 
 /* ---- S3F25 Port Action Request: L,3 <A PORTACTION> <U1 PTN> L,n {params} ---- */
@@ -411,7 +281,7 @@ int DSH_EncodeS3F25(void *buffer, int buff_size, const TPORT_INFO *info, int *ms
 	sw_list(&w, 3);
 	sw_ascii(&w, info->portaction);
 	sw_num(&w, ICODE_U1, info->ptn);
-	if ((e = put_params(&w, info->pn_count, info->pn_list)) != DSH_OK)
+	if ((e = sw_paras(&w, info->pn_count, info->pn_list)) != DSH_OK)
 		return e;
 	return sw_end(&w, msg_len);
 }
@@ -426,13 +296,13 @@ int DSH_DecodeS3F25(const void *buffer, int msg_len, TPORT_INFO *info)
 		return DSH_ERR_PARAM;
 	memset(&t, 0, sizeof(t));
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 3);
+	sr_list_n(&r, 3);
 	t.portaction = sr_ascii(&r);
 	t.ptn = sr_i32(&r);
-	t.pn_list = get_params(&r, &t.pn_count);
+	t.pn_list = sr_paras(&r, &t.pn_count);
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free(t.portaction);
-		free_params(t.pn_list, t.pn_count);
+		sx_paras_free(t.pn_list, t.pn_count);
 		return e;
 	}
 	*info = t;
@@ -441,12 +311,12 @@ int DSH_DecodeS3F25(const void *buffer, int msg_len, TPORT_INFO *info)
 
 int DSH_EncodeS3F26(void *buffer, int buff_size, const TCACT_ERR_INFO *erinfo, int *msg_len)
 {
-	return enc_cact_err(buffer, buff_size, erinfo, msg_len);
+	return sx_enc_ack_errs(buffer, buff_size, erinfo, msg_len);
 }
 
 int DSH_DecodeS3F26(const void *buffer, int msg_len, TCACT_ERR_INFO *info)
 {
-	return dec_cact_err(buffer, msg_len, info);
+	return sx_dec_ack_errs(buffer, msg_len, info);
 }
 
 /* ---- S3F27 Change Access: L,2 <U1 ACCESSMODE> L,n <U1 PTN>; port_list is a flat int block ---- */
@@ -454,16 +324,13 @@ int DSH_DecodeS3F26(const void *buffer, int msg_len, TCACT_ERR_INFO *info)
 int DSH_EncodeS3F27(void *buffer, int buff_size, const TACCESS_INFO *info, int *msg_len)
 {
 	SECS_W w;
-	int i;
 
 	if (!info || info->port_count < 0 || (info->port_count > 0 && !info->port_list))
 		return DSH_ERR_PARAM;
 	sw_init(&w, buffer, buff_size);
 	sw_list(&w, 2);
 	sw_num(&w, ICODE_U1, info->accessmode);
-	sw_list(&w, info->port_count);
-	for (i = 0; i < info->port_count; i++)
-		sw_num(&w, ICODE_U1, info->port_list[i]);
+	sw_ints(&w, ICODE_U1, info->port_count, info->port_list);
 	return sw_end(&w, msg_len);
 }
 
@@ -471,18 +338,14 @@ int DSH_DecodeS3F27(const void *buffer, int msg_len, TACCESS_INFO *info)
 {
 	SECS_R r;
 	int32_t mode, *ports = NULL;
-	int i, n, e;
+	int n, e;
 
 	if (!info)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 2);
+	sr_list_n(&r, 2);
 	mode = sr_i32(&r);
-	n = sr_list(&r);
-	if (!r.err && !(ports = malloc((n > 0 ? n : 1) * sizeof(int32_t))))
-		return DSH_ERR_PARAM;
-	for (i = 0; i < n && !r.err; i++)
-		ports[i] = sr_i32(&r);
+	ports = sr_ints(&r, &n);
 	if ((e = sr_end(&r)) != DSH_OK) {
 		free(ports);
 		return e;
@@ -528,14 +391,14 @@ int DSH_DecodeS3F28(const void *buffer, int msg_len, TACCESS_ERR_INFO *info)
 	if (!info)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 2);
+	sr_list_n(&r, 2);
 	caack = sr_i32(&r);
 	n = sr_list(&r);
 	if (!r.err && !(list = sx_list_new(n, sizeof(TACCESS_ERR_PORT))))
 		return DSH_ERR_PARAM;
 	for (i = 0; i < n && !r.err; i++) {
 		p = list[i];
-		want_list(&r, 3);
+		sr_list_n(&r, 3);
 		p->port = sr_i32(&r);
 		p->errcode = sr_i32(&r);
 		p->errtext = sr_ascii(&r);
@@ -567,37 +430,12 @@ static void get_alarm(SECS_R *r, TAL_S5F1_INFO *a)
 {
 	int32_t alcd;
 
-	want_list(r, 3);
+	sr_list_n(r, 3);
 	alcd = get_b(r);
 	a->alcd = (uint8_t)(alcd & 0x7f);
 	a->on_off = (alcd >> 7) & 1;
 	a->alid = sr_u32(r);
 	a->altx = sr_ascii(r);
-}
-
-static int enc_ackc5(void *buffer, int buff_size, int ack, int *msg_len)
-{
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	sw_num(&w, ICODE_B, ack);
-	return sw_end(&w, msg_len);
-}
-
-static int dec_ackc5(const void *buffer, int msg_len, int *ack)
-{
-	SECS_R r;
-	int32_t v;
-	int e;
-
-	if (!ack)
-		return DSH_ERR_PARAM;
-	sr_init(&r, buffer, msg_len);
-	v = get_b(&r);
-	if ((e = sr_end(&r)) != DSH_OK)
-		return e;
-	*ack = v;
-	return DSH_OK;
 }
 
 /* S5F1 Alarm Report Send */
@@ -634,12 +472,12 @@ int DSH_DecodeS5F1(const void *buffer, int msg_len, TAL_S5F1_INFO *info)
 /* S5F2 Alarm Report Acknowledge: <B ACKC5> */
 int DSH_EncodeS5F2(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ackc5(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS5F2(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ackc5(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, ICODE_B, ack);
 }
 
 /* S5F3 Enable/Disable Alarm Send: L,2 <B ALED> <U4 ALID>; all_flag: a zero-length ALID (all alarms) */
@@ -669,7 +507,7 @@ int DSH_DecodeS5F3(const void *buffer, int msg_len, uint32_t *alid, int *aled, i
 	if (!alid || !aled || !all_flag)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	want_list(&r, 2);
+	sr_list_n(&r, 2);
 	ed = get_b(&r);
 	v = sr_item(&r, &fmt, &n);
 	if (!r.err && (!is_int(fmt) || n > 1))
@@ -688,12 +526,12 @@ int DSH_DecodeS5F3(const void *buffer, int msg_len, uint32_t *alid, int *aled, i
 /* S5F4 Enable/Disable Alarm Acknowledge: <B ACKC5> */
 int DSH_EncodeS5F4(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ackc5(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS5F4(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ackc5(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, ICODE_B, ack);
 }
 
 /* S5F5 List Alarms Request: <U4[n] ALID> (n 0: all alarms) */

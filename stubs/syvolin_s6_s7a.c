@@ -9,34 +9,6 @@
 
 #define V_MAX_DEPTH	32	/* nesting of L values a decoder accepts */
 
-/* ---- one-item bodies ---- */
-
-static int enc_one(void *buffer, int buff_size, int fmt, int64_t v, int *msg_len)
-{
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	sw_num(&w, fmt, v);
-	return sw_end(&w, msg_len);
-}
-
-/* one integer element (B, BOOLEAN, I*, U*) */
-static int dec_one(const void *buffer, int msg_len, int32_t *v)
-{
-	SECS_R r;
-	int32_t x;
-	int e;
-
-	if (!v)
-		return DSH_ERR_PARAM;
-	sr_init(&r, buffer, msg_len);
-	x = sr_i32(&r);
-	if ((e = sr_end(&r)) != DSH_OK)
-		return e;
-	*v = x;
-	return DSH_OK;
-}
-
 /* ---- TS6F11_V_INFO values (format L: asize items in link) ---- */
 
 static int enc_v(SECS_W *w, const TS6F11_V_INFO *v, int depth)
@@ -151,14 +123,14 @@ int DSH_EncodeS6F1(void *buffer, int buff_size, const TTRACE_DATA *info, int *ms
 		return DSH_ERR_PARAM;
 	sw_init(&w, buffer, buff_size);
 	sw_list(&w, 4);
-	sw_item(&w, info->format, info->format == ICODE_L ? 0 : info->asize, info->trid);
+	sw_value(&w, info->format, info->asize, info->trid);
 	sw_num(&w, ICODE_U4, (uint32_t)info->smpln);
 	sw_ascii(&w, info->stime);
 	sw_list(&w, info->count);
 	for (i = 0; i < info->count; i++) {
 		if (!(sv = info->sv_list[i]))
 			return DSH_ERR_PARAM;
-		sw_item(&w, sv->format, sv->format == ICODE_L ? 0 : sv->asize, sv->sv);
+		sw_value(&w, sv->format, sv->asize, sv->sv);
 	}
 	return sw_end(&w, msg_len);
 }
@@ -175,8 +147,7 @@ int DSH_DecodeS6F1(const void *buffer, int msg_len, TTRACE_DATA *info)
 	if (!info)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 4 && !r.err)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 4);
 	trid = sr_item(&r, &tfmt, &tsize);
 	if (!r.err && tfmt == ICODE_L)
 		r.err = DSH_ERR_DECODE;
@@ -187,9 +158,7 @@ int DSH_DecodeS6F1(const void *buffer, int msg_len, TTRACE_DATA *info)
 		r.err = DSH_ERR_PARAM;
 	for (i = 0; i < n && !r.err; i++) {
 		sv = list[i];
-		sv->sv = sr_item(&r, &sv->format, &sv->asize);
-		if (sv->format == ICODE_L && sv->asize > 0)
-			r.err = DSH_ERR_DECODE;
+		sv->sv = sr_value(&r, &sv->format, &sv->asize);
 	}
 	if ((e = sr_end(&r)) != DSH_OK) {
 		for (i = 0; list && i < n; i++)
@@ -212,12 +181,12 @@ int DSH_DecodeS6F1(const void *buffer, int msg_len, TTRACE_DATA *info)
 /* S6F2 Trace Data Acknowledge: <ACKC6 B> */
 int DSH_EncodeS6F2(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_one(buffer, buff_size, ICODE_B, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS6F2(const void *buffer, int msg_len, int32_t *ack)
 {
-	return dec_one(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 /* ---- S6F11 Event Report Send / S6F16 Event Report Data:
@@ -258,8 +227,7 @@ static int dec_ce(const void *buffer, int msg_len, TS6F11_CE_INFO *info)
 	if (!info)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 3 && !r.err)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 3);
 	sr_u32(&r);	/* DATAID */
 	ceid = sr_u32(&r);
 	n = sr_list(&r);
@@ -267,8 +235,7 @@ static int dec_ce(const void *buffer, int msg_len, TS6F11_CE_INFO *info)
 		r.err = DSH_ERR_PARAM;
 	for (i = 0; i < n && !r.err; i++) {
 		rp = list[i];
-		if (sr_list(&r) != 2 && !r.err)
-			r.err = DSH_ERR_DECODE;
+		sr_list_n(&r, 2);
 		rp->rpid = sr_u32(&r);
 		rp->v_list = dec_v_list(&r, &rp->v_count);
 	}
@@ -297,23 +264,23 @@ int DSH_DecodeS6F11(const void *buffer, int msg_len, TS6F11_CE_INFO *info)
 /* S6F12 Event Report Acknowledge: <ACKC6 B> */
 int DSH_EncodeS6F12(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_one(buffer, buff_size, ICODE_B, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS6F12(const void *buffer, int msg_len, int32_t *ack)
 {
-	return dec_one(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 /* S6F15 Event Report Request: <CEID U4> */
 int DSH_EncodeS6F15(void *buffer, int buff_size, uint32_t ceid, int *msg_len)
 {
-	return enc_one(buffer, buff_size, ICODE_U4, ceid, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_U4, ceid, msg_len);
 }
 
 int DSH_DecodeS6F15(const void *buffer, int msg_len, uint32_t *ceid)
 {
-	return dec_one(buffer, msg_len, (int32_t *)ceid);
+	return sx_dec_num(buffer, msg_len, -1, (int32_t *)ceid);
 }
 
 int DSH_EncodeS6F16(void *buffer, int buff_size, const TS6F11_CE_INFO *info, int *msg_len)
@@ -329,12 +296,12 @@ int DSH_DecodeS6F16(const void *buffer, int msg_len, TS6F11_CE_INFO *info)
 /* S6F19 Individual Report Request: <RPID U4> */
 int DSH_EncodeS6F19(void *buffer, int buff_size, uint32_t rpid, int *msg_len)
 {
-	return enc_one(buffer, buff_size, ICODE_U4, rpid, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_U4, rpid, msg_len);
 }
 
 int DSH_DecodeS6F19(const void *buffer, int msg_len, uint32_t *rpid)
 {
-	return dec_one(buffer, msg_len, (int32_t *)rpid);
+	return sx_dec_num(buffer, msg_len, -1, (int32_t *)rpid);
 }
 
 /* S6F20 Individual Report Data: L,n <V> (no RPID: decoded rpid 0) */
@@ -373,23 +340,23 @@ int DSH_DecodeS6F20(const void *buffer, int msg_len, TS6F11_RP_INFO *info)
 /* S6F23 Request Spooled Data: <RSDC U1> */
 int DSH_EncodeS6F23(void *buffer, int buff_size, int rsdc, int *msg_len)
 {
-	return enc_one(buffer, buff_size, ICODE_U1, rsdc, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_U1, rsdc, msg_len);
 }
 
 int DSH_DecodeS6F23(const void *buffer, int msg_len, int32_t *rsdc)
 {
-	return dec_one(buffer, msg_len, rsdc);
+	return sx_dec_num(buffer, msg_len, -1, rsdc);
 }
 
 /* S6F24 Request Spooled Data Acknowledgement Send: <RSDA B> */
 int DSH_EncodeS6F24(void *buffer, int buff_size, int rsda, int *msg_len)
 {
-	return enc_one(buffer, buff_size, ICODE_B, rsda, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, rsda, msg_len);
 }
 
 int DSH_DecodeS6F24(const void *buffer, int msg_len, int32_t *rsda)
 {
-	return dec_one(buffer, msg_len, rsda);
+	return sx_dec_num(buffer, msg_len, -1, rsda);
 }
 
 /* ---- stream 7 ---- */
@@ -418,62 +385,34 @@ static void put_str(char *dst, char *s)
 /* S7F1 Process Program Load Inquire: L,2 <PPID A> <LENGTH U4> */
 int DSH_EncodeS7F1(void *buffer, int buff_size, const char *ppid, int length, int *msg_len)
 {
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	sw_list(&w, 2);
-	sw_ascii(&w, ppid);
-	sw_num(&w, ICODE_U4, (uint32_t)length);
-	return sw_end(&w, msg_len);
+	return sx_enc_str_num(buffer, buff_size, ppid, ICODE_U4, (uint32_t)length, msg_len);
 }
 
 int DSH_DecodeS7F1(const void *buffer, int msg_len, char *ppid, uint32_t *length)
 {
-	SECS_R r;
 	char *s;
-	uint32_t n;
 	int e;
 
 	if (!ppid || !length)
 		return DSH_ERR_PARAM;
-	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 2 && !r.err)
-		r.err = DSH_ERR_DECODE;
-	s = sr_ascii(&r);
-	n = sr_u32(&r);
-	if ((e = sr_end(&r)) != DSH_OK) {
-		free(s);
-		return e;
-	}
-	put_str(ppid, s);
-	*length = n;
-	return DSH_OK;
+	if ((e = sx_dec_str_num(buffer, msg_len, &s, (int32_t *)length)) == DSH_OK)
+		put_str(ppid, s);
+	return e;
 }
 
 /* S7F2 Process Program Load Grant: <PPGNT B> (also the body of S7F30) */
 int DSH_EncodeS7F2(void *buffer, int buff_size, int ppgnt, int *msg_len)
 {
-	return enc_one(buffer, buff_size, ICODE_B, ppgnt, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ppgnt, msg_len);
 }
 
 int DSH_DecodeS7F2(const void *buffer, int msg_len, int32_t *ppgnt)
 {
-	return dec_one(buffer, msg_len, ppgnt);
+	return sx_dec_num(buffer, msg_len, -1, ppgnt);
 }
 
-/* S7F3 Process Program Send / S7F6 Process Program Data: L,2 <PPID A> <PPBODY A> */
-static int enc_pp(void *buffer, int buff_size, const char *ppid, const char *ppbody, int *msg_len)
-{
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	sw_list(&w, 2);
-	sw_ascii(&w, ppid);
-	sw_ascii(&w, ppbody);
-	return sw_end(&w, msg_len);
-}
-
-/* empty_ok: L,0 (S7F6, request denied) gives two empty strings */
+/* S7F3 Process Program Send / S7F6 Process Program Data: L,2 <PPID A> <PPBODY A>;
+   empty_ok: L,0 (S7F6, request denied) gives two empty strings */
 static int dec_pp(const void *buffer, int msg_len, char *ppid, char *ppbody, int empty_ok)
 {
 	SECS_R r;
@@ -502,7 +441,7 @@ static int dec_pp(const void *buffer, int msg_len, char *ppid, char *ppbody, int
 
 int DSH_EncodeS7F3(void *buffer, int buff_size, const char *ppid, const char *ppbody, int *msg_len)
 {
-	return enc_pp(buffer, buff_size, ppid, ppbody, msg_len);
+	return sx_enc_str2(buffer, buff_size, ppid, ppbody, msg_len);
 }
 
 int DSH_DecodeS7F3(const void *buffer, int msg_len, char *ppid, char *ppbody)
@@ -513,45 +452,28 @@ int DSH_DecodeS7F3(const void *buffer, int msg_len, char *ppid, char *ppbody)
 /* S7F4 Process Program Acknowledge: <ACKC7 B> */
 int DSH_EncodeS7F4(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_one(buffer, buff_size, ICODE_B, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS7F4(const void *buffer, int msg_len, int32_t *ack)
 {
-	return dec_one(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 /* S7F5 Process Program Request: <PPID A> */
 int DSH_EncodeS7F5(void *buffer, int buff_size, const char *ppid, int *msg_len)
 {
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	sw_ascii(&w, ppid);
-	return sw_end(&w, msg_len);
+	return sx_enc_str(buffer, buff_size, ppid, msg_len);
 }
 
 int DSH_DecodeS7F5(const void *buffer, int msg_len, char *ppid)
 {
-	SECS_R r;
-	char *s;
-	int e;
-
-	if (!ppid)
-		return DSH_ERR_PARAM;
-	sr_init(&r, buffer, msg_len);
-	s = sr_ascii(&r);
-	if ((e = sr_end(&r)) != DSH_OK) {
-		free(s);
-		return e;
-	}
-	put_str(ppid, s);
-	return DSH_OK;
+	return sx_dec_str(buffer, msg_len, ppid, 0);
 }
 
 int DSH_EncodeS7F6(void *buffer, int buff_size, const char *ppid, const char *ppbody, int *msg_len)
 {
-	return enc_pp(buffer, buff_size, ppid, ppbody, msg_len);
+	return sx_enc_str2(buffer, buff_size, ppid, ppbody, msg_len);
 }
 
 int DSH_DecodeS7F6(const void *buffer, int msg_len, char *ppid, char *ppbody)

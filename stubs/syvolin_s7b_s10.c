@@ -6,95 +6,7 @@
 #include <string.h>
 #include "syvolin.h"
 
-/* ---- shared by several messages ---- */
-
-/* a one-byte code (ACKC7, ACKC10): <B1> */
-static int enc_ack(void *buffer, int buff_size, int ack, int *msg_len)
-{
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	sw_num(&w, ICODE_B, ack);
-	return sw_end(&w, msg_len);
-}
-
-static int dec_ack(const void *buffer, int msg_len, int *ack)
-{
-	SECS_R r;
-	int v, e;
-
-	sr_init(&r, buffer, msg_len);
-	v = sr_i32(&r);
-	if ((e = sr_end(&r)) != DSH_OK)
-		return e;
-	if (ack)
-		*ack = v;
-	return DSH_OK;
-}
-
-/* header only: no body */
-static int enc_empty(void *buffer, int buff_size, int *msg_len)
-{
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	return sw_end(&w, msg_len);
-}
-
-static int dec_empty(const void *buffer, int msg_len)
-{
-	SECS_R r;
-
-	sr_init(&r, buffer, msg_len);
-	return sr_end(&r);
-}
-
-static void free_str_list(char **list, int n)
-{
-	int i;
-
-	for (i = 0; list && i < n; i++)
-		free(list[i]);
-	free(list);
-}
-
-/* L,n <A PPID> */
-static int enc_ppid_list(void *buffer, int buff_size, const TPPID_LIST *list, int *msg_len)
-{
-	SECS_W w;
-	int i;
-
-	if (!list || list->count < 0 || (list->count > 0 && !list->ppid_list))
-		return DSH_ERR_PARAM;
-	sw_init(&w, buffer, buff_size);
-	sw_list(&w, list->count);
-	for (i = 0; i < list->count; i++)
-		sw_ascii(&w, list->ppid_list[i]);
-	return sw_end(&w, msg_len);
-}
-
-static int dec_ppid_list(const void *buffer, int msg_len, TPPID_LIST *list)
-{
-	SECS_R r;
-	char **ppid = NULL;
-	int i, n, e;
-
-	if (!list)
-		return DSH_ERR_PARAM;
-	sr_init(&r, buffer, msg_len);
-	n = sr_list(&r);
-	if (!r.err && !(ppid = calloc(n > 0 ? n : 1, sizeof(char *))))
-		return DSH_ERR_PARAM;
-	for (i = 0; i < n && !r.err; i++)
-		ppid[i] = sr_ascii(&r);
-	if ((e = sr_end(&r)) != DSH_OK) {
-		free_str_list(ppid, n);
-		return e;
-	}
-	list->count = n;
-	list->ppid_list = ppid;
-	return DSH_OK;
-}
+/* ---- shared by several messages; ACKC7 and ACKC10 replies: <B1> ---- */
 
 /* frees what a TS7F23_INFO holds (as LIB.DshFreeTS7F23_INFO) */
 static void free_s7f23(TS7F23_INFO *info)
@@ -177,8 +89,7 @@ static int dec_s7f23(const void *buffer, int msg_len, TS7F23_INFO *info, int all
 			t.ccode_count = n;
 		for (i = 0; i < t.ccode_count && !r.err; i++) {
 			c = t.ccode_list[i];
-			if (sr_list(&r) != 2)
-				r.err = DSH_ERR_DECODE;
+			sr_list_n(&r, 2);
 			c->ccode = sr_item(&r, &c->ccode_fmt, &c->ccode_size);
 			c->max_ccode_size = c->ccode_size;
 			if (!r.err && c->ccode_fmt == ICODE_L)
@@ -225,8 +136,7 @@ static int dec_tid_text(const void *buffer, int msg_len, int *tid, char *text, i
 	int t = 0, e;
 
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 2)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 2);
 	t = sr_i32(&r);
 	s = sr_ascii(&r);
 	if ((e = sr_end(&r)) != DSH_OK) {
@@ -248,44 +158,44 @@ static int dec_tid_text(const void *buffer, int msg_len, int *tid, char *text, i
 
 int DSH_EncodeS7F17(void *buffer, int buff_size, const TPPID_LIST *list, int *msg_len)
 {
-	return enc_ppid_list(buffer, buff_size, list, msg_len);
+	return sx_enc_strs(buffer, buff_size, list, msg_len);
 }
 
 int DSH_DecodeS7F17(const void *buffer, int msg_len, TPPID_LIST *list)
 {
-	return dec_ppid_list(buffer, msg_len, list);
+	return sx_dec_strs(buffer, msg_len, list);
 }
 
 int DSH_EncodeS7F18(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ack(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS7F18(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 /* ---- S7F19 Current EPPD Request: header only; S7F20 Current EPPD Data: L,n <PPID> ---- */
 
 int DSH_EncodeS7F19(void *buffer, int buff_size, int *msg_len)
 {
-	return enc_empty(buffer, buff_size, msg_len);
+	return sx_enc_empty(msg_len);
 }
 
 int DSH_DecodeS7F19(const void *buffer, int msg_len)
 {
-	return dec_empty(buffer, msg_len);
+	return sx_dec_empty(msg_len);
 }
 
 int DSH_EncodeS7F20(void *buffer, int buff_size, const TPPID_LIST *list, int *msg_len)
 {
-	return enc_ppid_list(buffer, buff_size, list, msg_len);
+	return sx_enc_strs(buffer, buff_size, list, msg_len);
 }
 
 int DSH_DecodeS7F20(const void *buffer, int msg_len, TPPID_LIST *list)
 {
-	return dec_ppid_list(buffer, msg_len, list);
+	return sx_dec_strs(buffer, msg_len, list);
 }
 
 /* ---- S7F23 Formatted Process Program Send; S7F24 <ACKC7> ---- */
@@ -302,43 +212,25 @@ int DSH_DecodeS7F23(const void *buffer, int msg_len, TS7F23_INFO *info)
 
 int DSH_EncodeS7F24(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ack(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS7F24(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 /* ---- S7F25 Formatted Process Program Request: <PPID>; S7F26 Data: as S7F23, or L,0 ---- */
 
 int DSH_EncodeS7F25(void *buffer, int buff_size, const char *ppid, int *msg_len)
 {
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	sw_ascii(&w, ppid);
-	return sw_end(&w, msg_len);
+	return sx_enc_str(buffer, buff_size, ppid, msg_len);
 }
 
 /* ppid: the caller's block, at least msg_len + 1 bytes */
 int DSH_DecodeS7F25(const void *buffer, int msg_len, char *ppid)
 {
-	SECS_R r;
-	char *s;
-	int e;
-
-	if (!ppid)
-		return DSH_ERR_PARAM;
-	sr_init(&r, buffer, msg_len);
-	s = sr_ascii(&r);
-	if ((e = sr_end(&r)) != DSH_OK) {
-		free(s);
-		return e;
-	}
-	strcpy(ppid, s);
-	free(s);
-	return DSH_OK;
+	return sx_dec_str(buffer, msg_len, ppid, 0);
 }
 
 int DSH_EncodeS7F26(void *buffer, int buff_size, const TS7F23_INFO *info, int *msg_len)
@@ -388,16 +280,14 @@ int DSH_DecodeS7F27(const void *buffer, int msg_len, TPP_PVS_LIST *list)
 	if (!list)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 2)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 2);
 	ppid = sr_ascii(&r);
 	n = sr_list(&r);
 	if (!r.err && !(errs = sx_list_new(n, sizeof(TPP_PVS_INFO))))
 		r.err = DSH_ERR_PARAM;
 	for (i = 0; errs && i < n && !r.err; i++) {
 		p = errs[i];
-		if (sr_list(&r) != 3)
-			r.err = DSH_ERR_DECODE;
+		sr_list_n(&r, 3);
 		p->ackc7a = sr_i32(&r);
 		p->seqnum = sr_i32(&r);
 		p->errw7 = sr_ascii(&r);
@@ -417,38 +307,24 @@ int DSH_DecodeS7F27(const void *buffer, int msg_len, TPP_PVS_LIST *list)
 
 int DSH_EncodeS7F28(void *buffer, int buff_size, int *msg_len)
 {
-	return enc_empty(buffer, buff_size, msg_len);
+	return sx_enc_empty(msg_len);
 }
 
 int DSH_DecodeS7F28(const void *buffer, int msg_len)
 {
-	return dec_empty(buffer, msg_len);
+	return sx_dec_empty(msg_len);
 }
 
 /* ---- S7F29 Process Program Verification Inquire: <LENGTH U4> (reply S7F30 <PPGNT>) ---- */
 
 int DSH_EncodeS7F29(void *buffer, int buff_size, uint32_t length, int *msg_len)
 {
-	SECS_W w;
-
-	sw_init(&w, buffer, buff_size);
-	sw_num(&w, ICODE_U4, length);
-	return sw_end(&w, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_U4, length, msg_len);
 }
 
 int DSH_DecodeS7F29(const void *buffer, int msg_len, uint32_t *length)
 {
-	SECS_R r;
-	uint32_t v;
-	int e;
-
-	sr_init(&r, buffer, msg_len);
-	v = sr_u32(&r);
-	if ((e = sr_end(&r)) != DSH_OK)
-		return e;
-	if (length)
-		*length = v;
-	return DSH_OK;
+	return sx_dec_num(buffer, msg_len, -1, (int32_t *)length);
 }
 
 /* ---- S10F1 Terminal Request, S10F3 Terminal Display Single: L,2 <TID> <TEXT>;
@@ -466,7 +342,7 @@ int DSH_DecodeS10F1(const void *buffer, int msg_len, int *tid, char *text, int t
 
 int DSH_DecodeS10F2(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 int DSH_EncodeS10F3(void *buffer, int buff_size, int tid, const char *text, int *msg_len)
@@ -481,12 +357,12 @@ int DSH_DecodeS10F3(const void *buffer, int msg_len, int *tid, char *text, int t
 
 int DSH_EncodeS10F4(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ack(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS10F4(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }
 
 /* ---- S10F5 Terminal Display Multi-Block: L,2 <TID> L,n <TEXT> ---- */
@@ -494,38 +370,30 @@ int DSH_DecodeS10F4(const void *buffer, int msg_len, int *ack)
 int DSH_EncodeS10F5(void *buffer, int buff_size, const TTERMTEXT_INFO *info, int *msg_len)
 {
 	SECS_W w;
-	int i;
 
 	if (!info || info->text_count < 0 || (info->text_count > 0 && !info->text_list))
 		return DSH_ERR_PARAM;
 	sw_init(&w, buffer, buff_size);
 	sw_list(&w, 2);
 	sw_num(&w, ICODE_B, info->tid);
-	sw_list(&w, info->text_count);
-	for (i = 0; i < info->text_count; i++)
-		sw_ascii(&w, info->text_list[i]);
+	sw_strs(&w, info->text_count, info->text_list);
 	return sw_end(&w, msg_len);
 }
 
 int DSH_DecodeS10F5(const void *buffer, int msg_len, TTERMTEXT_INFO *info)
 {
 	SECS_R r;
-	char **texts = NULL;
-	int i, n, tid, e;
+	char **texts;
+	int n, tid, e;
 
 	if (!info)
 		return DSH_ERR_PARAM;
 	sr_init(&r, buffer, msg_len);
-	if (sr_list(&r) != 2)
-		r.err = DSH_ERR_DECODE;
+	sr_list_n(&r, 2);
 	tid = sr_i32(&r);
-	n = sr_list(&r);
-	if (!r.err && !(texts = calloc(n > 0 ? n : 1, sizeof(char *))))
-		r.err = DSH_ERR_PARAM;
-	for (i = 0; texts && i < n && !r.err; i++)
-		texts[i] = sr_ascii(&r);
+	texts = sr_strs(&r, &n);
 	if ((e = sr_end(&r)) != DSH_OK) {
-		free_str_list(texts, texts ? n : 0);
+		sx_list_free((void **)texts, n);
 		return e;
 	}
 	info->tid = tid;
@@ -536,10 +404,10 @@ int DSH_DecodeS10F5(const void *buffer, int msg_len, TTERMTEXT_INFO *info)
 
 int DSH_EncodeS10F6(void *buffer, int buff_size, int ack, int *msg_len)
 {
-	return enc_ack(buffer, buff_size, ack, msg_len);
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
 }
 
 int DSH_DecodeS10F6(const void *buffer, int msg_len, int *ack)
 {
-	return dec_ack(buffer, msg_len, ack);
+	return sx_dec_num(buffer, msg_len, -1, ack);
 }

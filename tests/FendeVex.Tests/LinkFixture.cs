@@ -103,6 +103,22 @@ namespace FendeVex.Tests
             }));
         }
 
+        // clicks a message button and waits, each list in order, for what the sender logs on sending,
+        // what the peer logs, and what the sender logs on the reply
+        public void Job(string button, string[] sent, string[] peer, string[] reply)
+        {
+            int from = Read(Log).Length, peerFrom = Read(PeerLog).Length;
+            Click(button);
+            WaitAll(Log, sent, from);
+            WaitAll(PeerLog, peer, peerFrom);
+            WaitAll(Log, reply, from);
+        }
+
+        static void WaitAll(string log, string[] texts, int from)
+        {
+            foreach (string t in texts) from = WaitLog(log, t, from);
+        }
+
         public static string Read(string file)
         {
             if (!File.Exists(file)) return "";

@@ -71,16 +71,7 @@ namespace FendeVex.Tests
                     "errtext  = ERR_TEXT6", "2. errcode  = 7", "errtext  = ERR_TEXT9" })]
         public void ButtonSendsAndBothLogsShowMessageAndReply(string button, string[] sent, string[] peer, string[] reply)
         {
-            int from = LinkFixture.Read(f.Log).Length, peerFrom = LinkFixture.Read(f.PeerLog).Length;
-            f.Click(button);
-            WaitAll(f.Log, sent, from);
-            WaitAll(f.PeerLog, peer, peerFrom);
-            WaitAll(f.Log, reply, from);
-        }
-
-        static void WaitAll(string log, string[] texts, int from)
-        {
-            foreach (string t in texts) from = LinkFixture.WaitLog(log, t, from);
+            f.Job(button, sent, peer, reply);
         }
 
         // the receivers log a decode error and answer NAK when a body doesn't fit the message

@@ -103,6 +103,22 @@ Public NotInheritable Class LinkFixture
         Return CStr(Form.Invoke(New Func(Of String)(Function() c.Text)))
     End Function
 
+    ' clicks a message button and waits, each list in order, for what the sender logs on sending,
+    ' what the peer logs, and what the sender logs on the reply
+    Public Sub Job(ByVal button As String, ByVal sent As String(), ByVal peer As String(), ByVal reply As String())
+        Dim from As Integer = Read(Log).Length, peerFrom As Integer = Read(PeerLog).Length
+        Click(button)
+        WaitAll(Log, sent, from)
+        WaitAll(PeerLog, peer, peerFrom)
+        WaitAll(Log, reply, from)
+    End Sub
+
+    Private Shared Sub WaitAll(ByVal file As String, ByVal texts As String(), ByVal from As Integer)
+        For Each t As String In texts
+            from = WaitLog(file, t, from)
+        Next
+    End Sub
+
     Public Shared Function Read(ByVal file As String) As String
         If Not IO.File.Exists(file) Then Return ""
         Using fs As New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite), r As New StreamReader(fs, System.Text.Encoding.UTF8)

@@ -73,17 +73,6 @@ Public Class S14S15JobTests
                       "2. atrid    = RCPPARA_4", "attrdata = PARAVAL-40000", "rmack     = 8", "err_count = 2", "1. errcode  = 6",
                       "errtext  = ERR_TEXT6", "2. errcode  = 7", "errtext  = ERR_TEXT9"})>
     Public Sub ButtonSendsAndBothLogsShowMessageAndReply(ByVal button As String, ByVal sent As String(), ByVal peer As String(), ByVal reply As String())
-        Dim from As Integer = LinkFixture.Read(f.Log).Length
-        Dim peerFrom As Integer = LinkFixture.Read(f.PeerLog).Length
-        f.Click(button)
-        WaitAll(f.Log, sent, from)
-        WaitAll(f.PeerLog, peer, peerFrom)
-        WaitAll(f.Log, reply, from)
-    End Sub
-
-    Private Shared Sub WaitAll(ByVal log As String, ByVal texts As String(), ByVal from As Integer)
-        For Each t As String In texts
-            from = LinkFixture.WaitLog(log, t, from)
-        Next
+        f.Job(button, sent, peer, reply)
     End Sub
 End Class

@@ -65,17 +65,6 @@ Public Class S7bS10JobTests
                       "2. text = Check TERM_TEXT100-2000", "3. text = Check TERM_TEXT100-3000", "----- S10F6 sent", "ack = 0"},
         New String() {"----- S10F6 rcvd", "ack  = 0"})>
     Public Sub ButtonSendsAndBothLogsShowMessageAndReply(ByVal button As String, ByVal sent As String(), ByVal peer As String(), ByVal reply As String())
-        Dim from As Integer = LinkFixture.Read(f.Log).Length
-        Dim peerFrom As Integer = LinkFixture.Read(f.PeerLog).Length
-        f.Click(button)
-        WaitAll(f.Log, sent, from)
-        WaitAll(f.PeerLog, peer, peerFrom)
-        WaitAll(f.Log, reply, from)
-    End Sub
-
-    Private Shared Sub WaitAll(ByVal log As String, ByVal texts As String(), ByVal from As Integer)
-        For Each t As String In texts
-            from = LinkFixture.WaitLog(log, t, from)
-        Next
+        f.Job(button, sent, peer, reply)
     End Sub
 End Class

@@ -111,7 +111,7 @@ Friend Class s14f11_class
     Return rtn
   End Function
 
-  Private Shared Sub disp_S14F11(ByVal title As String, ByRef info As TCJ_INFO)
+  Friend Shared Sub disp_S14F11(ByVal title As String, ByRef info As TCJ_INFO)
     Dim attrinfo As TOBJ_ATTR_INFO
     Dim i As Integer, k As Integer, m As Integer
     Dim text As IntPtr

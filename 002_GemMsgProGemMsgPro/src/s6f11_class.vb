@@ -93,13 +93,23 @@ Class s6f11_class
     '-------------------------------------------------------------------------------
     '   CEID 100 / RPID 100: clock (A) and control state (U2)
     '-------------------------------------------------------------------------------
-    Private Shared Sub makeTS6F11_CE_INFO(ByRef info As TS6F11_CE_INFO, ByVal ceid As UInteger)
-        Dim p_val As IntPtr
+    Friend Shared Sub makeTS6F11_CE_INFO(ByRef info As TS6F11_CE_INFO, ByVal ceid As UInteger)
         Dim rp_info As New TS6F11_RP_INFO
+
+        Call [LIB].DshInitTS6F11_CE_INFO(info, 100, 1)
+        Call makeTS6F11_RP_INFO(rp_info, 42)
+        Call [LIB].DshPutTS6F11_CE_INFO(info, rp_info)
+        Call [LIB].DshFreeTS6F11_RP_INFO(rp_info)
+    End Sub
+
+    '-------------------------------------------------------------------------------
+    '   RPID 100: clock (A) and control state (format cs_fmt)
+    '-------------------------------------------------------------------------------
+    Friend Shared Sub makeTS6F11_RP_INFO(ByRef rp_info As TS6F11_RP_INFO, ByVal cs_fmt As Integer)
+        Dim p_val As IntPtr
         Dim v_info As New TS6F11_V_INFO
 
         p_val = Marshal.AllocCoTaskMem(64)
-        Call [LIB].DshInitTS6F11_CE_INFO(info, 100, 1)
         Call [LIB].DshInitTS6F11_RP_INFO(rp_info, 100, 2)
 
         CLOCK = DateTime.Now.ToString("yyyyMMddHHmmssff")
@@ -108,28 +118,20 @@ Class s6f11_class
         Call [LIB].DshFreeTS6F11_V_INFO(v_info)
 
         Call comm_lib.copy_int_to_ptr(p_val, C_STATE)
-        Call [LIB].DshInitTS6F11_V_INFO(v_info, 8194, 42, 1, p_val)
+        Call [LIB].DshInitTS6F11_V_INFO(v_info, 8194, cs_fmt, 1, p_val)
         Call [LIB].DshPutTS6F11_RP_INFO(rp_info, v_info)
         Call [LIB].DshFreeTS6F11_V_INFO(v_info)
-
-        Call [LIB].DshPutTS6F11_CE_INFO(info, rp_info)
-        Call [LIB].DshFreeTS6F11_RP_INFO(rp_info)
         Marshal.FreeCoTaskMem(p_val)
     End Sub
 
     '-------------------------------------------------------------------------------
     '   s6f11 display
     '-------------------------------------------------------------------------------
-    Private Shared Sub disp_S6F11(ByVal title As String, ByRef info As TS6F11_CE_INFO)
+    Friend Shared Sub disp_S6F11(ByVal title As String, ByRef info As TS6F11_CE_INFO)
         Dim i As Integer
-        Dim j As Integer
-        Dim p_val As IntPtr
         Dim rp_list() As IntPtr
-        Dim v_list() As IntPtr
         Dim rp_info As TS6F11_RP_INFO
-        Dim v_info As TS6F11_V_INFO
 
-        p_val = Marshal.AllocCoTaskMem(256)
         Call formMain.OutLog("----- " & title)
         Call formMain.OutLog("      ceid     = " & info.ceid.ToString)
         Call formMain.OutLog("      rp count = " & info.rp_count.ToString)
@@ -141,23 +143,33 @@ Class s6f11_class
                 Call formMain.OutLog("        rpid     = " & rp_info.rpid.ToString)
                 Call formMain.OutLog("        v count  = " & rp_info.v_count.ToString)
                 If rp_info.v_count > 0 Then
-                    ReDim v_list(rp_info.v_count - 1)
-                    Marshal.Copy(rp_info.v_list, v_list, 0, rp_info.v_count)
-                    For j = 0 To rp_info.v_count - 1
-                        v_info = CType(Marshal.PtrToStructure(v_list(j), GetType(TS6F11_V_INFO)), TS6F11_V_INFO)
-                        If v_info.format = 0 Then   ' LIST format
-                            Call formMain.OutLog("           " & (j + 1).ToString & ". ICODE_L = " & v_info.asize.ToString)
-                            If v_info.asize > 0 Then
-                                Call disp_S6F11_LINK(v_info.link, v_info.asize)
-                            End If
-                        Else
-                            Call [LIB].dsh_edit_vdval(p_val, v_info.format, v_info.value, 0)
-                            Call formMain.OutLog("           " & (j + 1).ToString & ". " & Marshal.PtrToStringAnsi(p_val))
-                        End If
-                    Next
+                    Call disp_S6F11_V_LIST(rp_info.v_list, rp_info.v_count)
                 End If
             Next
         End If
+    End Sub
+
+    ' the values of one report
+    Friend Shared Sub disp_S6F11_V_LIST(ByVal v_link As IntPtr, ByVal count As Integer)
+        Dim j As Integer
+        Dim p_val As IntPtr
+        Dim v_list(count - 1) As IntPtr
+        Dim v_info As TS6F11_V_INFO
+
+        p_val = Marshal.AllocCoTaskMem(256)
+        Marshal.Copy(v_link, v_list, 0, count)
+        For j = 0 To count - 1
+            v_info = CType(Marshal.PtrToStructure(v_list(j), GetType(TS6F11_V_INFO)), TS6F11_V_INFO)
+            If v_info.format = 0 Then   ' LIST format
+                Call formMain.OutLog("           " & (j + 1).ToString & ". ICODE_L = " & v_info.asize.ToString)
+                If v_info.asize > 0 Then
+                    Call disp_S6F11_LINK(v_info.link, v_info.asize)
+                End If
+            Else
+                Call [LIB].dsh_edit_vdval(p_val, v_info.format, v_info.value, 0)
+                Call formMain.OutLog("           " & (j + 1).ToString & ". " & Marshal.PtrToStringAnsi(p_val))
+            End If
+        Next
         Marshal.FreeCoTaskMem(p_val)
     End Sub
 

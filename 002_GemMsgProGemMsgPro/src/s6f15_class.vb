@@ -7,8 +7,6 @@ Imports System.Runtime.InteropServices
 Class s6f15_class
     Const BUFF_SIZE = 4096
     Shared trid_send As Integer = 0
-    Shared CLOCK As String = "2013071013450416"
-    Shared C_STATE As Integer = 1
 
     '-------------------------------------------------------------------------------
     '   s6f15 send request
@@ -60,11 +58,11 @@ Class s6f15_class
         '----------------------------------------------------------
         buff = Marshal.AllocCoTaskMem(BUFF_SIZE)
         Call comm_lib.set_dshmsg(rmsg, 6, 16, 0, buff, BUFF_SIZE)
-        Call makeTS6F11_CE_INFO(info, ceid)
+        Call s6f11_class.makeTS6F11_CE_INFO(info, ceid)
         Call API.DSH_EncodeS6F16(buff, BUFF_SIZE, info, length)
         rmsg.length = length
         ei = HSMS.D_SendResponse(rmsg, trid)
-        Call disp_S6F16("S6F16 sent", info)
+        Call s6f11_class.disp_S6F11("S6F16 sent", info)
         Call [LIB].DshFreeTS6F11_CE_INFO(info)
         Marshal.FreeCoTaskMem(buff)
         Return ei
@@ -78,7 +76,7 @@ Class s6f15_class
         Dim info As New TS6F11_CE_INFO
         ei = API.DSH_DecodeS6F16(smsg.buffer, smsg.length, info)
         If ei = 0 Then
-            Call disp_S6F16("S6F16 rcvd", info)
+            Call s6f11_class.disp_S6F11("S6F16 rcvd", info)
             Call [LIB].DshFreeTS6F11_CE_INFO(info)
         Else
             Call formMain.OutLog("----- S6F16 rcvd")
@@ -86,99 +84,5 @@ Class s6f15_class
         End If
         Return ei
     End Function
-
-    '-------------------------------------------------------------------------------
-    '   CEID 100 / RPID 100: clock (A) and control state (U2)
-    '-------------------------------------------------------------------------------
-    Private Shared Sub makeTS6F11_CE_INFO(ByRef info As TS6F11_CE_INFO, ByVal ceid As UInteger)
-        Dim p_val As IntPtr
-        Dim rp_info As New TS6F11_RP_INFO
-        Dim v_info As New TS6F11_V_INFO
-
-        p_val = Marshal.AllocCoTaskMem(64)
-        Call [LIB].DshInitTS6F11_CE_INFO(info, 100, 1)
-        Call [LIB].DshInitTS6F11_RP_INFO(rp_info, 100, 2)
-
-        CLOCK = DateTime.Now.ToString("yyyyMMddHHmmssff")
-        Call [LIB].DshInitTS6F11_V_INFO(v_info, &H2000, 16, [LIB].DshStrLen(CLOCK), CLOCK)
-        Call [LIB].DshPutTS6F11_RP_INFO(rp_info, v_info)
-        Call [LIB].DshFreeTS6F11_V_INFO(v_info)
-
-        Call comm_lib.copy_int_to_ptr(p_val, C_STATE)
-        Call [LIB].DshInitTS6F11_V_INFO(v_info, &H2002, 42, 1, p_val)
-        Call [LIB].DshPutTS6F11_RP_INFO(rp_info, v_info)
-        Call [LIB].DshFreeTS6F11_V_INFO(v_info)
-
-        Call [LIB].DshPutTS6F11_CE_INFO(info, rp_info)
-        Call [LIB].DshFreeTS6F11_RP_INFO(rp_info)
-        Marshal.FreeCoTaskMem(p_val)
-    End Sub
-
-    '-------------------------------------------------------------------------------
-    '   s6f16 display
-    '-------------------------------------------------------------------------------
-    Private Shared Sub disp_S6F16(ByVal title As String, ByRef info As TS6F11_CE_INFO)
-        Dim i As Integer
-        Dim j As Integer
-        Dim p_val As IntPtr
-        Dim rp_list() As IntPtr
-        Dim v_list() As IntPtr
-        Dim rp_info As TS6F11_RP_INFO
-        Dim v_info As TS6F11_V_INFO
-
-        p_val = Marshal.AllocCoTaskMem(256)
-        Call formMain.OutLog("----- " & title)
-        Call formMain.OutLog("      ceid     = " & info.ceid.ToString)
-        Call formMain.OutLog("      rp count = " & info.rp_count.ToString)
-        If info.rp_count > 0 Then
-            ReDim rp_list(info.rp_count - 1)
-            Marshal.Copy(info.rp_list, rp_list, 0, info.rp_count)
-            For i = 0 To info.rp_count - 1
-                rp_info = CType(Marshal.PtrToStructure(rp_list(i), GetType(TS6F11_RP_INFO)), TS6F11_RP_INFO)
-                Call formMain.OutLog("        rpid     = " & rp_info.rpid.ToString)
-                Call formMain.OutLog("        v count  = " & rp_info.v_count.ToString)
-                If rp_info.v_count > 0 Then
-                    ReDim v_list(rp_info.v_count - 1)
-                    Marshal.Copy(rp_info.v_list, v_list, 0, rp_info.v_count)
-                    For j = 0 To rp_info.v_count - 1
-                        v_info = CType(Marshal.PtrToStructure(v_list(j), GetType(TS6F11_V_INFO)), TS6F11_V_INFO)
-                        If v_info.format = 0 Then   ' vseq format = LINK
-                            Call formMain.OutLog("           " & (j + 1).ToString & ". ICODE_L = " & v_info.asize.ToString)
-                            If v_info.asize > 0 Then
-                                Call disp_S6F15_LINK(v_info.link, v_info.asize)
-                            End If
-                        Else
-                            Call [LIB].dsh_edit_vdval(p_val, v_info.format, v_info.value, 0)
-                            Call formMain.OutLog("           " & (j + 1).ToString & ". " & Marshal.PtrToStringAnsi(p_val))
-                        End If
-                    Next
-                End If
-            Next
-        End If
-        Marshal.FreeCoTaskMem(p_val)
-    End Sub
-
-    Private Shared Sub disp_S6F15_LINK(ByVal link As IntPtr, ByVal count As Integer)
-        Dim i As Integer
-        Dim p_val As IntPtr
-        Dim lptr(count - 1) As IntPtr
-        Dim v_info As TS6F11_V_INFO
-
-        p_val = Marshal.AllocCoTaskMem(256)
-        Marshal.Copy(link, lptr, 0, count)
-        For i = 0 To count - 1
-            v_info = CType(Marshal.PtrToStructure(lptr(i), GetType(TS6F11_V_INFO)), TS6F11_V_INFO)
-            If v_info.format = 0 Then
-                Call formMain.OutLog("             " & (i + 1).ToString & ". ICODE_L = " & v_info.asize.ToString)
-                If v_info.asize > 0 Then
-                    Call disp_S6F15_LINK(v_info.link, v_info.asize)
-                End If
-            Else
-                Call [LIB].dsh_edit_vdval(p_val, v_info.format, v_info.value, 0)
-                Call formMain.OutLog("             " & (i + 1).ToString & ". " & Marshal.PtrToStringAnsi(p_val))
-            End If
-        Next
-        Marshal.FreeCoTaskMem(p_val)
-    End Sub
 
 End Class

@@ -7,8 +7,6 @@ Imports System.Runtime.InteropServices
 Class s6f19_class
     Const BUFF_SIZE = 4096
     Shared trid_send As Integer = 0
-    Shared CLOCK As String = "2013071013450420"
-    Shared C_STATE As Integer = 1
 
     '-------------------------------------------------------------------------------
     '   s6f19 send request
@@ -60,7 +58,7 @@ Class s6f19_class
         '----------------------------------------------------------
         buff = Marshal.AllocCoTaskMem(BUFF_SIZE)
         Call comm_lib.set_dshmsg(rmsg, 6, 20, 0, buff, BUFF_SIZE)
-        Call makeTS6F11_RP_INFO(info, rpid)
+        Call s6f11_class.makeTS6F11_RP_INFO(info, HSMS.ICODE_B)
         Call API.DSH_EncodeS6F20(buff, BUFF_SIZE, info, length)
         rmsg.length = length
         ei = HSMS.D_SendResponse(rmsg, trid)
@@ -88,80 +86,15 @@ Class s6f19_class
     End Function
 
     '-------------------------------------------------------------------------------
-    '   RPID 100: clock (A) and control state (B)
-    '-------------------------------------------------------------------------------
-    Private Shared Sub makeTS6F11_RP_INFO(ByRef info As TS6F11_RP_INFO, ByVal rpid As UInteger)
-        Dim p_val As IntPtr
-        Dim v_info As New TS6F11_V_INFO
-
-        p_val = Marshal.AllocCoTaskMem(64)
-        Call [LIB].DshInitTS6F11_RP_INFO(info, 100, 2)
-
-        CLOCK = DateTime.Now.ToString("yyyyMMddHHmmssff")
-        Call [LIB].DshInitTS6F11_V_INFO(v_info, 8192, HSMS.ICODE_A, [LIB].DshStrLen(CLOCK), CLOCK)
-        Call [LIB].DshPutTS6F11_RP_INFO(info, v_info)
-        Call [LIB].DshFreeTS6F11_V_INFO(v_info)
-
-        Call comm_lib.copy_int_to_ptr(p_val, C_STATE)
-        Call [LIB].DshInitTS6F11_V_INFO(v_info, 8194, HSMS.ICODE_B, 1, p_val)
-        Call [LIB].DshPutTS6F11_RP_INFO(info, v_info)
-        Call [LIB].DshFreeTS6F11_V_INFO(v_info)
-        Marshal.FreeCoTaskMem(p_val)
-    End Sub
-
-    '-------------------------------------------------------------------------------
     '   s6f20 display
     '-------------------------------------------------------------------------------
     Private Shared Sub disp_S6F20(ByVal title As String, ByRef info As TS6F11_RP_INFO)
-        Dim i As Integer
-        Dim p_val As IntPtr
-        Dim ps() As IntPtr
-        Dim v_info As TS6F11_V_INFO
-
-        p_val = Marshal.AllocCoTaskMem(256)
         Call formMain.OutLog("----- " & title)
         Call formMain.OutLog("      rpid      = " & info.rpid.ToString)
         Call formMain.OutLog("      vid count = " & info.v_count.ToString)
         If info.v_count > 0 Then
-            ReDim ps(info.v_count - 1)
-            Marshal.Copy(info.v_list, ps, 0, info.v_count)
-            For i = 0 To info.v_count - 1
-                v_info = CType(Marshal.PtrToStructure(ps(i), GetType(TS6F11_V_INFO)), TS6F11_V_INFO)
-                If v_info.format = HSMS.ICODE_L Then
-                    Call formMain.OutLog("           " & (i + 1).ToString & ". ICODE_L = " & v_info.asize.ToString)
-                    If v_info.asize > 0 Then
-                        Call disp_S6F20_LINK(v_info.link, v_info.asize)
-                    End If
-                Else
-                    Call [LIB].dsh_edit_vdval(p_val, v_info.format, v_info.value, 0)
-                    Call formMain.OutLog("           " & (i + 1).ToString & ". " & Marshal.PtrToStringAnsi(p_val))
-                End If
-            Next
+            Call s6f11_class.disp_S6F11_V_LIST(info.v_list, info.v_count)
         End If
-        Marshal.FreeCoTaskMem(p_val)
-    End Sub
-
-    Private Shared Sub disp_S6F20_LINK(ByVal link As IntPtr, ByVal count As Integer)
-        Dim i As Integer
-        Dim p_val As IntPtr
-        Dim ps(count - 1) As IntPtr
-        Dim v_info As TS6F11_V_INFO
-
-        p_val = Marshal.AllocCoTaskMem(256)
-        Marshal.Copy(link, ps, 0, count)
-        For i = 0 To count - 1
-            v_info = CType(Marshal.PtrToStructure(ps(i), GetType(TS6F11_V_INFO)), TS6F11_V_INFO)
-            If v_info.format = HSMS.ICODE_L Then
-                Call formMain.OutLog("             " & (i + 1).ToString & ". ICODE_L = " & v_info.asize.ToString)
-                If v_info.asize > 0 Then
-                    Call disp_S6F20_LINK(v_info.link, v_info.asize)
-                End If
-            Else
-                Call [LIB].dsh_edit_vdval(p_val, v_info.format, v_info.value, 0)
-                Call formMain.OutLog("             " & (i + 1).ToString & ". " & Marshal.PtrToStringAnsi(p_val))
-            End If
-        Next
-        Marshal.FreeCoTaskMem(p_val)
     End Sub
 
 End Class

@@ -29,7 +29,7 @@ namespace FendeVex
 			DSH_GetBufferMode ();
 
 		// SetSFW
-		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_SetSFW@12", CharSet = CharSet.Ansi)]
+		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_SetSFW@16", CharSet = CharSet.Ansi)]
 		public static extern void
 			DSH_SetSFW (IntPtr buffer, int s, int f, int w);
 

@@ -84,7 +84,7 @@ namespace FendeVex
         {
             timer1.Enabled = false;    //kill timer event
 
-            p_thread.stop_poll();  //poll-thread終了  
+            if (p_thread != null) p_thread.stop_poll();  //poll-thread終了  
          
             strm.Close();
 

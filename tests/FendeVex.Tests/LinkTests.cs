@@ -1,6 +1,10 @@
 using System;
 using System.Drawing;
+using System.IO;
+using System.Linq;
 using System.Text.RegularExpressions;
+using System.Threading;
+using System.Threading.Tasks;
 using System.Windows.Forms;
 using Xunit;
 
@@ -35,6 +39,35 @@ namespace FendeVex.Tests
             LinkFixture.WaitLog(f.PeerLog, "!! ● HSMS deselected", from);
 
             f.StartForm(); // its log file starts anew
+            LinkFixture.WaitLog(f.Log, "!! ○ HSMS selected");
+        }
+
+        // A start without comm.def shows its message box and leaves the program open without a driver;
+        // closing it then ends it without an error.
+        [Fact]
+        public async Task ClosingAfterAFailedStartEndsTheProgram()
+        {
+            Assert.True(f.CloseForm(), "the closed program's UI thread goes on");
+            string dir = LinkFixture.NewDir("nodef", "passive", f.Port, false);
+            File.Delete(Path.Combine(dir, "comm.def"));
+            Directory.SetCurrentDirectory(dir);
+            Task start = Task.Run(() => f.StartForm());
+            Form box = null;
+            for (int i = 0; box == null && i < 300; i++, Thread.Sleep(100))
+                box = Application.OpenForms.Cast<Form>().FirstOrDefault(x => !(x is formMain));
+            Assert.NotNull(box);
+            box.Invoke(new MethodInvoker(box.Close));
+            await start;
+            LinkFixture.WaitLog(Path.Combine(dir, "cs_demo.log"), " dshdr2 D_StartDriver() error");
+            Exception thrown = null;
+            ThreadExceptionEventHandler seen = (s, e) => thrown = e.Exception;
+            Application.ThreadException += seen;
+            bool ended = f.CloseForm();
+            Application.ThreadException -= seen;
+            Assert.True(ended && thrown == null, "closing after a failed start: " + thrown);
+
+            Directory.SetCurrentDirectory(f.Dir);
+            f.StartForm();
             LinkFixture.WaitLog(f.Log, "!! ○ HSMS selected");
         }
 

@@ -145,7 +145,7 @@ public static extern int D_GetItem(ref DSHMSG msg,int icode,byte[] data,int size
 public static extern int D_GetItem(ref DSHMSG msg,int icode,ref byte data,int size);
 
 [DllImport("dshdr2.dll",EntryPoint="_D_GetItem@16",CharSet=CharSet.Ansi)]
-public static extern int D_GetItem(ref DSHMSG msg,int icode,char[] data,int size);
+public static extern int D_GetItem(ref DSHMSG msg,int icode,[In, Out] char[] data,int size);
 
 [DllImport("dshdr2.dll",EntryPoint="_D_GetItem@16",CharSet=CharSet.Ansi)]
 public static extern int D_GetItem(ref DSHMSG msg,int icode,ref Int16 data,int size);

@@ -67,6 +67,7 @@ namespace FendeVex
 			}
 
 			Marshal.FreeCoTaskMem(buff);
+			LIB.DshFreeTRCP_INFO(ref info);
 
 			return ei;
 		}
@@ -92,6 +93,7 @@ namespace FendeVex
 				formMain.OutLog("      DSH_DecodeS15F13() error");
 				rm_ack = RMNAK;
 			}
+			LIB.DshFreeTRCP_INFO(ref info);
 
 			// S15F14 send
 			INFO.TRCP_ERR_INFO info_err = new INFO.TRCP_ERR_INFO();
@@ -132,6 +134,7 @@ namespace FendeVex
 				formMain.OutLog("----- S15F14 rcvd");
 				formMain.OutLog("      DSH_DecodeS15F14()");
 			}
+			LIB.DshFreeTRCP_ERR_INFO(ref info);
 
 			return ei;
 		}

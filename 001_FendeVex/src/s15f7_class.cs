@@ -119,6 +119,7 @@ namespace FendeVex
             disp_TRCP_ERR("S15F8 sent", ref erinfo);
 
             Marshal.FreeCoTaskMem(buffer);
+            Marshal.FreeCoTaskMem(rcpname);
             LIB.DshFreeTRCP_S15F8_INFO(ref erinfo);
 
             return ret;

@@ -100,6 +100,7 @@ namespace FendeVex
             disp_TRCP_ERR("S15F10 sent", ref rcpinfo);
 
             Marshal.FreeCoTaskMem(buffer);
+            Marshal.FreeCoTaskMem(objspec);
             LIB.DshFreeTRCP_S15F10_INFO(ref rcpinfo);
 
             return rc;

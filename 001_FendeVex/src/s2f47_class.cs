@@ -85,7 +85,7 @@ namespace FendeVex {
             IntPtr bufa = Marshal.AllocCoTaskMem(16);
             IntPtr bufb = Marshal.AllocCoTaskMem(16);
 
-            comm_lib.set_dshmsg(ref smsg, 2, 48, 0, buff, BUFF_SIZE);
+            comm_lib.set_dshmsg(ref ssmsg, 2, 48, 0, buff, BUFF_SIZE);
             LIB.DshInitTLIMIT_RSP_LIST(ref info, 2);
             LIB.DshInitTLIMIT_RSP_INFO(ref rinfo, 8303, "℃", 42, comm_lib.copy_int_to_ptr(bufa, LIMIT_1_MIN),
                     comm_lib.copy_int_to_ptr(bufb, LIMIT_1_MAX), LIMIT_1_ID_COUNT);

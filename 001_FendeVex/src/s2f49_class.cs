@@ -106,6 +106,8 @@ namespace FendeVex
                 ret = NAK;
             }
 
+            LIB.DshFreeTERCMD_INFO(ref info);
+
             /*--- send S2F50 response message ---*/
             Int32 buffsz = 0;       /**< variable for buffer size   */
             INFO.TERCMD_ERR_INFO erinfo = new INFO.TERCMD_ERR_INFO();
@@ -157,6 +159,8 @@ namespace FendeVex
                 formMain.OutLog("----- S2F50 rcvd");
                 formMain.OutLog("      DSH_DecodeS2F50()");
             }
+
+            LIB.DshFreeTERCMD_ERR_INFO(ref erinfo);
 
             return ret;
         }

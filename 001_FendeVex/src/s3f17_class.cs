@@ -130,6 +130,7 @@ namespace FendeVex
 			{
 				////  Display S3F17 Data
 				disp_S3F17("S3F17 rcvd", ref tcinfo);
+				LIB.DshFreeTCACT_INFO(ref tcinfo);
 				caack = CAACK;
 			}
 			else
@@ -182,6 +183,7 @@ namespace FendeVex
 			if (ret == 0)
 			{
 				disp_TCACT_ERR("S3F18 rcvd", ref erinfo);
+				LIB.DshFreeTCACT_ERR_INFO(ref erinfo);
 			}
 			else
 			{

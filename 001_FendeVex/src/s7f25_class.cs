@@ -81,7 +81,7 @@ namespace FendeVex
 
             INFO.TS7F23_INFO s7f23 = new INFO.TS7F23_INFO();
             INFO.TFPP_CCODE ccode = new INFO.TFPP_CCODE();
-            comm_lib.set_dshmsg(ref smsg, 7, 23, 1, outBuff, BUFF_SIZE);
+            comm_lib.set_dshmsg(ref outMsg, 7, 26, 0, outBuff, BUFF_SIZE);
 
             IntPtr int_ptr = Marshal.AllocCoTaskMem(64);
 

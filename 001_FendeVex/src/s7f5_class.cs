@@ -99,6 +99,8 @@ namespace FendeVex
                 formMain.OutLog("      ppid    = " + Marshal.PtrToStringAnsi(ppid));
                 formMain.OutLog("      ppbody  = " + Marshal.PtrToStringAnsi(ppbody));
             }
+            Marshal.FreeCoTaskMem(ppid);
+            Marshal.FreeCoTaskMem(ppbody);
             return i;
         }
     }

@@ -77,7 +77,7 @@ Public Class formMain
                                     ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         ' The poll thread is stopped before the driver it polls, and the log is closed before the
         ' driver stops.
-        p_thread.stop_poll()
+        If p_thread IsNot Nothing Then p_thread.stop_poll()
 
         strm.Close()
 

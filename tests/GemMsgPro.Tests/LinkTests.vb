@@ -1,4 +1,8 @@
+Imports System.IO
+Imports System.Linq
 Imports System.Text.RegularExpressions
+Imports System.Threading
+Imports System.Threading.Tasks
 Imports System.Windows.Forms
 Imports Xunit
 Imports VbForm = GemMsgPro.GemMsgPro.formMain
@@ -31,6 +35,37 @@ Public Class LinkTests
         f.StartForm()
         LinkFixture.WaitLog(f.PeerLog, "!! ○ HSMS selected", from)
     End Sub
+
+    ' A start without comm.def shows its message box and leaves the program open without a driver;
+    ' closing it then ends it without an error.
+    <Fact>
+    Public Async Function ClosingAfterAFailedStartEndsTheProgram() As Task
+        Assert.True(f.CloseForm(), "the closed program's UI thread goes on")
+        Dim d As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "gemmsgpro-" + Guid.NewGuid().ToString("N").Substring(0, 8))).FullName
+        Directory.SetCurrentDirectory(d)
+        Dim start As Task = Task.Run(AddressOf f.StartForm)
+        Dim box As Form = Nothing
+        For i As Integer = 1 To 300
+            box = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) Not TypeOf x Is VbForm)
+            If box IsNot Nothing Then Exit For
+            Thread.Sleep(100)
+        Next
+        Assert.NotNull(box)
+        box.Invoke(New MethodInvoker(AddressOf box.Close))
+        Await start
+        LinkFixture.WaitLog(Path.Combine(d, "GemMsgPro.log"), " dshdr2 D_StartDriver() error")
+        Dim thrown As Exception = Nothing
+        Dim seen As ThreadExceptionEventHandler = Sub(s, e) thrown = e.Exception
+        AddHandler Application.ThreadException, seen
+        Dim ended As Boolean = f.CloseForm()
+        RemoveHandler Application.ThreadException, seen
+        Assert.True(ended AndAlso thrown Is Nothing, "closing after a failed start: " + If(thrown Is Nothing, "", thrown.ToString()))
+
+        Directory.SetCurrentDirectory(f.Dir)
+        Dim from As Integer = LinkFixture.Read(f.PeerLog).Length
+        f.StartForm()
+        LinkFixture.WaitLog(f.PeerLog, "!! ○ HSMS selected", from)
+    End Function
 
     <Fact>
     Public Sub SideMenuMovesTheChecksAndGetSideFollows()

@@ -187,7 +187,7 @@ Class s2f47_class
         ' freed only at the end of the method, after encoding and display.
         pMaxValue = Runtime.InteropServices.Marshal.AllocCoTaskMem(16) ' Reserve pointer
 
-        comm_lib.set_dshmsg(smsg, 2, 48, 0, wbuf, BUFF_SIZE)
+        comm_lib.set_dshmsg(wmsg, 2, 48, 0, wbuf, BUFF_SIZE)
 
         ' 2 is the number of VIDs added below with DshPutTLIMIT_RSP_LIST (8303 and 8305). Change
         ' it together with those calls.

@@ -126,7 +126,7 @@ Friend Class s7f25_class
         ccode = New TFPP_CCODE
 
         '*** set S7F26 Info
-        Call set_dshmsg(smsg, 7, 23, 1, sbody, BUFF_SIZE)
+        Call set_dshmsg(smsg_s, 7, 26, 0, sbody, BUFF_SIZE)
 
         ' 64-byte scratch area for the unsigned parameter values, shared by both CCODEs.
         t_ptr = Marshal.AllocCoTaskMem(64)

@@ -98,6 +98,7 @@ Class s15f13_class
 
         ' Freed once the send call has returned; nothing may use smsg.buffer past this point.
         Marshal.FreeCoTaskMem(buff)
+        DshFreeTRCP_INFO(info)
 
         Return (ret)
 
@@ -131,6 +132,7 @@ Class s15f13_class
             OutLog("      DSH_DecodeS15F13() error")
             ack = RMNAK
         End If
+        DshFreeTRCP_INFO(info)
 
         '-   Reply Send
         erinfo = New TRCP_ERR_INFO
@@ -189,6 +191,7 @@ Class s15f13_class
             OutLog("----- S15F14 rcvd")
             OutLog("      DSH_DecodeS15F14()")
         End If
+        DshFreeTRCP_ERR_INFO(ertp)
 
 
         Return (ret)

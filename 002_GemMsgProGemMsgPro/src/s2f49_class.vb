@@ -127,6 +127,7 @@ Class s2f49_class
             achk = NAK
 
         End If
+        [LIB].DshFreeTERCMD_INFO(tercmd_info)
 
         Dim tercmd_err As TERCMD_ERR_INFO = New TERCMD_ERR_INFO
         Dim wmsg As DSHMSG = New DSHMSG
@@ -190,6 +191,7 @@ Class s2f49_class
             formMain.OutLog("      DSH_DecodeS2F50()")
 
         End If
+        [LIB].DshFreeTERCMD_ERR_INFO(tercmd_err)
 
         recv_rsp = ret
 

@@ -158,6 +158,7 @@ Class s3f17_class
             ack_code = CANAK
 
         End If
+        [LIB].DshFreeTCACT_INFO(cact_info)
 
         ' The reply always has exactly one error entry (index 0), filled from ERR_CODE and
         ' ERR_TEXT.
@@ -237,6 +238,7 @@ Class s3f17_class
             formMain.OutLog("      DSH_DecodeS3F18()")
 
         End If
+        [LIB].DshFreeTCACT_ERR_INFO(caerinfo)
 
         Return ret
 

@@ -136,6 +136,8 @@ Friend Class s7f5_class
             Call formMain.OutLog("      ppid    = " & Marshal.PtrToStringAnsi(ppid_ptr))
             Call formMain.OutLog("      ppbody  = " & Marshal.PtrToStringAnsi(ppbody_ptr))
         End If
+        Marshal.FreeCoTaskMem(ppid_ptr)
+        Marshal.FreeCoTaskMem(ppbody_ptr)
 
         Return rtv
 

@@ -82,7 +82,7 @@ namespace FendeVex
 			DSHMSG rmsg = new DSHMSG();
 			IntPtr body = Marshal.AllocCoTaskMem(BUFF_SIZE);
 			int body_length = 0;
-			comm_lib.set_dshmsg(ref rmsg, 10, 4, 0, body, (int)BUFF_SIZE);
+			comm_lib.set_dshmsg(ref rmsg, 10, 4, 0, body, BUFF_SIZE);
 
 			API.DSH_EncodeS10F4(body, BUFF_SIZE, ack, ref body_length);
 			rmsg.length = body_length;

@@ -150,7 +150,7 @@ namespace FendeVex
             {
                 IntPtr[] txtlist = new IntPtr[info.text_count];
 
-                Marshal.Copy(info.text_list, txtlist, 0, (int)info.text_count);
+                Marshal.Copy(info.text_list, txtlist, 0, info.text_count);
 
                 for (int i = 0; i < info.text_count; i++)
                 {

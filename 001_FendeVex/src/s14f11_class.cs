@@ -33,7 +33,7 @@ namespace FendeVex
 
             setup_cj_info(ref tcjinfo);
 
-            ret = (int)API.DSH_EncodeS14F11(smsg, BUFF_SIZE, ref tcjinfo, ref mlen);
+            ret = API.DSH_EncodeS14F11(smsg, BUFF_SIZE, ref tcjinfo, ref mlen);
             if (ret == 0)
             {
                 dmsg.length = mlen;
@@ -61,7 +61,7 @@ namespace FendeVex
 
             INFO.TCJ_INFO tcjinfo = new INFO.TCJ_INFO();
 
-            ret = (int)API.DSH_DecodeS14F11(smsg.buffer, smsg.length, ref tcjinfo);
+            ret = API.DSH_DecodeS14F11(smsg.buffer, smsg.length, ref tcjinfo);
             if (ret == 0)
             {
                 disp_S14F11("S14F11 rcvd", ref tcjinfo);
@@ -99,7 +99,7 @@ namespace FendeVex
 
             INFO.TOBJ_S14_ERR_INFO erinfo = new INFO.TOBJ_S14_ERR_INFO();
 
-            ret = (int)API.DSH_DecodeS14F12(smsg.buffer, smsg.length, ref erinfo);
+            ret = API.DSH_DecodeS14F12(smsg.buffer, smsg.length, ref erinfo);
             if (ret == 0)
                 disp_TOBJ_S14_ERR_INFO("S14F12 rcvd", ref erinfo);
             else

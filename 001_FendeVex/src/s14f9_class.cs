@@ -631,7 +631,7 @@ namespace FendeVex
                         // data 11
                         LIB.DshPutTCJ_ATTR_INFO(ref info,
                                                 11,             // index
-                                                (int)3);        // control job state
+                                                3);             // control job state
                 }
         }
 }

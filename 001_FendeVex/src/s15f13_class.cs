@@ -156,7 +156,7 @@ namespace FendeVex
 			if (info.para_count > 0) {
 				IntPtr[] t1 = new IntPtr[info.para_count];
 
-				Marshal.Copy(info.para_list, t1, 0, (int)(info.para_count));
+				Marshal.Copy(info.para_list, t1, 0, info.para_count);
 				INFO.TRCP_PARA p1 = new INFO.TRCP_PARA();
 
 				for (int i = 0; i < info.para_count; i++) {
@@ -178,7 +178,7 @@ namespace FendeVex
             if (erinfo.err_count > 0) {
 				IntPtr[] t1 = new IntPtr[erinfo.err_count];
 
-				Marshal.Copy(erinfo.err_list, t1, 0, (int)(erinfo.err_count));
+				Marshal.Copy(erinfo.err_list, t1, 0, erinfo.err_count);
 				INFO.TERR_INFO p1 = new INFO.TERR_INFO();
 
 				for (int i = 0; i < erinfo.err_count; i++) {

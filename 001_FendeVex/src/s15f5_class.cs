@@ -146,7 +146,7 @@ namespace FendeVex
             if (erinfo.err_count > 0) {
 				IntPtr[] t1 = new IntPtr[erinfo.err_count];
 
-				Marshal.Copy(erinfo.err_list, t1, 0, (int)(erinfo.err_count));
+				Marshal.Copy(erinfo.err_list, t1, 0, erinfo.err_count);
 				INFO.TERR_INFO p1 = new INFO.TERR_INFO();
 
 				for (int i = 0; i < erinfo.err_count; i++) {

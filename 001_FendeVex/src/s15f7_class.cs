@@ -108,7 +108,7 @@ namespace FendeVex
                     ERR1_TEXT);        /* error text                */
 
             LIB.DshPutTRCP_S15F8_INFO(ref erinfo,
-                    (Int32)ERR2_CODE,   /* error code                */
+                    ERR2_CODE,          /* error code                */
                     ERR2_TEXT);         /* error text                */
 
             API.DSH_EncodeS15F8(buffer, BUFF_SIZE, ref erinfo, ref buffsz);

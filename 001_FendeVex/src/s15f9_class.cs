@@ -37,7 +37,7 @@ namespace FendeVex
             rc = API.DSH_EncodeS15F9(buffer, BUFF_SIZE, OBJSPEC, ref outlen);
             if (rc == 0)
             {
-                smsg.length = (int)outlen;
+                smsg.length = outlen;
                 rc = HSMS.D_SendRequest(comm_lib.dvno, ref smsg, ref trid_send);
                 if (rc == 0)
                 {
@@ -95,7 +95,7 @@ namespace FendeVex
 
             API.DSH_EncodeS15F10(buffer, BUFF_SIZE, ref rcpinfo, ref outlen);
 
-            smsg_send.length = (int)outlen;
+            smsg_send.length = outlen;
             rc = HSMS.D_SendResponse(ref smsg_send, trid);
             disp_TRCP_ERR("S15F10 sent", ref rcpinfo);
 

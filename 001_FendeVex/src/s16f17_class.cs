@@ -111,18 +111,18 @@ namespace FendeVex
             LIB.DshInitTPRJ_ERR_INFO(ref erinfo, info.prj_count, ret, 2);
 
             LIB.DshPutTPRJ_ERR_INFO(ref erinfo,
-                    (Int32)ERR1_CODE,
+                    ERR1_CODE,
                     ERR1_TEXT);
             
             LIB.DshPutTPRJ_ERR_INFO(ref erinfo,
-                    (Int32)ERR2_CODE,
+                    ERR2_CODE,
                     ERR2_TEXT);
 
             if (info.prj_count > 0)
             {
                 IntPtr[] prjlist = new IntPtr[info.prj_count];
 
-                Marshal.Copy(info.prj_list, prjlist, 0, (int)info.prj_count);
+                Marshal.Copy(info.prj_list, prjlist, 0, info.prj_count);
 
                 for (int i = 0; i < info.prj_count; i++)
                 {

@@ -27,7 +27,7 @@ namespace FendeVex
             rc = API.DSH_EncodeS16F19(IntPtr.Zero, 0, ref outlen);
             if (rc == 0)
             {
-                smsg.length = (int)outlen;
+                smsg.length = outlen;
                 rc = HSMS.D_SendRequest(comm_lib.dvno, ref smsg, ref trid_send);
                 if (rc == 0)
                 {
@@ -75,7 +75,7 @@ namespace FendeVex
             int outlen = 0;
             API.DSH_EncodeS16F20(buffer, BUFF_SIZE, ref rspinfo, ref outlen);
 
-            smsg_send.length = (int)outlen;
+            smsg_send.length = outlen;
             rc = HSMS.D_SendResponse(ref smsg_send, trid);
 
             disp_TPRJ_STATE("S16F20 sent", ref rspinfo);

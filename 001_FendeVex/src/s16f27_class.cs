@@ -119,7 +119,7 @@ namespace FendeVex
 		public static int recv_rsp(ref DSHMSG smsg, int trid) {
 			INFO.TCJ_CMD_ERR_INFO	erinfo = new INFO.TCJ_CMD_ERR_INFO();
 
-			int ei = API.DSH_DecodeS16F28(smsg.buffer, (int)smsg.length, ref erinfo);
+			int ei = API.DSH_DecodeS16F28(smsg.buffer, smsg.length, ref erinfo);
 			if (ei == 0) {
 				disp_TCJ_CMD_ERR("S16F28 rcvd", ref erinfo);
 			}

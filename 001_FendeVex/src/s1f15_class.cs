@@ -52,7 +52,7 @@ namespace FendeVex
 			DSHMSG msg = new DSHMSG();
 			IntPtr buff = Marshal.AllocCoTaskMem(BUFF_SIZE);
 
-			comm_lib.set_dshmsg(ref msg, 1, 16, 0, buff, (int)BUFF_SIZE);
+			comm_lib.set_dshmsg(ref msg, 1, 16, 0, buff, BUFF_SIZE);
 
 			ei = API.DSH_EncodeS1F16(buff, BUFF_SIZE, 0, ref one_cycle);
 

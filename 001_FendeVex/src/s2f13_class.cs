@@ -70,13 +70,13 @@ namespace FendeVex
 				disp_vid_list("S2F13_rcvd", vid_list, vid_count);
 
 				LIB.DshInitTV_VALUE_LIST(ref vv_list, EC_COUNT);
-				LIB.DshPutTV_VALUE_LIST(ref vv_list, ecid_list[0], (UInt16)HSMS.ICODE_A, 
+				LIB.DshPutTV_VALUE_LIST(ref vv_list, ecid_list[0], HSMS.ICODE_A, 
 								  LIB.DshGetStrByteSize(VAL_EC_Mdln), VAL_EC_Mdln);
 
-				LIB.DshPutTV_VALUE_LIST(ref vv_list, ecid_list[1], (UInt16)HSMS.ICODE_U1,
+				LIB.DshPutTV_VALUE_LIST(ref vv_list, ecid_list[1], HSMS.ICODE_U1,
 							  1, comm_lib.copy_int_to_ptr(buf32, VAL_EC_InitControlState));
 
-				LIB.DshPutTV_VALUE_LIST(ref vv_list, ecid_list[2], (UInt16)HSMS.ICODE_U2,
+				LIB.DshPutTV_VALUE_LIST(ref vv_list, ecid_list[2], HSMS.ICODE_U2,
 							  1, comm_lib.copy_int_to_ptr(buf32, VAL_EC_InitCommState));
 
 				ei = API.DSH_EncodeS2F14(buf, BUFF_SIZE, ref vv_list, ref msg_size);
@@ -109,7 +109,7 @@ namespace FendeVex
 
 		private static void send_s2f13_error_rsp(ref DSHMSG rmsg, int trid)
 		{
-			HSMS.D_PutItem(ref rmsg, (int)HSMS.ICODE_L, IntPtr.Zero, 0);
+			HSMS.D_PutItem(ref rmsg, HSMS.ICODE_L, IntPtr.Zero, 0);
 			int ei = HSMS.D_SendResponse(ref rmsg, trid);
 			formMain.OutLog("     sent L-0, ei = " + ei);
 		}

@@ -169,7 +169,7 @@ namespace FendeVex
 		public static int recv_rsp(ref DSHMSG smsg, int trid) {
 
 			INFO.TEC_NAME_LIST	vidlist = new INFO.TEC_NAME_LIST();
-			int ei = API.DSH_DecodeS2F30(smsg.buffer, (int)smsg.length, ref vidlist);
+			int ei = API.DSH_DecodeS2F30(smsg.buffer, smsg.length, ref vidlist);
 			if (ei == 0) {
 				disp_TEC_NAME_LIST("S2F30 rcvd", ref vidlist);
 			}

@@ -42,7 +42,7 @@ namespace FendeVex
             rc = API.DSH_EncodeS2F33(buffer, BUFF_SIZE, ref rplist, ref outlen);
             if (rc == 0)
             {
-                smsg.length = (int)outlen;
+                smsg.length = outlen;
                 rc = HSMS.D_SendRequest(comm_lib.dvno, ref smsg, ref trid_send);
                 if (rc == 0)
                 {
@@ -92,7 +92,7 @@ namespace FendeVex
             // encode
             API.DSH_EncodeS2F34(buffer, BUFF_SIZE, ack, ref outlen);
 
-            smsg_send.length = (int)outlen;
+            smsg_send.length = outlen;
             rc = HSMS.D_SendResponse(ref smsg_send, trid);
 
             formMain.OutLog("----- S2F34 sent");

@@ -138,7 +138,7 @@ namespace FendeVex
 		public static int recv_rsp(ref DSHMSG smsg, int trid) {
 			INFO.TRCMD_HERR_INFO    erinfo = new INFO.TRCMD_HERR_INFO();
 
-			int ei = API.DSH_DecodeS2F42(smsg.buffer, (int)smsg.length, ref erinfo);
+			int ei = API.DSH_DecodeS2F42(smsg.buffer, smsg.length, ref erinfo);
 			if (ei == 0) {
 				disp_TRCMD_ERR("S2F42 rcvd", ref erinfo);
 			}
@@ -164,7 +164,7 @@ namespace FendeVex
 
 			if (info.cp_count > 0) {
 				IntPtr[] plist	= new IntPtr[info.cp_count];
-				Marshal.Copy(info.cp_list, plist, 0, (int)info.cp_count);
+				Marshal.Copy(info.cp_list, plist, 0, info.cp_count);
 				for (i=0; i < info.cp_count; i++) {
 					cmd_para = (INFO.TRCMD_PARA)Marshal.PtrToStructure(plist[i], typeof(INFO.TRCMD_PARA));
 
@@ -192,7 +192,7 @@ namespace FendeVex
 			if (erinfo.err_count > 0) {
 				int	i;
 				IntPtr[] plist	= new IntPtr[erinfo.err_count];
-				Marshal.Copy(erinfo.cpname_list, plist, 0, (int)erinfo.err_count);
+				Marshal.Copy(erinfo.cpname_list, plist, 0, erinfo.err_count);
 
 				int[]	acklist	= new int[erinfo.err_count];
 				Marshal.Copy(erinfo.cpack_list, acklist, 0, erinfo.err_count);

@@ -116,14 +116,14 @@ namespace FendeVex
 
             comm_lib.set_dshmsg(ref rmsg, 2, 50, 0, buffer, BUFF_SIZE);
 
-            LIB.DshInitTERCMD_ERR_INFO(ref erinfo, (Int32)ret, 2);
+            LIB.DshInitTERCMD_ERR_INFO(ref erinfo, ret, 2);
 
             LIB.DshPutTERCMD_ERR_PARA(ref erinfo,
-                    (Int32)0,          /* Parameter index           */
+                    0,                 /* Parameter index           */
                     CP_NAME_1,         /* Null terminated string    */
                     ACK1);
             LIB.DshPutTERCMD_ERR_PARA(ref erinfo,
-                    (Int32)1,          /* Parameter index           */
+                    1,                 /* Parameter index           */
                     CP_NAME_2,         /* Null terminated string    */
                     ACK2);
 
@@ -188,7 +188,7 @@ namespace FendeVex
             {
                 IntPtr[] cplist = new IntPtr[info.cp_count];
 
-                Marshal.Copy(info.cp_list, cplist, 0, (int)info.cp_count);
+                Marshal.Copy(info.cp_list, cplist, 0, info.cp_count);
 
                 for (i = 0; i < info.cp_count; i++)
                 {
@@ -250,10 +250,10 @@ namespace FendeVex
             if (erinfo.err_count > 0)
             {
                 IntPtr[] namelist = new IntPtr[erinfo.err_count];
-                Marshal.Copy(erinfo.cpname_list, namelist, 0, (int)erinfo.err_count);
+                Marshal.Copy(erinfo.cpname_list, namelist, 0, erinfo.err_count);
 
                 int[] acklist = new Int32[erinfo.err_count];
-                Marshal.Copy(erinfo.cepack_list, acklist, 0, (int)erinfo.err_count);
+                Marshal.Copy(erinfo.cepack_list, acklist, 0, erinfo.err_count);
 
                 Int32 i;
 

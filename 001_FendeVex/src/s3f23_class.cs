@@ -38,7 +38,7 @@ namespace FendeVex
 
 			LIB.DshInitTPORTG_INFO(ref portg_info, ACTION, PGROUP, PARA_COUNT);
 
-			LIB.DshPutTPORTG_INFO(ref portg_info, PARA_NAME, (System.UInt16)HSMS.ICODE_A,
+			LIB.DshPutTPORTG_INFO(ref portg_info, PARA_NAME, HSMS.ICODE_A,
 								  LIB.DshGetStrByteSize(PARA_VAL), PARA_VAL);
 
 			ei = API.DSH_EncodeS3F23(buf, BUFF_SIZE, ref portg_info, ref msg_size);

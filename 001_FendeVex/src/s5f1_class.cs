@@ -38,12 +38,12 @@ namespace FendeVex
 
             ret = API.DSH_EncodeS5F1(sml_data, BUFF_SIZE, ref info, ref SML_size);
 
-            if(ret==(int)INFO.EI_OK) { 
+            if(ret==INFO.EI_OK) { 
                 tmsg.length = SML_size;
 
                 ret = HSMS.D_SendRequest(comm_lib.dvno, ref tmsg, ref trid_send);
 
-                if (ret == (int)INFO.EI_OK)
+                if (ret == INFO.EI_OK)
                 {
                     disp_S5F1("S5F1 sent", ref info);
                 }
@@ -75,7 +75,7 @@ namespace FendeVex
 
             ret = API.DSH_DecodeS5F1(smsg.buffer, smsg.length, ref info);
 
-            if (ret == (int)INFO.EI_OK)
+            if (ret == INFO.EI_OK)
             {
                 disp_S5F1("S5F1 rcvd", ref info);
 
@@ -121,7 +121,7 @@ namespace FendeVex
 
             ret = API.DSH_DecodeS5F2(smsg.buffer, smsg.length, ref ack);
 
-            if (ret == (int)INFO.EI_OK)
+            if (ret == INFO.EI_OK)
             {
                 formMain.OutLog("----- S5F2 rcvd");
 

@@ -30,12 +30,12 @@ namespace FendeVex
 
             ret = API.DSH_EncodeS6F19(sml_data, BUFF_SIZE, 100, ref SML_size);
 
-            if(ret==(int)INFO.EI_OK) { 
+            if(ret==INFO.EI_OK) { 
                 tmsg.length = SML_size;
 
                 ret = HSMS.D_SendRequest(comm_lib.dvno, ref tmsg, ref trid_send);
 
-                if (ret == (int)INFO.EI_OK)
+                if (ret == INFO.EI_OK)
                 {
                     formMain.OutLog("----- S6F19 sent");
 
@@ -67,7 +67,7 @@ namespace FendeVex
 
             ret = API.DSH_DecodeS6F19(smsg.buffer, smsg.length, ref rpid);
 
-            if (ret == (int)INFO.EI_OK)
+            if (ret == INFO.EI_OK)
             {
                 formMain.OutLog("----- S6F19 rcvd");
 
@@ -111,7 +111,7 @@ namespace FendeVex
 
             ret = API.DSH_DecodeS6F20(smsg.buffer, smsg.length, ref info);
 
-            if (ret == (int)INFO.EI_OK)
+            if (ret == INFO.EI_OK)
             {
                 disp_S6F20("S6F20 rcvd", ref info);
 
@@ -137,13 +137,13 @@ namespace FendeVex
 
             CLOCK = DateTime.Now.ToString("yyyyMMddHHmmssff");
 
-            SyvoLinMsg.DshInitTS6F11_V_INFO(ref vinfo, 8192, (int)HSMS.ICODE_A, SyvoLinMsg.DshStrLen(CLOCK), CLOCK);
+            SyvoLinMsg.DshInitTS6F11_V_INFO(ref vinfo, 8192, HSMS.ICODE_A, SyvoLinMsg.DshStrLen(CLOCK), CLOCK);
             SyvoLinMsg.DshPutTS6F11_RP_INFO(ref info, ref vinfo);
             SyvoLinMsg.DshFreeTS6F11_V_INFO(ref vinfo);
 
             comm_lib.copy_int_to_ptr(c_icode, C_STATE);
 
-            SyvoLinMsg.DshInitTS6F11_V_INFO(ref vinfo, 8194, (int)HSMS.ICODE_B, 1, c_icode);
+            SyvoLinMsg.DshInitTS6F11_V_INFO(ref vinfo, 8194, HSMS.ICODE_B, 1, c_icode);
             SyvoLinMsg.DshPutTS6F11_RP_INFO(ref info, ref vinfo);
             SyvoLinMsg.DshFreeTS6F11_V_INFO(ref vinfo);
 
@@ -172,7 +172,7 @@ namespace FendeVex
                 {
                     vinfo = (INFO.TS6F11_V_INFO)Marshal.PtrToStructure(ps[i], typeof(INFO.TS6F11_V_INFO));
 
-                    if (vinfo.format == (int)HSMS.ICODE_L)
+                    if (vinfo.format == HSMS.ICODE_L)
                     {
                         formMain.OutLog("           " + (i + 1).ToString() + ". ICODE_L = " + vinfo.asize.ToString());
                         if (vinfo.asize > 0)
@@ -203,7 +203,7 @@ namespace FendeVex
             {
                 INFO.TS6F11_V_INFO vinfo = (INFO.TS6F11_V_INFO)Marshal.PtrToStructure(ps[i], typeof(INFO.TS6F11_V_INFO));
 
-                if (vinfo.format == (int)HSMS.ICODE_L)
+                if (vinfo.format == HSMS.ICODE_L)
                 {
                     formMain.OutLog("             " + (i + 1).ToString() + ". ICODE_L = " + vinfo.asize.ToString());
                     if(vinfo.asize > 0) 

@@ -156,7 +156,7 @@ namespace FendeVex
 			int	ei;
 			int	ack = 0;
 			
-			ei = API.DSH_DecodeS6F2(smsg.buffer, (int)smsg.length, ref ack);
+			ei = API.DSH_DecodeS6F2(smsg.buffer, smsg.length, ref ack);
 			if (ei == 0) {
 				formMain.OutLog("      ack  = " + ack.ToString());
 			}

@@ -22,7 +22,7 @@ namespace FendeVex
 
             comm_lib.set_dshmsg(ref dmsg, 7, 19, 1, smsg, BUFF_SIZE);
 
-            ret = (int)API.DSH_EncodeS7F19(smsg, BUFF_SIZE, ref mlen);
+            ret = API.DSH_EncodeS7F19(smsg, BUFF_SIZE, ref mlen);
             if (ret == 0)
             {
                 dmsg.length = mlen;
@@ -46,7 +46,7 @@ namespace FendeVex
             int ret;
             int mlen = 0;
 
-            ret = (int)API.DSH_DecodeS7F19(smsg.buffer, smsg.length);
+            ret = API.DSH_DecodeS7F19(smsg.buffer, smsg.length);
             formMain.OutLog("----- S7F19 rcvd");
 
             DSHMSG dmsg = new DSHMSG();
@@ -81,7 +81,7 @@ namespace FendeVex
 
             INFO.TPPID_LIST ppidlist = new INFO.TPPID_LIST();
 
-            ret = (int)API.DSH_DecodeS7F20(smsg.buffer, smsg.length, ref ppidlist);
+            ret = API.DSH_DecodeS7F20(smsg.buffer, smsg.length, ref ppidlist);
             if (ret == 0)
                 disp_TPPID_LIST("S7F20 rcvd", ref ppidlist);
             else

@@ -111,7 +111,7 @@ namespace FendeVex
 
             API.DSH_EncodeS7F24(buffer, BUFF_SIZE, ack, ref outlen);
 
-            smsg_send.length = (int)outlen;
+            smsg_send.length = outlen;
             rc = HSMS.D_SendResponse(ref smsg_send, trid);
 
             formMain.OutLog("----- S7F24 sent");

@@ -13,7 +13,7 @@ namespace FendeVex
         private static int totsmp = 9;
         private static int repgsz = 3;
         private static int SV_COUNT = 2;
-        private static uint[] svid_list = new uint[] { 8193, 8194 };
+        private static uint[] svid_list = new uint[] { eng_id.SV_CommunicationState, eng_id.SV_ControlState };
         private static int ACK = 0;
         private static int NAK = 1;
         public static int send_req()
@@ -724,13 +724,13 @@ namespace FendeVex
 
             // vid=8192 - clock
             CLOCK = DateTime.Now.ToString("yyyyMMddHHmmssff");
-            LIB.DshInitTS6F11_V_INFO(ref v_info, 8192, 16, LIB.DshStrLen(CLOCK), CLOCK);
+            LIB.DshInitTS6F11_V_INFO(ref v_info, eng_id.SV_Clock, 16, LIB.DshStrLen(CLOCK), CLOCK);
             LIB.DshPutTS6F11_RP_INFO(ref rp_info, ref v_info);
             LIB.DshFreeTS6F11_V_INFO(ref v_info);
 
             // vid=8194 - c_state
             comm_lib.copy_int_to_ptr(link, C_STATE);
-            LIB.DshInitTS6F11_V_INFO(ref v_info, 8194, 42, 1, link);
+            LIB.DshInitTS6F11_V_INFO(ref v_info, eng_id.SV_ControlState, 42, 1, link);
             LIB.DshPutTS6F11_RP_INFO(ref rp_info, ref v_info);
             LIB.DshFreeTS6F11_V_INFO(ref v_info);
 

@@ -8,7 +8,7 @@ namespace FendeVex
         private const int BUFF_SIZE= 4096;
         private static int trid_send = 0;
         private static int SV_COUNT = 3;
-        private static UInt32[] svid_list = new UInt32[] { 8192, 8193, 8194 };
+        private static UInt32[] svid_list = new UInt32[] { eng_id.SV_Clock, eng_id.SV_CommunicationState, eng_id.SV_ControlState };
         private static string VAL_SV_Clock = "2013070610000023";
         private static int VAL_SV_CommunicationState = 5;
         private static UInt16 VAL_SV_ControlState = 1;

@@ -114,7 +114,7 @@ namespace FendeVex
 
             CLOCK = System.DateTime.Now.ToString("yyyyMMddHHmmssff");
 
-            LIB.DshInitTS6F11_V_INFO(ref v_info, 0x2000, 16, LIB.DshStrLen(CLOCK), CLOCK);
+            LIB.DshInitTS6F11_V_INFO(ref v_info, eng_id.SV_Clock, 16, LIB.DshStrLen(CLOCK), CLOCK);
             LIB.DshPutTS6F11_RP_INFO(ref rp_info, ref v_info);
             LIB.DshFreeTS6F11_V_INFO(ref v_info);
 

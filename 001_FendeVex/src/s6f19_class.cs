@@ -137,13 +137,13 @@ namespace FendeVex
 
             CLOCK = DateTime.Now.ToString("yyyyMMddHHmmssff");
 
-            SyvoLinMsg.DshInitTS6F11_V_INFO(ref vinfo, 8192, HSMS.ICODE_A, SyvoLinMsg.DshStrLen(CLOCK), CLOCK);
+            SyvoLinMsg.DshInitTS6F11_V_INFO(ref vinfo, eng_id.SV_Clock, HSMS.ICODE_A, SyvoLinMsg.DshStrLen(CLOCK), CLOCK);
             SyvoLinMsg.DshPutTS6F11_RP_INFO(ref info, ref vinfo);
             SyvoLinMsg.DshFreeTS6F11_V_INFO(ref vinfo);
 
             comm_lib.copy_int_to_ptr(c_icode, C_STATE);
 
-            SyvoLinMsg.DshInitTS6F11_V_INFO(ref vinfo, 8194, HSMS.ICODE_B, 1, c_icode);
+            SyvoLinMsg.DshInitTS6F11_V_INFO(ref vinfo, eng_id.SV_ControlState, HSMS.ICODE_B, 1, c_icode);
             SyvoLinMsg.DshPutTS6F11_RP_INFO(ref info, ref vinfo);
             SyvoLinMsg.DshFreeTS6F11_V_INFO(ref vinfo);
 

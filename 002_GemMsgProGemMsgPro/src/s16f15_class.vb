@@ -38,7 +38,7 @@ Class s16f15_class
 	' Date			Who		Comment
 	'****************************************************************************
 	Public Shared Function send_req() As Integer
-		Dim buff_Renamed As IntPtr
+		Dim buff As IntPtr
 		Dim ret As Integer
 		Dim prj_list As TPRJ_LIST
 		Dim info As TPRJ_INFO
@@ -48,9 +48,9 @@ Class s16f15_class
 
 		' The encoder writes into this 4096-byte buffer and smsg points at it, so the buffer is
 		' freed only at the end, after the send call has returned.
-		buff_Renamed = Marshal.AllocCoTaskMem(BUFF_SIZE)
+		buff = Marshal.AllocCoTaskMem(BUFF_SIZE)
 		' Stream 16, function 15. Requests in these files pass 1 here and replies pass 0.
-		set_dshmsg(smsg, 16, 15, 1, buff_Renamed, BUFF_SIZE)	' make header
+		set_dshmsg(smsg, 16, 15, 1, buff, BUFF_SIZE)	' make header
 		prj_list = New TPRJ_LIST()
 		' One job goes into the list, matching the single Put below.
 		[LIB].DshInitTPRJ_LIST(prj_list, 1)
@@ -62,7 +62,7 @@ Class s16f15_class
 		' logged and freed.
 		[LIB].DshFreeTPRJ_INFO(info)
 
-		ret = API.DSH_EncodeS16F15(buff_Renamed, BUFF_SIZE, prj_list, bufflen)
+		ret = API.DSH_EncodeS16F15(buff, BUFF_SIZE, prj_list, bufflen)
 		If (ret = 0) Then
 			' encode success
 			smsg.length = bufflen
@@ -83,7 +83,7 @@ Class s16f15_class
 		' These frees run on every path, once encode and send are done with the list and the
 		' buffer.
 		[LIB].DshFreeTPRJ_LIST(prj_list)
-		Marshal.FreeCoTaskMem(buff_Renamed)
+		Marshal.FreeCoTaskMem(buff)
 		Return ret
 	End Function
 
@@ -106,7 +106,7 @@ Class s16f15_class
 		Dim err_info As TPRJ_ERR_INFO
 		Dim bufflen As Integer = 0
 		Dim ack_code As Integer
-		Dim buff_Renamed As IntPtr
+		Dim buff As IntPtr
 
 		' Decode Received S16F15
 		prj_list = New TPRJ_LIST()
@@ -123,8 +123,8 @@ Class s16f15_class
 		' Make S16F16
 		err_info = New TPRJ_ERR_INFO()
 		Dim res_smsg As New DSHMSG()
-		buff_Renamed = Marshal.AllocCoTaskMem(BUFF_SIZE)
-		set_dshmsg(res_smsg, 16, 16, 0, buff_Renamed, BUFF_SIZE)
+		buff = Marshal.AllocCoTaskMem(BUFF_SIZE)
+		set_dshmsg(res_smsg, 16, 16, 0, buff, BUFF_SIZE)
 		' The reply carries ack_code, and the two fixed errors put right after this call.
 		[LIB].DshInitTPRJ_ERR_INFO(err_info, 1, ack_code, 2)
 		[LIB].DshPutTPRJ_ERR_INFO(err_info, ERR1_CODE, ERR1_TEXT)
@@ -142,7 +142,7 @@ Class s16f15_class
 			Next
 		End If
 		' bufflen is set by the encoder and becomes the reply length.
-		API.DSH_EncodeS16F16(buff_Renamed, BUFF_SIZE, err_info, bufflen)
+		API.DSH_EncodeS16F16(buff, BUFF_SIZE, err_info, bufflen)
 		res_smsg.length = bufflen
 		ret = HSMS.D_SendResponse(res_smsg, trid)
 		' Logged after the send, whatever its result.
@@ -150,7 +150,7 @@ Class s16f15_class
 
 		' The decoded prj_list is freed here, along with the reply buffer and the error info.
 		[LIB].DshFreeTPRJ_LIST(prj_list)
-		Marshal.FreeCoTaskMem(buff_Renamed)
+		Marshal.FreeCoTaskMem(buff)
 		[LIB].DshFreeTPRJ_ERR_INFO(err_info)
 		Return ret
 	End Function

@@ -26,15 +26,15 @@ Class s16f17_class
 	' Date			Who		Comment
 	'****************************************************************************
 	Shared Function send_req() As Integer
-		Dim buff_Renamed As IntPtr
+		Dim buff As IntPtr
 		Dim ret As Integer
 		Dim bufflen As Integer = 0
 		Dim deq_info As TPRJ_DEQ_INFO
 		Dim smsg As New DSHMSG
 
 		' This buffer backs smsg until the send returns, and is freed at the end of the method.
-		buff_Renamed = Marshal.AllocCoTaskMem(BUFF_SIZE)
-		set_dshmsg(smsg, 16, 17, 1, buff_Renamed, BUFF_SIZE)	' make header
+		buff = Marshal.AllocCoTaskMem(BUFF_SIZE)
+		set_dshmsg(smsg, 16, 17, 1, buff, BUFF_SIZE)	' make header
 
 		' Make OUT Message
 		deq_info = New TPRJ_DEQ_INFO()
@@ -44,7 +44,7 @@ Class s16f17_class
 		[LIB].DshPutTPRJ_DEQ_INFO(deq_info, PRJID2)
 
 		' Encode S16F17
-		ret = API.DSH_EncodeS16F17(buff_Renamed, BUFF_SIZE, deq_info, bufflen)
+		ret = API.DSH_EncodeS16F17(buff, BUFF_SIZE, deq_info, bufflen)
 		If (ret = 0) Then
 			smsg.length = bufflen
 			ret = HSMS.D_SendRequest(comm_lib.dvno, smsg, trid_send)
@@ -58,7 +58,7 @@ Class s16f17_class
 			Call formMain.OutLog("    S16F17 Send - Encode Error")
 		End If
 
-		Marshal.FreeCoTaskMem(buff_Renamed)
+		Marshal.FreeCoTaskMem(buff)
 		Return ret
 	End Function
 
@@ -76,7 +76,7 @@ Class s16f17_class
 		' Always answers with S16F18: PJACK (0) after a good decode, PJNAK (1) otherwise. Returns
 		' the send result, not the decode result.
 		Dim ack As Integer
-		Dim buff_Renamed As IntPtr
+		Dim buff As IntPtr
 		Dim ret As Integer
 		Dim err_info As TPRJ_ERR_INFO
 		Dim bufflen As Integer = 0
@@ -97,8 +97,8 @@ Class s16f17_class
 		' Make S16F18
 		err_info = New TPRJ_ERR_INFO()
 		Dim res_smsg As New DSHMSG()
-		buff_Renamed = Marshal.AllocCoTaskMem(BUFF_SIZE)
-		set_dshmsg(res_smsg, 16, 18, 0, buff_Renamed, BUFF_SIZE)
+		buff = Marshal.AllocCoTaskMem(BUFF_SIZE)
+		set_dshmsg(res_smsg, 16, 18, 0, buff, BUFF_SIZE)
 		' The reply's job count is taken from the request, and every requested ID is put below, so
 		' the reply names the same jobs.
 		[LIB].DshInitTPRJ_ERR_INFO(err_info, deq_info.prj_count, ack, 2)
@@ -115,12 +115,12 @@ Class s16f17_class
 		End If
 
 		' bufflen is set by the encoder and becomes the reply length.
-		API.DSH_EncodeS16F18(buff_Renamed, BUFF_SIZE, err_info, bufflen)
+		API.DSH_EncodeS16F18(buff, BUFF_SIZE, err_info, bufflen)
 		res_smsg.length = bufflen
 		ret = HSMS.D_SendResponse(res_smsg, trid)
 		disp_TPRJ_ERR_INFO("S16F18 sent", err_info)
 
-		Marshal.FreeCoTaskMem(buff_Renamed)
+		Marshal.FreeCoTaskMem(buff)
 		[LIB].DshFreeTPRJ_ERR_INFO(err_info)
 		Return ret
 	End Function

@@ -59,7 +59,7 @@ Class s16f19_class
 	' Date			Who		Comment
 	'****************************************************************************
 	Public Shared Function recv_req(ByRef smsg As DSHMSG, ByVal trid As Integer) As Integer
-		Dim buff_Renamed As IntPtr
+		Dim buff As IntPtr
 		Dim ret As Integer
 		Dim bufflen As Integer = 0
 
@@ -75,20 +75,20 @@ Class s16f19_class
 		' Make S16F20
 		Dim list As TPRJ_STATE_LIST = New TPRJ_STATE_LIST()
 		Dim res_smsg As New DSHMSG()
-		buff_Renamed = Marshal.AllocCoTaskMem(BUFF_SIZE)
-		set_dshmsg(res_smsg, 16, 20, 0, buff_Renamed, BUFF_SIZE)	' make header
+		buff = Marshal.AllocCoTaskMem(BUFF_SIZE)
+		set_dshmsg(res_smsg, 16, 20, 0, buff, BUFF_SIZE)	' make header
 		' Two jobs are put right after this, each ID with its state value.
 		[LIB].DshInitTPRJ_STATE_LIST(list, 2)
 		[LIB].DshPutTPRJ_STATE_LIST(list, PRJID1, PRJ_STAT1)
 		[LIB].DshPutTPRJ_STATE_LIST(list, PRJID2, PRJ_STAT2)
 
-		API.DSH_EncodeS16F20(buff_Renamed, BUFF_SIZE, list, bufflen)
+		API.DSH_EncodeS16F20(buff, BUFF_SIZE, list, bufflen)
 		res_smsg.length = bufflen
 		' This send result is what gets returned, not the decode result.
 		ret = HSMS.D_SendResponse(res_smsg, trid)
 		disp_TPRJ_STATE("S16F20 sent", list)
 
-		Marshal.FreeCoTaskMem(buff_Renamed)
+		Marshal.FreeCoTaskMem(buff)
 		[LIB].DshFreeTPRJ_STATE_LIST(list)
 
 		Return ret

@@ -55,7 +55,7 @@ Class s16f21_class
 	' Date			Who		Comment
 	'****************************************************************************
 	Public Shared Function recv_req(ByRef smsg As DSHMSG, ByVal trid As Integer) As Integer
-		Dim buff_Renamed As IntPtr
+		Dim buff As IntPtr
 		Dim ret As Integer
 		Dim bufflen As Integer = 0
 
@@ -70,18 +70,18 @@ Class s16f21_class
 
 		' Make S16F22
 		Dim res_smsg As New DSHMSG()
-		buff_Renamed = Marshal.AllocCoTaskMem(BUFF_SIZE)
-		set_dshmsg(res_smsg, 16, 22, 0, buff_Renamed, BUFF_SIZE)	' make header
+		buff = Marshal.AllocCoTaskMem(BUFF_SIZE)
+		set_dshmsg(res_smsg, 16, 22, 0, buff, BUFF_SIZE)	' make header
 
 		' Reports the fixed space value. The bufflen set here becomes the reply length.
-		API.DSH_EncodeS16F22(buff_Renamed, BUFF_SIZE, PRJOBSPACE, bufflen)
+		API.DSH_EncodeS16F22(buff, BUFF_SIZE, PRJOBSPACE, bufflen)
 		res_smsg.length = bufflen
 		' This send result is what gets returned, not the decode result.
 		ret = HSMS.D_SendResponse(res_smsg, trid)
 		formMain.OutLog("----- S16F22 sent")
 		formMain.OutLog("      space  = " & PRJOBSPACE.ToString)
 
-		Marshal.FreeCoTaskMem(buff_Renamed)
+		Marshal.FreeCoTaskMem(buff)
 
 		Return ret
 	End Function

@@ -55,7 +55,7 @@ Public NotInheritable Class LinkFixture
     End Function
 
     ' a folder (with a copy of the programs' files where program is set) and a comm.def for one side
-    Private Function NewDir(ByVal name As String, ByVal side As String, ByVal program As Boolean) As String
+    Public Function NewDir(ByVal name As String, ByVal side As String, ByVal program As Boolean) As String
         Dim d As String = Path.Combine(Path.GetTempPath(), "gemmsgpro-" + Guid.NewGuid().ToString("N").Substring(0, 8), name)
         Directory.CreateDirectory(d)
         If program Then

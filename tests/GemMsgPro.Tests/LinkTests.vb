@@ -41,7 +41,8 @@ Public Class LinkTests
     <Fact>
     Public Async Function ClosingAfterAFailedStartEndsTheProgram() As Task
         Assert.True(f.CloseForm(), "the closed program's UI thread goes on")
-        Dim d As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "gemmsgpro-" + Guid.NewGuid().ToString("N").Substring(0, 8))).FullName
+        Dim d As String = f.NewDir("nodef", "active", False)
+        File.Delete(Path.Combine(d, "comm.def"))
         Directory.SetCurrentDirectory(d)
         Dim start As Task = Task.Run(AddressOf f.StartForm)
         Dim box As Form = Nothing

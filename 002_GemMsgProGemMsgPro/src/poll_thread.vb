@@ -12,7 +12,7 @@ Public Class poll_thread
     ''' Unmanaged receive buffer of 64 KB. It is allocated in New and freed by thread_poll when its
     ''' loop ends.
     ''' </summary>
-    Private Shared poll_buff As IntPtr
+    Private poll_buff As IntPtr
 
     ''' <summary>
     ''' Request keys are built the same way as sf in AnalizePollResult, as stream*256 plus function,
@@ -142,15 +142,14 @@ Public Class poll_thread
     Const X_S16F28 As Integer = 3072 + 1024 + 28
 
     ''' <summary>
-    ''' Shared, so stop_poll on any instance also ends the loop of every other instance.
+    ''' Per instance, so stop_poll ends only the loop of this instance.
     ''' </summary>
-    Private Shared abort_flag As Integer = 0    'thread stop signal  0: run, 1:stop
+    Private abort_flag As Integer = 0    'thread stop signal  0: run, 1:stop
 
     Sub New(ByVal dvno As Integer)
 
         Me.dvno = dvno
-        ' The shared flag is cleared before the thread starts, so the new loop runs even after an
-        ' earlier stop_poll.
+        ' The flag is cleared before the thread starts, so the new loop runs.
         abort_flag = 0
         poll_buff = Marshal.AllocCoTaskMem(1024 * 64)
 
@@ -225,7 +224,7 @@ Public Class poll_thread
         Select Case ei
 
             Case 1
-                ' Every received message reuses the one shared block. A handler that wants the
+                ' Every received message reuses this instance's one block. A handler that wants the
                 ' data after its call returns must copy it out first, because the next receive
                 ' overwrites it.
                 smsg.buffer = poll_buff

@@ -68,6 +68,17 @@ Public Class LinkTests
         LinkFixture.WaitLog(f.PeerLog, "!! ○ HSMS selected", from)
     End Function
 
+    ' A second poll thread, started and stopped, leaves the program's own one polling.
+    <Fact>
+    Public Sub StoppingASecondPollThreadLeavesTheProgramPolling()
+        Dim extra As New GemMsgPro.GemMsgPro.poll_thread(FendeVex.comm_lib.dvno)
+        extra.stop_poll()
+        Thread.Sleep(500)
+        Dim from As Integer = LinkFixture.Read(f.Log).Length
+        f.Click("btnS1F15")
+        LinkFixture.WaitLog(f.Log, "----- S1F16 rcvd ei = 0", from)
+    End Sub
+
     <Fact>
     Public Sub SideMenuMovesTheChecksAndGetSideFollows()
         Dim eq As ToolStripMenuItem = f.Control(Of ToolStripMenuItem)("menuEQ")

@@ -340,6 +340,11 @@ int DSH_DecodeS10F1(const void *buffer, int msg_len, int *tid, char *text, int t
 	return dec_tid_text(buffer, msg_len, tid, text, text_len);
 }
 
+int DSH_EncodeS10F2(void *buffer, int buff_size, int ack, int *msg_len)
+{
+	return sx_enc_num(buffer, buff_size, ICODE_B, ack, msg_len);
+}
+
 int DSH_DecodeS10F2(const void *buffer, int msg_len, int *ack)
 {
 	return sx_dec_num(buffer, msg_len, -1, ack);

@@ -90,7 +90,7 @@ Class s10f1_class
         Dim smsg_ack As New DSHMSG
         sptr = Marshal.AllocCoTaskMem(BUFF_SIZE)
         set_dshmsg(smsg_ack, 10, 2, 0, sptr, BUFF_SIZE)
-        API.DSH_EncodeS10F4(sptr, BUFF_SIZE, ack_code, send_len)
+        API.DSH_EncodeS10F2(sptr, BUFF_SIZE, ack_code, send_len)
         smsg_ack.length = send_len
         ' From here ret holds only the send result; a decode failure shows only as NAK.
         ret = HSMS.D_SendResponse(smsg_ack, trid)

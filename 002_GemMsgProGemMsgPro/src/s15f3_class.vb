@@ -156,6 +156,7 @@ Class s15f3_class
         If ret = 0 Then
             ' HSMS Response ( 15, 4) Receive
             disp_TRCP_ERR("S15F4 rcvd", ertp)
+            DshFreeTRCP_ERR_INFO(ertp)
         Else
             OutLog("----- S15F4 rcvd")
             OutLog("      DSH_DecodeS15F4()")
@@ -172,6 +173,7 @@ Class s15f3_class
         OutLog("----- " & Convert.ToString(title))
         OutLog("    rmnsspec     = " & Convert.ToString(spec))
         OutLog("    rmnscmd      = " & cmd.ToString)
+        Marshal.FreeCoTaskMem(namelabel)
     End Sub
 
     ''' <summary>

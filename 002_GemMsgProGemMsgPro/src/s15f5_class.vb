@@ -171,6 +171,7 @@ Class s15f5_class
         OutLog("----- " & Convert.ToString(title))
         OutLog("    rmnsspec     = " & Convert.ToString(spec))
         OutLog("    rmnsrmnewns  = " & Convert.ToString(rmnsrmnewns))
+        Marshal.FreeCoTaskMem(namelabel)
     End Sub
 
     ''' <summary>

@@ -95,6 +95,7 @@ Class s15f9_class
         decode_err = DSH_DecodeS15F10(smsg.buffer, smsg.length, erinfo)
         If decode_err = 0 Then
             disp_TRCP_ERR("S15F10 rcvd", erinfo)
+            DshFreeTRCP_S15F10_INFO(erinfo)
         Else
             Call formMain.OutLog("----- S15F10 rcvd")
             Call formMain.OutLog("      DSH_DecodeS15F10() error")

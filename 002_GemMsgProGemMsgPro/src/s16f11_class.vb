@@ -113,6 +113,7 @@ Class s16f11_class
             Call formMain.OutLog("----- S16F12 rcvd")
             Call formMain.OutLog("      DSH_DecodeS16F11()")
         End If
+        DshFreeTPRJ_ERR_INFO(erinfo)
         Return decode_err
     End Function
 

@@ -268,6 +268,18 @@ namespace FendeVex
             info.cp_info = S10S16.Move(ref para);
         }
 
+        public static void DshFreeTCJ_CMD_INFO(ref TCJ_CMD_INFO info)
+        {
+            DshFreePtr(ref info.ctljobid);
+            if (info.cp_info != IntPtr.Zero)
+            {
+                TCMD_PARA para = (TCMD_PARA)Marshal.PtrToStructure(info.cp_info, typeof(TCMD_PARA));
+                DshFreePtr(ref para.cpname);
+                DshFreePtr(ref para.cpval);
+            }
+            DshFreePtr(ref info.cp_info);
+        }
+
         /// err_info: one TERR_INFO when count > 0, else zero
         public static void DshInitTCJ_CMD_ERR_INFO(ref TCJ_CMD_ERR_INFO info, int acka, int count, int errcode, string errtext)
         {

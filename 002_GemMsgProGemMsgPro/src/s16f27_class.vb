@@ -101,6 +101,7 @@ Class s16f27_class
 
         ' Freed only after D_SendRequest has returned; buffp must not be used after this.
         Marshal.FreeCoTaskMem(buffp)
+        DshFreeTCJ_CMD_INFO(info)
 
         Return ei
 

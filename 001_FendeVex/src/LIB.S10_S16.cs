@@ -321,6 +321,13 @@ namespace FendeVex
             DshAddListItem(ref info.cp_count, ref info.cp_list, S10S16.Para(cpname, fmt, size, value));
         }
 
+        public static void DshFreeTPRJ_CMD_INFO(ref TPRJ_CMD_INFO info)
+        {
+            DshFreePtr(ref info.prjobid);
+            DshFreePtr(ref info.cmd);
+            DshFreeList<TRCP_PARA>(ref info.cp_count, ref info.cp_list, S10S16.FreePara);
+        }
+
         /// prjobid: a string the caller holds (copied)
         public static void DshInitTPRJ_CMD_ERR_INFO(ref TPRJ_CMD_ERR_INFO info, IntPtr prjobid, int acka, int count)
         {

@@ -104,6 +104,7 @@ Class s16f5_class
 
         ' Freed only after D_SendRequest has returned, on both the success and the error path.
         Marshal.FreeCoTaskMem(buffp)
+        DshFreeTPRJ_CMD_INFO(info)
 
         Return ei
 

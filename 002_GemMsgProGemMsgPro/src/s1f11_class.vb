@@ -207,6 +207,8 @@ Class s1f11_class
 
             disp_v_name_list("S1F12 rcvd", name_list)
 
+            DshFreeTSV_NAME_LIST(name_list)
+
 
         End If
 

@@ -61,6 +61,8 @@ Public Class s1f13_class
             formMain.OutLog("      DSH_EncodeS1F13_ToHost() or DSH_EncodeS1F13_ToQ() error")
         End If
 
+        Marshal.FreeCoTaskMem(buffp)
+
         Return ei
 
     End Function
@@ -169,9 +171,11 @@ Public Class s1f13_class
             ei = DSH_DecodeS1F14_FromEQ(smsg.buffer, smsg.length, ack_code, buffp1, buffp2)
 
 
-            formMain.OutLog("      ack     = " & ack_code.ToString())
-            formMain.OutLog("      mdln    = " & Marshal.PtrToStringAnsi(buffp1))
-            formMain.OutLog("      softrev = " & Marshal.PtrToStringAnsi(buffp2))
+            If ei = EI_OK Then
+                formMain.OutLog("      ack     = " & ack_code.ToString())
+                formMain.OutLog("      mdln    = " & Marshal.PtrToStringAnsi(buffp1))
+                formMain.OutLog("      softrev = " & Marshal.PtrToStringAnsi(buffp2))
+            End If
 
         End If
 

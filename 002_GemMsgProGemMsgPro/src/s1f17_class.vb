@@ -54,6 +54,7 @@ Public Class s1f17_class
 
         ' The encode status is replaced by the send status here.
         ei = D_SendResponse(rmsg, trid)
+        Marshal.FreeCoTaskMem(buffp)
         formMain.OutLog("----- S1F18 sent ei = " & ei.ToString())
         formMain.OutLog("      ACK  = " & ACK.ToString())
 

@@ -63,6 +63,7 @@ Public Class s1f1_class
         ' The reply is sent whatever the encode step returned; the value returned is the send
         ' status.
         ei = D_SendResponse(rmsg, trid)
+        Marshal.FreeCoTaskMem(buffp)
         formMain.OutLog("----- S1F2 sent ei = " & ei.ToString())
 
         Return ei
@@ -78,6 +79,8 @@ Public Class s1f1_class
         ' Each 32-byte buffer receives one string from DSH_DecodeS1F2_FromEQ: MDLN and SOFTREV.
         Dim buffp1 As IntPtr = Marshal.AllocCoTaskMem(32)
         Dim buffp2 As IntPtr = Marshal.AllocCoTaskMem(32)
+        Marshal.WriteByte(buffp1, 0)
+        Marshal.WriteByte(buffp2, 0)
 
 
         If formMain.get_side() = 0 Then

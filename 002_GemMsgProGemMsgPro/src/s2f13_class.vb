@@ -133,6 +133,7 @@ Friend Class s2f13_class
         ei = API.DSH_DecodeS2F14(smsg.buffer, smsg.length, var_list)
         If ei = 0 Then
             disp_v_value_list("S2F14 rcvd", var_list)
+            [LIB].DshFreeTV_VALUE_LIST(var_list)
         Else
             formMain.OutLog("----- S2F14 rcvd ei = " & ei.ToString())
         End If

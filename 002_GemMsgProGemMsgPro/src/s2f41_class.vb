@@ -94,6 +94,7 @@ Friend Class s2f41_class
         dwRc = DSH_DecodeS2F41(smsg.buffer, smsg.length, info)
         If dwRc = 0 Then
             disp_S2F41("S2F41 rcvd", info)
+            DshFreeTRCMD_INFO(info)
             val = ACK
         Else
             formMain.OutLog("----- S2F41 rcvd")
@@ -132,6 +133,7 @@ Friend Class s2f41_class
         dwRc = DSH_DecodeS2F42(smsg.buffer, smsg.length, erinfo)
         If dwRc = 0 Then
             disp_TRCMD_ERR("S2F42 rcvd", erinfo)
+            DshFreeTRCMD_HERR_INFO(erinfo)
         Else
             formMain.OutLog("----- S2F42 rcvd")
             formMain.OutLog("      DSH_DecodeS2F42()")

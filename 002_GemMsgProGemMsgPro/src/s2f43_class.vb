@@ -82,6 +82,7 @@ Friend Class s2f43_class
         dwRc = DSH_DecodeS2F43(smsg.buffer, smsg.length, spools_info)
         If dwRc = 0 Then
             disp_S2F43("S2F43 rcvd", spools_info)
+            DshFreeTSPOOL_INFO(spools_info)
         Else
             formMain.OutLog("----- S2F43 rcvd")
             formMain.OutLog("      DSH_DecodeS2F43() error")
@@ -131,6 +132,7 @@ Friend Class s2f43_class
         dwRc = DSH_DecodeS2F44(smsg.buffer, smsg.length, erinfo)
         If dwRc = 0 Then
             disp_TRCMD_ERR("S2F44 rcvd", erinfo)
+            DshFreeTSPOOL_ERR_INFO(erinfo)
         Else
             formMain.OutLog("----- S2F44 rcvd")
             formMain.OutLog("      DSH_DecodeS2F44()")

@@ -87,6 +87,8 @@ Friend Class s2f45_class
         End If
 
         Marshal.FreeCoTaskMem(buf)
+        Marshal.FreeCoTaskMem(LowerBuf)
+        Marshal.FreeCoTaskMem(UpperBuf)
         DshFreeTLIMIT_LIST(list_info)
 
         Return dwRc
@@ -108,6 +110,7 @@ Friend Class s2f45_class
         dwRc = DSH_DecodeS2F45(smsg.buffer, smsg.length, list_info)
         If dwRc = 0 Then
             disp_S2F45("S2F45 rcvd", list_info)
+            DshFreeTLIMIT_LIST(list_info)
         Else
             formMain.OutLog("----- S2F45 rcvd")
             formMain.OutLog("      DSH_DecodeS2F45() error")
@@ -154,6 +157,7 @@ Friend Class s2f45_class
         dwRc = DSH_DecodeS2F46(smsg.buffer, smsg.length, erlist)
         If dwRc = 0 Then
             disp_TLIMIT_ERR("S2F46 rcvd", erlist)
+            DshFreeTLIMIT_ERR_LIST(erlist)
         Else
             formMain.OutLog("----- S2F46 rcvd")
             formMain.OutLog("      DSH_DecodeS2F46()")

@@ -115,6 +115,7 @@ Class s3f23_class
 
         System.Runtime.InteropServices.Marshal.FreeCoTaskMem(bp)
         [LIB].DshFreeTCACT_ERR_INFO(info)
+        [LIB].DshFreeTPORTG_INFO(err_info)
 
         recv_req = rtn
     End Function
@@ -131,6 +132,8 @@ Class s3f23_class
             formMain.OutLog("----- S3F24 rcvd")
             formMain.OutLog("      DSH_DecodeS3F23()")
         End If
+
+        [LIB].DshFreeTCACT_ERR_INFO(info)
 
         recv_rsp = rtn
     End Function

@@ -92,6 +92,7 @@ Class s3f25_class
             formMain.OutLog("      DSH_DecodeS3F25() error")
             rsp_caack = CANAK
         End If
+        [LIB].DshFreeTPORT_INFO(err_info)
 
         info = New TCACT_ERR_INFO
         Dim rsp_smsg As New DSHMSG
@@ -128,6 +129,7 @@ Class s3f25_class
             formMain.OutLog("----- S3F26 rcvd")
             formMain.OutLog("      DSH_DecodeS3F25()")
         End If
+        [LIB].DshFreeTCACT_ERR_INFO(info)
 
         recv_rsp = rtn
 

@@ -108,6 +108,9 @@ Class s3f27_class
 
         System.Runtime.InteropServices.Marshal.FreeCoTaskMem(bp)
         [LIB].DshFreeTACCESS_ERR_INFO(info)
+        If rtn_dec = 0 Then
+            [LIB].DshFreeTACCESS_INFO(err_info)
+        End If
 
         recv_req = rtn
 

@@ -106,7 +106,6 @@ Class s6f1_class
                 Call OutLog("      DSH_EncodeS6F2() error")
 
             End If
-            Call DshFreeTTRACE_DATA(info)
         Else
             Call OutLog("      DSH_DecodeS6F1() error")
             ' On a decode failure the NAK reply is still encoded and sent. The returned ei is the

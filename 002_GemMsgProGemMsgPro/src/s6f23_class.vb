@@ -28,6 +28,7 @@ Public Class s6f23_class
         ei = DSH_EncodeS6F23(p_buff, BUFF_SIZE, RSDC, msg_len)
         smsg.length = msg_len
         ei = D_SendRequest(dvno, smsg, trid_send)
+        Marshal.FreeCoTaskMem(p_buff)
         Call OutLog("----- S6F23 sent ei = " & ei.ToString)
         If ei = 0 Then
             Call OutLog("      rsdc  = " & RSDC.ToString)
@@ -66,6 +67,7 @@ Public Class s6f23_class
         rmsg.buffer = p_buff_svr
         rmsg.length = msg_len
         ei = D_SendResponse(rmsg, trid)
+        Marshal.FreeCoTaskMem(p_buff_svr)
         Call OutLog("----- S6F24 sent ei = " & ei.ToString)
         Call OutLog("      RSDA  = " & RSDA.ToString)
         '-------------------------------------------

@@ -87,6 +87,7 @@ Class s7f19_class
         If ei = 0 Then
             ' The log comes from the decoded list, so the count and IDs shown are those received.
             Call disp_TPPID_LIST("S7F20 rcvd", list)
+            Call DshFreeTPPID_LIST(list)
         Else
             Call OutLog("----- S7F20 rcvd")
             Call OutLog("      S7F20 decode error")

@@ -199,6 +199,10 @@ Friend Class s7f23_class
         ' Freed after the response has been sent and displayed.
         Marshal.FreeCoTaskMem(rbody)
         Marshal.FreeCoTaskMem(sbody)
+        Marshal.FreeCoTaskMem(ppid_ptr)
+        Marshal.FreeCoTaskMem(mdln_ptr)
+        Marshal.FreeCoTaskMem(softrev_ptr)
+        Marshal.FreeCoTaskMem(t_ptr)
 
         ' Returns the result of D_SendResponse, not the decode result.
         Return rtv
@@ -288,6 +292,7 @@ Friend Class s7f23_class
                     Next
                 End If
             Next
+            Marshal.FreeCoTaskMem(text_ptr)
         End If
 
     End Sub
@@ -340,6 +345,7 @@ Friend Class s7f23_class
                     Next
                 End If
             Next
+            Marshal.FreeCoTaskMem(text_ptr)
         End If
     End Sub
 

@@ -111,6 +111,7 @@ Class s7f23_class
             Call OutLog("      DSH_DecodeS7F23() error")
             rsp_ack = NAK
         End If
+        Call DshFreeTS7F23_INFO(info)
         '----------------------------------------------------------
         rmsg = New DSHMSG
         p_buff = Marshal.AllocCoTaskMem(BUFF_SIZE)

@@ -171,6 +171,8 @@ Friend Class s7f27_class
                 Call formMain.OutLog("           seq num  = " & cancel_info.seqnum.ToString)
                 Call formMain.OutLog("           errw7    = " & Marshal.PtrToStringAnsi(cancel_info.errw7))
             Next
+
+            Marshal.FreeCoTaskMem(text_ptr)
         End If
 
     End Sub

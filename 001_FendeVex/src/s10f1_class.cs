@@ -80,7 +80,7 @@ namespace FendeVex
             IntPtr buff = Marshal.AllocCoTaskMem(BUFF_SIZE);
             comm_lib.set_dshmsg(ref sm, 10, 2, 0, buff, BUFF_SIZE);
 
-            API.DSH_EncodeS10F4(buff, BUFF_SIZE, ack, ref size);
+            API.DSH_EncodeS10F2(buff, BUFF_SIZE, ack, ref size);
             sm.length = size;
             ei = HSMS.D_SendResponse(ref sm, trid);
 

@@ -108,6 +108,7 @@ namespace FendeVex
             if (ei == INFO.EI_OK)
             {
                 disp_TRCP_ERR("S15F4 rcvd", ref errlist);
+                LIB.DshFreeTRCP_ERR_INFO(ref errlist);
             }
             else
             {

@@ -116,6 +116,7 @@ namespace FendeVex
             if (rc == 0)
             {
                 disp_TRCP_ERR("S15F10 rcvd", ref rcpinfo);
+                LIB.DshFreeTRCP_S15F10_INFO(ref rcpinfo);
             }
             else
             {

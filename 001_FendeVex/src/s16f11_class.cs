@@ -140,6 +140,7 @@ namespace FendeVex {
                 formMain.OutLog("----- S16F12 rcvd");
                 formMain.OutLog("      DSH_DecodeS16F11()");
             }
+            LIB.DshFreeTPRJ_ERR_INFO(ref info);
 
             return ei;
         }

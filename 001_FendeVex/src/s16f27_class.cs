@@ -60,6 +60,7 @@ namespace FendeVex
 			
 			// Clear buffers 
 			Marshal.FreeCoTaskMem(buffer);
+			LIB.DshFreeTCJ_CMD_INFO(ref info);
 
 			return ei;
 		}

@@ -82,6 +82,7 @@ namespace FendeVex
             }
 
             Marshal.FreeCoTaskMem(buffp);
+            LIB.DshFreeTPRJ_CMD_INFO(ref info);
 
             return r;
         }

@@ -189,6 +189,8 @@ namespace FendeVex
                 formMain.OutLog("      DSH_EncodeS1F13_ToHost() or DSH_EncodeS1F13_ToQ() error");
             }
 
+            Marshal.FreeCoTaskMem(buff);
+
             return ei;
         }
         public static int recv_req(ref DSHMSG smsg, int trid)
@@ -267,9 +269,12 @@ namespace FendeVex
             {
                 ei = API.DSH_DecodeS1F14_FromEQ(smsg.buffer, smsg.length, ref ack, mdln, softrev);
 
-                formMain.OutLog("      ack     = " + ack.ToString());
-                formMain.OutLog("      mdln    = " + Marshal.PtrToStringAnsi(mdln));
-                formMain.OutLog("      softrev = " + Marshal.PtrToStringAnsi(softrev));
+                if (ei == 0)
+                {
+                    formMain.OutLog("      ack     = " + ack.ToString());
+                    formMain.OutLog("      mdln    = " + Marshal.PtrToStringAnsi(mdln));
+                    formMain.OutLog("      softrev = " + Marshal.PtrToStringAnsi(softrev));
+                }
             }
 
             formMain.OutLog("----- S1F14 rcvd ei = " + ei.ToString());

@@ -141,6 +141,7 @@ namespace FendeVex {
             ei = API.DSH_DecodeS1F12(smsg.buffer, smsg.length, ref list);
             if (ei == 0) {
                 disp_v_name_list("S1F12 rcvd", ref list);
+                LIB.DshFreeTSV_NAME_LIST(ref list);
             }
 
             formMain.OutLog("----- S1F12 rcvd ei = " + ei.ToString());

@@ -59,6 +59,7 @@ namespace FendeVex
 			msg.buffer = buff;
 			msg.length = one_cycle;
 			ei = HSMS.D_SendResponse(ref msg, trid);
+			Marshal.FreeCoTaskMem(buff);
 
 			formMain.OutLog("----- S1F16 sent ei = " + ei.ToString());
 			formMain.OutLog("      ACK  = " + (0).ToString());

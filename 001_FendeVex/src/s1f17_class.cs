@@ -46,6 +46,7 @@ namespace FendeVex
             outMsg.length = len;
 
             i = HSMS.D_SendResponse(ref outMsg, trid);
+            Marshal.FreeCoTaskMem(outBuff);
             formMain.OutLog("----- S1F18 sent ei = " + i.ToString());
             formMain.OutLog("      ACK  = " + ACK.ToString());
 

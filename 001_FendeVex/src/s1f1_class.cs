@@ -67,6 +67,8 @@ namespace FendeVex
 
 			IntPtr mdln_buf = Marshal.AllocCoTaskMem(32);
 			IntPtr softrev_buf = Marshal.AllocCoTaskMem(32);
+			Marshal.WriteByte(mdln_buf, 0);
+			Marshal.WriteByte(softrev_buf, 0);
 
 			if(formMain.get_side() == 0) {
 				// EQ를 시뮬레이트 할 때 호출

@@ -124,7 +124,9 @@ namespace FendeVex
 			ei = API.DSH_DecodeS2F14(smsg.buffer, smsg.length, ref v_list);
 			if(ei == 0) {
 				disp_v_value_list("S2F14 rcvd", ref v_list);
-			} else formMain.OutLog("----- S2F14 rcvd ei = " + ei);
+				LIB.DshFreeTV_VALUE_LIST(ref v_list);
+			} else
+ formMain.OutLog("----- S2F14 rcvd ei = " + ei);
 
 			return ei;
 		}

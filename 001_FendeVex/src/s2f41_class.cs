@@ -91,6 +91,7 @@ namespace FendeVex
 			ei = API.DSH_DecodeS2F41(smsg.buffer, smsg.length, ref recv_info);
 			if (ei == 0) {
 				disp_S2F41("S2F41 rcvd", ref recv_info);
+				LIB.DshFreeTRCMD_INFO(ref recv_info);
 				ack_cmd = ACK;
 			}
 			else {
@@ -141,6 +142,7 @@ namespace FendeVex
 			int ei = API.DSH_DecodeS2F42(smsg.buffer, smsg.length, ref erinfo);
 			if (ei == 0) {
 				disp_TRCMD_ERR("S2F42 rcvd", ref erinfo);
+				LIB.DshFreeTRCMD_HERR_INFO(ref erinfo);
 			}
 			else {
 				formMain.OutLog("----- S2F42 rcvd");

@@ -72,6 +72,7 @@ namespace FendeVex
 			ei = API.DSH_DecodeS2F43(smsg.buffer, smsg.length, ref rstrm_info);
 			if(ei == 0) {
 				disp_S2F43("S2F43 rcvd", ref rstrm_info);
+				LIB.DshFreeTSPOOL_INFO(ref rstrm_info);
 			} else {
 				formMain.OutLog("----- S2F43 rcvd");
 				formMain.OutLog("      DSH_DecodeS2F43() error");
@@ -118,6 +119,7 @@ namespace FendeVex
 			ei = API.DSH_DecodeS2F44(smsg.buffer, smsg.length, ref rstrm_err);
 			if(ei == 0) {
 				disp_TRCMD_ERR("S2F44 rcvd", ref rstrm_err);
+				LIB.DshFreeTSPOOL_ERR_INFO(ref rstrm_err);
 			} else {
 				formMain.OutLog("----- S2F44 rcvd");
 				formMain.OutLog("      DSH_DecodeS2F44()");

@@ -77,6 +77,8 @@ namespace FendeVex
             }
 
             Marshal.FreeCoTaskMem(buff);
+            Marshal.FreeCoTaskMem(tmp_int_lower);
+            Marshal.FreeCoTaskMem(tmp_int_upper);
             LIB.DshFreeTLIMIT_LIST(ref list);
 
             return ei;
@@ -93,6 +95,7 @@ namespace FendeVex
             if (ei == INFO.EI_OK)
             {
                 disp_S2F45("S2F45 rcvd", ref list);
+                LIB.DshFreeTLIMIT_LIST(ref list);
             }
             else
             {
@@ -142,6 +145,7 @@ namespace FendeVex
             if (ei == INFO.EI_OK)
             {
                 disp_TLIMIT_ERR("S2F46 rcvd", ref err_list);
+                LIB.DshFreeTLIMIT_ERR_LIST(ref err_list);
             }
             else
             {

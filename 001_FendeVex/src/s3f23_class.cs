@@ -70,6 +70,7 @@ namespace FendeVex
 			ei = API.DSH_DecodeS3F23(smsg.buffer, smsg.length, ref portg_info);
 			if(ei == 0) {
 				disp_S3F23("S3F23 rcvd", ref portg_info);
+				LIB.DshFreeTPORTG_INFO(ref portg_info);
 
 				caack = CAACK;
 			} else {
@@ -110,6 +111,7 @@ namespace FendeVex
 			ei = API.DSH_DecodeS3F24(smsg.buffer, smsg.length, ref portg_err);
 			if(ei == 0) {
 				disp_TPORTG_ERR("S3F24 rcvd", ref portg_err);
+				LIB.DshFreeTCACT_ERR_INFO(ref portg_err);
 			} else {
 				formMain.OutLog("----- S3F24 rcvd");
 				formMain.OutLog("      DSH_DecodeS3F23()");

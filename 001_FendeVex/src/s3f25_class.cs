@@ -109,6 +109,7 @@ namespace FendeVex
 			{
 				////  Display S3F25 Data
 				disp_S3F25("S3F25 rcvd", ref tpinfo);
+				LIB.DshFreeTPORT_INFO(ref tpinfo);
 				caack = CAACK;
 			}
 			else
@@ -162,6 +163,7 @@ namespace FendeVex
 			if (ret == 0)
 			{
 				disp_TPORT_ERR("S3F26 rcvd", ref erinfo);
+				LIB.DshFreeTCACT_ERR_INFO(ref erinfo);
 			}
 			else
 			{

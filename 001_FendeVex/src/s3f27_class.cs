@@ -63,6 +63,7 @@ namespace FendeVex {
             rc = API.DSH_DecodeS3F27(smsg.buffer, smsg.length, ref rinfo);
             if(rc == 0) {
                 disp_S3F27("S3F27 rcvd", ref rinfo);
+                LIB.DshFreeTACCESS_INFO(ref rinfo);
                 caack = CAACK;
             }
             else {

@@ -127,9 +127,6 @@ namespace FendeVex
 				}
 				else
 					formMain.OutLog("      DSH_EncodeS6F2() error");
-
-				// Clear buffers 
-				LIB.DshFreeTTRACE_DATA(ref info);
 			}
 			else {
 				formMain.OutLog("      DSH_DecodeS6F1() error");

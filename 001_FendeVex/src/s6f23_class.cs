@@ -29,6 +29,7 @@ namespace FendeVex
 
             smsg.length = len;
             i = HSMS.D_SendRequest(comm_lib.dvno, ref smsg, ref trid_send);
+            Marshal.FreeCoTaskMem(out_buff);
 
             formMain.OutLog("----- S6F23 sent ei = " + i.ToString());
             if (i == 0)
@@ -71,6 +72,7 @@ namespace FendeVex
             outMsg.length = len;
 
             i = HSMS.D_SendResponse(ref outMsg, trid);
+            Marshal.FreeCoTaskMem(out_buff);
             formMain.OutLog("----- S6F24 sent ei = " + i.ToString());
             formMain.OutLog("      RSDA  = " + RSDA.ToString());
 

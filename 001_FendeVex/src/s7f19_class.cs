@@ -83,7 +83,10 @@ namespace FendeVex
 
             ret = API.DSH_DecodeS7F20(smsg.buffer, smsg.length, ref ppidlist);
             if (ret == 0)
+            {
                 disp_TPPID_LIST("S7F20 rcvd", ref ppidlist);
+                LIB.DshFreeTPPID_LIST(ref ppidlist);
+            }
             else
             {
                 formMain.OutLog("----- S7F20 rcvd");

@@ -105,6 +105,7 @@ namespace FendeVex
                 formMain.OutLog("      DSH_DecodeS7F23() error");
                 ack = NAK;  // 1: nak
             }
+            LIB.DshFreeTS7F23_INFO(ref t7f23_recv);
             DSHMSG smsg_send = new DSHMSG();
             IntPtr buffer = Marshal.AllocCoTaskMem(BUFF_SIZE);
             comm_lib.set_dshmsg(ref smsg_send, 7, 24, 0, buffer, BUFF_SIZE);

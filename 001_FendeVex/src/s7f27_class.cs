@@ -165,6 +165,7 @@ namespace FendeVex
 					formMain.OutLog("           seq num  = " + pvs_info.seqnum.ToString());
 					formMain.OutLog("           errw7    = " + Marshal.PtrToStringAnsi(pvs_info.errw7));
 				}
+				Marshal.FreeCoTaskMem(sptr);
 			}
 		}
 	}

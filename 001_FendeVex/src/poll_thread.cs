@@ -126,21 +126,21 @@ namespace FendeVex
 
 		private Thread p_thread;
 		private int dvno;
-		private static int abort_flag = 0;
-		private static IntPtr poll_buff;
+		private int abort_flag = 0;
+		private IntPtr poll_buff;
 
 		public poll_thread(int dvno)
 		{
 			this.dvno = dvno;
-			poll_thread.abort_flag = 0;
-			poll_thread.poll_buff = Marshal.AllocCoTaskMem(65536);
+			abort_flag = 0;
+			poll_buff = Marshal.AllocCoTaskMem(65536);
 			p_thread = new Thread(new ThreadStart(thread_poll));
 			p_thread.Start();
 		}
 
 		public void stop_poll()
 		{
-			poll_thread.abort_flag = 1;
+			abort_flag = 1;
 		}
 
 		private void thread_poll()
@@ -149,7 +149,7 @@ namespace FendeVex
 			int trid = 0;
 			DSHMSG smsg = new DSHMSG();
 
-			while (poll_thread.abort_flag == 0) {
+			while (abort_flag == 0) {
 				eix = HSMS.D_PollDevice(dvno, ref smsg, ref trid);
 				if (eix == -10) {
 					Thread.Sleep(10);
@@ -186,7 +186,7 @@ namespace FendeVex
 				break;
 
 			case 1:
-				smsg.buffer = poll_thread.poll_buff;
+				smsg.buffer = poll_buff;
 				smsg.length = 65536;
 				rc = HSMS.D_Receive(trid, ref smsg);
 				if (rc < 0) {

@@ -71,6 +71,17 @@ namespace FendeVex.Tests
             LinkFixture.WaitLog(f.Log, "!! ○ HSMS selected");
         }
 
+        // A second poll thread, started and stopped, leaves the program's own one polling.
+        [Fact]
+        public void StoppingASecondPollThreadLeavesTheProgramPolling()
+        {
+            new poll_thread(comm_lib.dvno).stop_poll();
+            Thread.Sleep(500);
+            int from = LinkFixture.Read(f.Log).Length;
+            f.Click("btnS1F15");
+            LinkFixture.WaitLog(f.Log, "----- S1F16 rcvd ei = 0", from);
+        }
+
         [Fact]
         public void SideMenuMovesTheChecksAndGetSideFollows()
         {

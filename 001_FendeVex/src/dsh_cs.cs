@@ -729,13 +729,13 @@ namespace FendeVex
 
             // vid=8192 - clock
             CLOCK = DateTime.Now.ToString("yyyyMMddHHmmssff");
-            LIB.DshInitTS6F11_V_INFO(ref v_info, eng_id.SV_Clock, 16, LIB.DshStrLen(CLOCK), CLOCK);
+            LIB.DshInitTS6F11_V_INFO(ref v_info, eng_id.SV_Clock, HSMS.ICODE_A, LIB.DshStrLen(CLOCK), CLOCK);
             LIB.DshPutTS6F11_RP_INFO(ref rp_info, ref v_info);
             LIB.DshFreeTS6F11_V_INFO(ref v_info);
 
             // vid=8194 - c_state
             comm_lib.copy_int_to_ptr(link, C_STATE);
-            LIB.DshInitTS6F11_V_INFO(ref v_info, eng_id.SV_ControlState, 42, 1, link);
+            LIB.DshInitTS6F11_V_INFO(ref v_info, eng_id.SV_ControlState, HSMS.ICODE_U2, 1, link);
             LIB.DshPutTS6F11_RP_INFO(ref rp_info, ref v_info);
             LIB.DshFreeTS6F11_V_INFO(ref v_info);
 

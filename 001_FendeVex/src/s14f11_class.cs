@@ -445,8 +445,8 @@ namespace FendeVex
             cs = new INFO.TCTRL_SPEC();
             LIB.DshInitTCTRL_SPEC(ref cs, PJID, 1, 1);
 
-            LIB.DshPutTCTRL_RULE(ref cs, "RULE_NAME", 16, 10, "CTRL VALUE");
-            LIB.DshPutTOUT_RULE(ref cs, 5, 16, 11, "OUT_VALUE");
+            LIB.DshPutTCTRL_RULE(ref cs, "RULE_NAME", HSMS.ICODE_A, 10, "CTRL VALUE");
+            LIB.DshPutTOUT_RULE(ref cs, 5, HSMS.ICODE_A, 11, "OUT_VALUE");
 
             LIB.DshPutTVOID_LIST_TCTRL_SPEC(ref vlist, ref cs);
             LIB.DshPutTCJ_ATTR_INFO(ref info, 7, ref vlist);

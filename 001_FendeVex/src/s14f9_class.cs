@@ -587,13 +587,13 @@ namespace FendeVex
                                               1);               // out rule count
                         LIB.DshPutTCTRL_RULE(ref ctrl_spec, 
                                               "RULE_NAME",      // name
-                                              16,               // fmt
+                                              HSMS.ICODE_A,     // fmt
                                               10,               // value
                                               "CTRL VALUE");
 
                         LIB.DshPutTOUT_RULE(ref ctrl_spec, 
                                               5,                // status
-                                              16,               // fmt
+                                              HSMS.ICODE_A,     // fmt
                                               9,                // value
                                               "OUT_VALUE");
 

@@ -45,9 +45,9 @@ namespace FendeVex
 			INFO.TRCP_INFO info = new INFO.TRCP_INFO();
 
 			LIB.DshInitTRCP_INFO(ref info, RCPSPEC, RCPBODY, 2);
-			LIB.DshPutTRCP_PARA(ref info, PARA_ATTR_1, 16,
+			LIB.DshPutTRCP_PARA(ref info, PARA_ATTR_1, HSMS.ICODE_A,
 				LIB.DshStrLen(PARA_DATA_1), PARA_DATA_1);
-			LIB.DshPutTRCP_PARA(ref info, PARA_ATTR_2, 16,
+			LIB.DshPutTRCP_PARA(ref info, PARA_ATTR_2, HSMS.ICODE_A,
 				LIB.DshStrLen(PARA_DATA_2), PARA_DATA_2);
 
 			ei = API.DSH_EncodeS15F13(buff, BUFF_SIZE, ref info, RCPUPDT, ref body_length);

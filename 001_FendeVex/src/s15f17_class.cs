@@ -145,12 +145,12 @@ namespace FendeVex
             LIB.DshInitTRCP_S15F18_INFO(ref erinfo, 1, 2, RCPBODY, 0, 8, 2);
 
             LIB.DshPutTRCP_S15F18_M_SECNM_INFO(ref erinfo, RCPSECNAME_1, 2);
-            LIB.DshPutTRCP_M_SECNM_ATTR(ref erinfo, PARA_ATTR_11, 16, LIB.DshStrLen(PARA_DATA_11), PARA_DATA_11);
-            LIB.DshPutTRCP_M_SECNM_ATTR(ref erinfo, PARA_ATTR_12, 16, LIB.DshStrLen(PARA_DATA_12), PARA_DATA_12);
+            LIB.DshPutTRCP_M_SECNM_ATTR(ref erinfo, PARA_ATTR_11, HSMS.ICODE_A, LIB.DshStrLen(PARA_DATA_11), PARA_DATA_11);
+            LIB.DshPutTRCP_M_SECNM_ATTR(ref erinfo, PARA_ATTR_12, HSMS.ICODE_A, LIB.DshStrLen(PARA_DATA_12), PARA_DATA_12);
 
             LIB.DshPutTRCP_S15F18_M_SECNM_INFO(ref erinfo, RCPSECNAME_2, 2);
-            LIB.DshPutTRCP_M_SECNM_ATTR(ref erinfo, PARA_ATTR_21, 16, LIB.DshStrLen(PARA_DATA_21), PARA_DATA_21);
-            LIB.DshPutTRCP_M_SECNM_ATTR(ref erinfo, PARA_ATTR_22, 16, LIB.DshStrLen(PARA_DATA_22), PARA_DATA_22);
+            LIB.DshPutTRCP_M_SECNM_ATTR(ref erinfo, PARA_ATTR_21, HSMS.ICODE_A, LIB.DshStrLen(PARA_DATA_21), PARA_DATA_21);
+            LIB.DshPutTRCP_M_SECNM_ATTR(ref erinfo, PARA_ATTR_22, HSMS.ICODE_A, LIB.DshStrLen(PARA_DATA_22), PARA_DATA_22);
 
             LIB.DshPutTRCP_S15F18_ERR(ref erinfo, 6, "ERR_TEXT6");
             LIB.DshPutTRCP_S15F18_ERR(ref erinfo, 7, "ERR_TEXT9");

@@ -263,8 +263,8 @@ namespace FendeVex {
 
             LIB.DshInitTRCP_INFO(ref rcpinfo, RCPSPEC, RCPBODY, 2);
 
-            LIB.DshPutTRCP_PARA(ref rcpinfo, PARA_ATTR_1, 16, LIB.DshStrLen(PARA_DATA_1), PARA_DATA_1);
-            LIB.DshPutTRCP_PARA(ref rcpinfo, PARA_ATTR_2, 16, LIB.DshStrLen(PARA_DATA_2), PARA_DATA_2);
+            LIB.DshPutTRCP_PARA(ref rcpinfo, PARA_ATTR_1, HSMS.ICODE_A, LIB.DshStrLen(PARA_DATA_1), PARA_DATA_1);
+            LIB.DshPutTRCP_PARA(ref rcpinfo, PARA_ATTR_2, HSMS.ICODE_A, LIB.DshStrLen(PARA_DATA_2), PARA_DATA_2);
 
             LIB.DshPutPrjRcpInfo(ref info, ref rcpinfo);            // TPRJ_INFO 構造体へ レシピ情報のコピー
             LIB.DshFreeTRCP_INFO(ref rcpinfo);                      // rcpinfo用メモリー解放（これまで確保したメモリーは全て解放）

@@ -238,8 +238,8 @@ namespace FendeVex {
 
             LIB.DshInitTPRJ_INFO(ref info, PRJID, MF, 1, PRRECIPEMETHOD, PRPROCSSSTART ,1);
             LIB.DshInitTRCP_INFO(ref rcp_info, RCPSPEC, RCPBODY, 2);
-            LIB.DshPutTRCP_PARA(ref rcp_info, PARA_ATTR_1, 16, LIB.DshStrLen(PARA_DATA_1), PARA_DATA_1);
-            LIB.DshPutTRCP_PARA(ref rcp_info, PARA_ATTR_2, 16, LIB.DshStrLen(PARA_DATA_2), PARA_DATA_2);
+            LIB.DshPutTRCP_PARA(ref rcp_info, PARA_ATTR_1, HSMS.ICODE_A, LIB.DshStrLen(PARA_DATA_1), PARA_DATA_1);
+            LIB.DshPutTRCP_PARA(ref rcp_info, PARA_ATTR_2, HSMS.ICODE_A, LIB.DshStrLen(PARA_DATA_2), PARA_DATA_2);
             LIB.DshPutPrjRcpInfo(ref info, ref rcp_info);
             LIB.DshFreeTRCP_INFO(ref rcp_info);
             

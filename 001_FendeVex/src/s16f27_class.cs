@@ -40,7 +40,7 @@ namespace FendeVex
 			INFO.TCJ_CMD_INFO	info = new INFO.TCJ_CMD_INFO();
 
 			LIB.DshInitTCJ_CMD_INFO(ref info, CJID, CJ_CMD);
-			LIB.DshPutTCJ_CMD_INFO(ref info, CPNAME, 16, LIB.DshStrLen(CPVAL), CPVAL);
+			LIB.DshPutTCJ_CMD_INFO(ref info, CPNAME, HSMS.ICODE_A, LIB.DshStrLen(CPVAL), CPVAL);
 
 			// ENCODE
 			ei = API.DSH_EncodeS16F27(buffer, BUFF_SIZE, ref info, ref buff_len);

@@ -59,8 +59,8 @@ namespace FendeVex
 
             LIB.DshInitTPRJ_CMD_INFO(ref info, PRJID, CMDNAME, 2);
 
-            LIB.DshPutTPRJ_CMD_INFO(ref info, CPNAME_1, 16, LIB.DshStrLen(CPVAL_1), CPVAL_1);
-            LIB.DshPutTPRJ_CMD_INFO(ref info, CPNAME_2, 16, LIB.DshStrLen(CPVAL_2), CPVAL_2);
+            LIB.DshPutTPRJ_CMD_INFO(ref info, CPNAME_1, HSMS.ICODE_A, LIB.DshStrLen(CPVAL_1), CPVAL_1);
+            LIB.DshPutTPRJ_CMD_INFO(ref info, CPNAME_2, HSMS.ICODE_A, LIB.DshStrLen(CPVAL_2), CPVAL_2);
 
             r = API.DSH_EncodeS16F5(buffp, BUFF_SIZE, ref info, ref dlen);
             if (r == 0)

@@ -64,9 +64,9 @@ namespace FendeVex
                 disp_vid_list("S1F3_rcvd", vid_list, cnt);
 
                 LIB.DshInitTV_VALUE_LIST(ref list, SV_COUNT);
-                LIB.DshPutTV_VALUE_LIST(ref list, svid_list[0], 16, LIB.DshGetStrByteSize(VAL_SV_Clock), VAL_SV_Clock);
-                LIB.DshPutTV_VALUE_LIST(ref list, svid_list[2], 42, 1, comm_lib.copy_int_to_ptr(temp_int, VAL_SV_CommunicationState));
-                LIB.DshPutTV_VALUE_LIST(ref list, svid_list[1], 41, 1, comm_lib.copy_int_to_ptr(temp_int, VAL_SV_ControlState));
+                LIB.DshPutTV_VALUE_LIST(ref list, svid_list[0], HSMS.ICODE_A, LIB.DshGetStrByteSize(VAL_SV_Clock), VAL_SV_Clock);
+                LIB.DshPutTV_VALUE_LIST(ref list, svid_list[2], HSMS.ICODE_U2, 1, comm_lib.copy_int_to_ptr(temp_int, VAL_SV_CommunicationState));
+                LIB.DshPutTV_VALUE_LIST(ref list, svid_list[1], HSMS.ICODE_U1, 1, comm_lib.copy_int_to_ptr(temp_int, VAL_SV_ControlState));
 
                 ei = API.DSH_EncodeS1F4(buff, BUFF_SIZE, ref list, ref size);
                 if (ei == INFO.EI_OK)

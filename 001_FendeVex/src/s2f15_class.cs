@@ -29,9 +29,9 @@ namespace FendeVex
             comm_lib.set_dshmsg(ref sm, 2, 15, 1, buff, BUFF_SIZE);
 
             LIB.DshInitTV_VALUE_LIST(ref list, EC_COUNT);
-            LIB.DshPutTV_VALUE_LIST(ref list, ecid_list[0], 16, LIB.DshGetStrByteSize(VAL_EC_Mdln), VAL_EC_Mdln);
-            LIB.DshPutTV_VALUE_LIST(ref list, ecid_list[1], 41, 1, comm_lib.copy_int_to_ptr(inptr, VAL_EC_InitControlState));
-            LIB.DshPutTV_VALUE_LIST(ref list, ecid_list[2], 42, 1, comm_lib.copy_int_to_ptr(inptr, VAL_EC_InitCommState));
+            LIB.DshPutTV_VALUE_LIST(ref list, ecid_list[0], HSMS.ICODE_A, LIB.DshGetStrByteSize(VAL_EC_Mdln), VAL_EC_Mdln);
+            LIB.DshPutTV_VALUE_LIST(ref list, ecid_list[1], HSMS.ICODE_U1, 1, comm_lib.copy_int_to_ptr(inptr, VAL_EC_InitControlState));
+            LIB.DshPutTV_VALUE_LIST(ref list, ecid_list[2], HSMS.ICODE_U2, 1, comm_lib.copy_int_to_ptr(inptr, VAL_EC_InitCommState));
 
             ei = API.DSH_EncodeS2F15(buff, BUFF_SIZE, ref list, ref size);
             if (ei == INFO.EI_OK)

@@ -124,7 +124,7 @@ namespace FendeVex
 
 				LIB.DshPutTEC_NAME_LIST(ref ecnl,
 					ecid_list[2], NAME_EC_InitCommState,
-					42, comm_lib.copy_int_to_ptr(num_ptr, MIN_EC_InitCommState), comm_lib.copy_int_to_ptr(IntPtr.Add(num_ptr, 4), MAX_EC_InitCommState), comm_lib.copy_int_to_ptr(IntPtr.Add(num_ptr, 8), DEF_EC_InitCommState), UNITS_EC_InitCommState);
+					HSMS.ICODE_U2, comm_lib.copy_int_to_ptr(num_ptr, MIN_EC_InitCommState), comm_lib.copy_int_to_ptr(IntPtr.Add(num_ptr, 4), MAX_EC_InitCommState), comm_lib.copy_int_to_ptr(IntPtr.Add(num_ptr, 8), DEF_EC_InitCommState), UNITS_EC_InitCommState);
 
 				ei = API.DSH_EncodeS2F30(buffer, BUFF_SIZE, ref ecnl, ref buff_len);
 				if (ei == 0) {

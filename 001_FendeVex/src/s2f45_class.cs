@@ -45,14 +45,14 @@ namespace FendeVex
             //set S2F45 data
             LIB.DshInitTLIMIT_LIST(ref list, LIMIT_COUNT);
 
-            LIB.DshInitTLIMIT_INFO(ref info, 8303, 42, 1, LIMIT_1_ID_COUNT);
+            LIB.DshInitTLIMIT_INFO(ref info, 8303, HSMS.ICODE_U2, 1, LIMIT_1_ID_COUNT);
             LIB.DshPutTLIMIT_INFO(ref info, LIMIT_1_ID_1, comm_lib.copy_int_to_ptr(tmp_int_upper, LMTID_1_1_UPPER), comm_lib.copy_int_to_ptr(tmp_int_lower, LMTID_1_1_LOWER));
             LIB.DshPutTLIMIT_INFO(ref info, LIMIT_1_ID_2, comm_lib.copy_int_to_ptr(tmp_int_upper, LMTID_1_2_UPPER), comm_lib.copy_int_to_ptr(tmp_int_lower, LMTID_1_2_LOWER));
             LIB.DshPutTLIMIT_INFO(ref info, LIMIT_1_ID_3, comm_lib.copy_int_to_ptr(tmp_int_upper, LMTID_1_3_UPPER), comm_lib.copy_int_to_ptr(tmp_int_lower, LMTID_1_3_LOWER));
             LIB.DshPutTLIMIT_LIST(ref list, ref info);
             LIB.DshFreeTLIMIT_INFO(ref info);
 
-            LIB.DshInitTLIMIT_INFO(ref info, 8305, 44, 1, LIMIT_2_ID_COUNT);
+            LIB.DshInitTLIMIT_INFO(ref info, 8305, HSMS.ICODE_U4, 1, LIMIT_2_ID_COUNT);
             LIB.DshPutTLIMIT_INFO(ref info, LIMIT_2_ID_1, comm_lib.copy_int_to_ptr(tmp_int_upper, LMTID_2_1_UPPER), comm_lib.copy_int_to_ptr(tmp_int_lower, LMTID_2_1_LOWER));
             LIB.DshPutTLIMIT_LIST(ref list, ref info);
             LIB.DshFreeTLIMIT_INFO(ref info);

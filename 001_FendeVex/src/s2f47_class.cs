@@ -87,7 +87,7 @@ namespace FendeVex {
 
             comm_lib.set_dshmsg(ref ssmsg, 2, 48, 0, buff, BUFF_SIZE);
             LIB.DshInitTLIMIT_RSP_LIST(ref info, 2);
-            LIB.DshInitTLIMIT_RSP_INFO(ref rinfo, 8303, "℃", 42, comm_lib.copy_int_to_ptr(bufa, LIMIT_1_MIN),
+            LIB.DshInitTLIMIT_RSP_INFO(ref rinfo, 8303, "℃", HSMS.ICODE_U2, comm_lib.copy_int_to_ptr(bufa, LIMIT_1_MIN),
                     comm_lib.copy_int_to_ptr(bufb, LIMIT_1_MAX), LIMIT_1_ID_COUNT);
             
             LIB.DshPutTLIMIT_RSP_INFO(ref rinfo, LIMIT_1_ID_1, comm_lib.copy_int_to_ptr(bufb, LMTID_1_1_UPPER), comm_lib.copy_int_to_ptr(bufa, LMTID_1_1_LOWER));
@@ -96,7 +96,7 @@ namespace FendeVex {
             LIB.DshPutTLIMIT_RSP_LIST(ref info, ref rinfo);
             LIB.DshFreeTLIMIT_RSP_INFO(ref rinfo);
 
-            LIB.DshInitTLIMIT_RSP_INFO(ref rinfo, 8305, "℃", 42, comm_lib.copy_int_to_ptr(bufa, LIMIT_2_MIN),
+            LIB.DshInitTLIMIT_RSP_INFO(ref rinfo, 8305, "℃", HSMS.ICODE_U2, comm_lib.copy_int_to_ptr(bufa, LIMIT_2_MIN),
                          comm_lib.copy_int_to_ptr(bufb, LIMIT_2_MAX), LIMIT_2_ID_COUNT);
             LIB.DshPutTLIMIT_RSP_INFO(ref rinfo, LIMIT_2_ID_1, comm_lib.copy_int_to_ptr(bufb, LMTID_2_1_UPPER),
                         comm_lib.copy_int_to_ptr(bufa, LMTID_2_1_LOWER));

@@ -114,12 +114,12 @@ namespace FendeVex
 
             CLOCK = System.DateTime.Now.ToString("yyyyMMddHHmmssff");
 
-            LIB.DshInitTS6F11_V_INFO(ref v_info, eng_id.SV_Clock, 16, LIB.DshStrLen(CLOCK), CLOCK);
+            LIB.DshInitTS6F11_V_INFO(ref v_info, eng_id.SV_Clock, HSMS.ICODE_A, LIB.DshStrLen(CLOCK), CLOCK);
             LIB.DshPutTS6F11_RP_INFO(ref rp_info, ref v_info);
             LIB.DshFreeTS6F11_V_INFO(ref v_info);
 
             comm_lib.copy_int_to_ptr(ptr, C_STATE);
-            LIB.DshInitTS6F11_V_INFO(ref v_info, 0x2002, 42, 1, ptr);
+            LIB.DshInitTS6F11_V_INFO(ref v_info, 0x2002, HSMS.ICODE_U2, 1, ptr);
             LIB.DshPutTS6F11_RP_INFO(ref rp_info, ref v_info);
             LIB.DshFreeTS6F11_V_INFO(ref v_info);
 

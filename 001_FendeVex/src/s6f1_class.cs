@@ -50,14 +50,14 @@ namespace FendeVex
 
 			// sv_1
 			comm_lib.copy_int_to_ptr(sv_ptr, SV_VAL_1);			// set value to sv
-			LIB.DshInitTTRACE_SV(ref sv_val, 42, 1, sv_ptr);	// ( vid, frmt, ptr )
+			LIB.DshInitTTRACE_SV(ref sv_val, HSMS.ICODE_U2, 1, sv_ptr);	// ( vid, frmt, ptr )
 			LIB.DshPutTTRACE_DATA(ref info, ref sv_val);
 
 			LIB.DshFreeTTRACE_SV(ref sv_val);
 
 			// sv_2
 			comm_lib.copy_int_to_ptr(sv_ptr, SV_VAL_2);			// set value to sv
-			LIB.DshInitTTRACE_SV(ref sv_time, 41, 1, sv_ptr);	// ( vid, frmt, ptr )
+			LIB.DshInitTTRACE_SV(ref sv_time, HSMS.ICODE_U1, 1, sv_ptr);	// ( vid, frmt, ptr )
 			LIB.DshPutTTRACE_DATA(ref info, ref sv_time);
 
 			LIB.DshFreeTTRACE_SV(ref sv_time);

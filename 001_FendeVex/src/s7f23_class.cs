@@ -43,18 +43,18 @@ namespace FendeVex
 
             LIB.DshInitTS7F23_INFO(ref t7f23_send, PPID, MDLN, SOFTREV, 2);
 
-            LIB.DshInitTFPP_CCODE(ref ccode, 16, CCODE1, 2);
-            LIB.DshPutTFPP_CCODE(ref ccode, 16, PARA11);
+            LIB.DshInitTFPP_CCODE(ref ccode, HSMS.ICODE_A, CCODE1, 2);
+            LIB.DshPutTFPP_CCODE(ref ccode, HSMS.ICODE_A, PARA11);
             comm_lib.copy_int_to_ptr(ptr, (int)PARA12);
-            LIB.DshPutTFPP_CCODE(ref ccode, 44, ptr);
+            LIB.DshPutTFPP_CCODE(ref ccode, HSMS.ICODE_U4, ptr);
 
             LIB.DshPutTS7F23_INFO(ref t7f23_send, ref ccode);
             LIB.DshFreeTFPP_CCODE(ref ccode);
 
-            LIB.DshInitTFPP_CCODE(ref ccode, 16, CCODE2, 2);
-            LIB.DshPutTFPP_CCODE(ref ccode, 16, PARA21);
+            LIB.DshInitTFPP_CCODE(ref ccode, HSMS.ICODE_A, CCODE2, 2);
+            LIB.DshPutTFPP_CCODE(ref ccode, HSMS.ICODE_A, PARA21);
             comm_lib.copy_int_to_ptr(ptr, (int)PARA22);
-            LIB.DshPutTFPP_CCODE(ref ccode, 44, ptr);
+            LIB.DshPutTFPP_CCODE(ref ccode, HSMS.ICODE_U4, ptr);
 
             LIB.DshPutTS7F23_INFO(ref t7f23_send, ref ccode);
             LIB.DshFreeTFPP_CCODE(ref ccode);

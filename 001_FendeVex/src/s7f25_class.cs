@@ -86,17 +86,17 @@ namespace FendeVex
             IntPtr int_ptr = Marshal.AllocCoTaskMem(64);
 
             LIB.DshInitTS7F23_INFO(ref s7f23, PPID, MDLN, SOFTREV, 2);
-            LIB.DshInitTFPP_CCODE(ref ccode, 16, CCODE1, 2);       // CCODE 16 A
-            LIB.DshPutTFPP_CCODE(ref ccode, 16, PARA11);           // PARA  16 A
+            LIB.DshInitTFPP_CCODE(ref ccode, HSMS.ICODE_A, CCODE1, 2); // CCODE 16 A
+            LIB.DshPutTFPP_CCODE(ref ccode, HSMS.ICODE_A, PARA11); // PARA  16 A
             comm_lib.copy_int_to_ptr(int_ptr, (int)PARA12);       // PARA  44 U4 = 1234u
-            LIB.DshPutTFPP_CCODE(ref ccode, 44, int_ptr);
+            LIB.DshPutTFPP_CCODE(ref ccode, HSMS.ICODE_U4, int_ptr);
             LIB.DshPutTS7F23_INFO(ref s7f23, ref ccode);
             LIB.DshFreeTFPP_CCODE(ref ccode);
 
-            LIB.DshInitTFPP_CCODE(ref ccode, 16, CCODE2, 2);       // CCODE 16 A
-            LIB.DshPutTFPP_CCODE(ref ccode, 16, PARA21);           // PARA  16 A
+            LIB.DshInitTFPP_CCODE(ref ccode, HSMS.ICODE_A, CCODE2, 2); // CCODE 16 A
+            LIB.DshPutTFPP_CCODE(ref ccode, HSMS.ICODE_A, PARA21); // PARA  16 A
             comm_lib.copy_int_to_ptr(int_ptr, (int)PARA22);       // PARA  44 U4 = 2345u
-            LIB.DshPutTFPP_CCODE(ref ccode, 44, int_ptr);
+            LIB.DshPutTFPP_CCODE(ref ccode, HSMS.ICODE_U4, int_ptr);
             LIB.DshPutTS7F23_INFO(ref s7f23, ref ccode);
             LIB.DshFreeTFPP_CCODE(ref ccode);
 

@@ -28,15 +28,15 @@ namespace FendeVex
             LIB.DshInitTRP_LIST(ref rplist, 3);
 
             LIB.DshInitTRP_LINK(ref rplist, 0, 10, 1);
-            LIB.DshPutTRP_LINK(ref rplist, 0, 8192);
+            LIB.DshPutTRP_LINK(ref rplist, 0, eng_id.SV_Clock);
 
             LIB.DshInitTRP_LINK(ref rplist, 1, 100, 2);
-            LIB.DshPutTRP_LINK(ref rplist, 1, 8192);
-            LIB.DshPutTRP_LINK(ref rplist, 1, 8194);
+            LIB.DshPutTRP_LINK(ref rplist, 1, eng_id.SV_Clock);
+            LIB.DshPutTRP_LINK(ref rplist, 1, eng_id.SV_ControlState);
 
             LIB.DshInitTRP_LINK(ref rplist, 2, 15600, 2);
-            LIB.DshPutTRP_LINK(ref rplist, 2, 8192);
-            LIB.DshPutTRP_LINK(ref rplist, 2, 8198);
+            LIB.DshPutTRP_LINK(ref rplist, 2, eng_id.SV_Clock);
+            LIB.DshPutTRP_LINK(ref rplist, 2, eng_id.SV_ReadyToLoad);
 
             // encode
             rc = API.DSH_EncodeS2F33(buffer, BUFF_SIZE, ref rplist, ref outlen);

@@ -119,7 +119,7 @@ namespace FendeVex
             LIB.DshFreeTS6F11_V_INFO(ref v_info);
 
             comm_lib.copy_int_to_ptr(ptr, C_STATE);
-            LIB.DshInitTS6F11_V_INFO(ref v_info, 0x2002, HSMS.ICODE_U2, 1, ptr);
+            LIB.DshInitTS6F11_V_INFO(ref v_info, eng_id.SV_ControlState, HSMS.ICODE_U2, 1, ptr);
             LIB.DshPutTS6F11_RP_INFO(ref rp_info, ref v_info);
             LIB.DshFreeTS6F11_V_INFO(ref v_info);
 

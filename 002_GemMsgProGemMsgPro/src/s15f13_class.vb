@@ -71,10 +71,10 @@ Class s15f13_class
         DshInitTRCP_INFO(info, RCPSPEC, RCPBODY, 2)   ' Add two attributes
 
         ' Attr 1  value setting
-        DshPutTRCP_PARA(info, PARA_ATTR_1, 16, DshStrLen(PARA_DATA_1), PARA_DATA_1)
+        DshPutTRCP_PARA(info, PARA_ATTR_1, HSMS.ICODE_A, DshStrLen(PARA_DATA_1), PARA_DATA_1)
 
         ' Attr 2  value setting
-        DshPutTRCP_PARA(info, PARA_ATTR_2, 16, DshStrLen(PARA_DATA_2), PARA_DATA_2)
+        DshPutTRCP_PARA(info, PARA_ATTR_2, HSMS.ICODE_A, DshStrLen(PARA_DATA_2), PARA_DATA_2)
 
         '   Encode
         ret = DSH_EncodeS15F13(buff, BUFF_SIZE, info, RCPUPDT, len)

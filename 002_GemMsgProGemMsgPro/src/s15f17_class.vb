@@ -133,16 +133,16 @@ Class s15f17_class
         ' count and the calls in step.
         DshPutTRCP_S15F18_M_SECNM_INFO(erinfo, RCPSECNAME_1, 2)
         ' add attr1 & value1
-        DshPutTRCP_M_SECNM_ATTR(erinfo, PARA_ATTR_11, 16, DshStrLen(PARA_DATA_11), PARA_DATA_11)
+        DshPutTRCP_M_SECNM_ATTR(erinfo, PARA_ATTR_11, HSMS.ICODE_A, DshStrLen(PARA_DATA_11), PARA_DATA_11)
         ' add attr1 & value2
-        DshPutTRCP_M_SECNM_ATTR(erinfo, PARA_ATTR_12, 16, DshStrLen(PARA_DATA_12), PARA_DATA_12)
+        DshPutTRCP_M_SECNM_ATTR(erinfo, PARA_ATTR_12, HSMS.ICODE_A, DshStrLen(PARA_DATA_12), PARA_DATA_12)
 
         ' Second section; the attribute calls from here on attach to this one.
         DshPutTRCP_S15F18_M_SECNM_INFO(erinfo, RCPSECNAME_2, 2)
         ' add attr2 & value1
-        DshPutTRCP_M_SECNM_ATTR(erinfo, PARA_ATTR_21, 16, DshStrLen(PARA_DATA_21), PARA_DATA_21)
+        DshPutTRCP_M_SECNM_ATTR(erinfo, PARA_ATTR_21, HSMS.ICODE_A, DshStrLen(PARA_DATA_21), PARA_DATA_21)
         ' add attr2 & value2
-        DshPutTRCP_M_SECNM_ATTR(erinfo, PARA_ATTR_22, 16, DshStrLen(PARA_DATA_22), PARA_DATA_22)
+        DshPutTRCP_M_SECNM_ATTR(erinfo, PARA_ATTR_22, HSMS.ICODE_A, DshStrLen(PARA_DATA_22), PARA_DATA_22)
 
         ' Add Error Text
         DshPutTRCP_S15F18_ERR(erinfo, 6, "ERR_TEXT6")

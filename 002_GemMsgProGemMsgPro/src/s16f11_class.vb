@@ -227,8 +227,8 @@ Class s16f11_class
 
         '---------- Process Info setting --------------------------------------
         DshInitTRCP_INFO(rcpinfo, RCPSPEC, RCPBODY, 2)
-        DshPutTRCP_PARA(rcpinfo, PARA_ATTR_1, 16, DshStrLen(PARA_DATA_1), PARA_DATA_1)
-        DshPutTRCP_PARA(rcpinfo, PARA_ATTR_2, 16, DshStrLen(PARA_DATA_2), PARA_DATA_2)
+        DshPutTRCP_PARA(rcpinfo, PARA_ATTR_1, HSMS.ICODE_A, DshStrLen(PARA_DATA_1), PARA_DATA_1)
+        DshPutTRCP_PARA(rcpinfo, PARA_ATTR_2, HSMS.ICODE_A, DshStrLen(PARA_DATA_2), PARA_DATA_2)
         ' rcpinfo must be attached before it is freed, and it is not used afterwards.
         DshPutPrjRcpInfo(info, rcpinfo)
         DshFreeTRCP_INFO(rcpinfo)

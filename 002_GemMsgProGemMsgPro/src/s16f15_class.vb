@@ -350,8 +350,8 @@ Class s16f15_class
 
 		' かならず作成する
 		[LIB].DshInitTRCP_INFO(rcp_info, RCPSPEC, RCPBODY, 2)
-		[LIB].DshPutTRCP_PARA(rcp_info, PARA_ATTR_1, 16, [LIB].DshStrLen(PARA_DATA_1), PARA_DATA_1)
-		[LIB].DshPutTRCP_PARA(rcp_info, PARA_ATTR_2, 16, [LIB].DshStrLen(PARA_DATA_2), PARA_DATA_2)
+		[LIB].DshPutTRCP_PARA(rcp_info, PARA_ATTR_1, HSMS.ICODE_A, [LIB].DshStrLen(PARA_DATA_1), PARA_DATA_1)
+		[LIB].DshPutTRCP_PARA(rcp_info, PARA_ATTR_2, HSMS.ICODE_A, [LIB].DshStrLen(PARA_DATA_2), PARA_DATA_2)
 
 		[LIB].DshPutPrjRcpInfo(info, rcp_info)
 		' rcp_info is released once it is attached to info.

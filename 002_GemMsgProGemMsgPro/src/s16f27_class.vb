@@ -65,7 +65,7 @@ Class s16f27_class
         ' The info must be initialised before parameters are added to it.
         DshInitTCJ_CMD_INFO(info, CJID, CJ_CMD)
         ' CPVAL goes in with its length from DshStrLen, so the two must describe the same string.
-        DshPutTCJ_CMD_INFO(info, CPNAME, 16, DshStrLen(CPVAL), CPVAL)
+        DshPutTCJ_CMD_INFO(info, CPNAME, HSMS.ICODE_A, DshStrLen(CPVAL), CPVAL)
 
 
         ' **********************************************************

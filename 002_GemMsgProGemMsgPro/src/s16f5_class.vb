@@ -66,9 +66,9 @@ Class s16f5_class
 
         ' The count 2 must match the number of DshPutTPRJ_CMD_INFO calls below.
         DshInitTPRJ_CMD_INFO(info, PRJID, CMDNAME, 2)
-        DshPutTPRJ_CMD_INFO(info, CPNAME_1, 16, DshStrLen(CPVAL_1), CPVAL_1)
+        DshPutTPRJ_CMD_INFO(info, CPNAME_1, HSMS.ICODE_A, DshStrLen(CPVAL_1), CPVAL_1)
         ' Parameters are encoded in the order they are put: CPNAME_1, then CPNAME_2.
-        DshPutTPRJ_CMD_INFO(info, CPNAME_2, 16, DshStrLen(CPVAL_2), CPVAL_2)
+        DshPutTPRJ_CMD_INFO(info, CPNAME_2, HSMS.ICODE_A, DshStrLen(CPVAL_2), CPVAL_2)
 
 
         ' **********************************************************

@@ -91,9 +91,9 @@ Class s2f29_class
             [LIB].DshInitTEC_NAME_LIST(ecname_list, EC_COUNT)
             ' The string EC passes its min, max and default as strings, while the integer ECs
             ' below pass them through p_name, each in its own slot (all three are read after the calls).
-            [LIB].DshPutTEC_NAME_LIST(ecname_list, ecid_list(0), NAME_EC_Mdln, 16, MIN_EC_Mdln, MAX_EC_Mdln, DEF_EC_Mdln, UNITS_EC_Mdln)
-            [LIB].DshPutTEC_NAME_LIST(ecname_list, ecid_list(1), NAME_EC_InitControlState, 41, comm_lib.copy_int_to_ptr(p_name, MIN_EC_InitControlState), comm_lib.copy_int_to_ptr(IntPtr.Add(p_name, 4), MAX_EC_InitControlState), comm_lib.copy_int_to_ptr(IntPtr.Add(p_name, 8), DEF_EC_InitControlState), UNITS_EC_InitControlState)
-            [LIB].DshPutTEC_NAME_LIST(ecname_list, ecid_list(2), NAME_EC_InitCommState, 42, comm_lib.copy_int_to_ptr(p_name, MIN_EC_InitCommState), comm_lib.copy_int_to_ptr(IntPtr.Add(p_name, 4), MAX_EC_InitCommState), comm_lib.copy_int_to_ptr(IntPtr.Add(p_name, 8), DEF_EC_InitCommState), UNITS_EC_InitCommState)
+            [LIB].DshPutTEC_NAME_LIST(ecname_list, ecid_list(0), NAME_EC_Mdln, HSMS.ICODE_A, MIN_EC_Mdln, MAX_EC_Mdln, DEF_EC_Mdln, UNITS_EC_Mdln)
+            [LIB].DshPutTEC_NAME_LIST(ecname_list, ecid_list(1), NAME_EC_InitControlState, HSMS.ICODE_U1, comm_lib.copy_int_to_ptr(p_name, MIN_EC_InitControlState), comm_lib.copy_int_to_ptr(IntPtr.Add(p_name, 4), MAX_EC_InitControlState), comm_lib.copy_int_to_ptr(IntPtr.Add(p_name, 8), DEF_EC_InitControlState), UNITS_EC_InitControlState)
+            [LIB].DshPutTEC_NAME_LIST(ecname_list, ecid_list(2), NAME_EC_InitCommState, HSMS.ICODE_U2, comm_lib.copy_int_to_ptr(p_name, MIN_EC_InitCommState), comm_lib.copy_int_to_ptr(IntPtr.Add(p_name, 4), MAX_EC_InitCommState), comm_lib.copy_int_to_ptr(IntPtr.Add(p_name, 8), DEF_EC_InitCommState), UNITS_EC_InitCommState)
 
             ei = API.DSH_EncodeS2F30(p_buffer, BUFF_SIZE, ecname_list, i_retdata)
             If ei = 0 Then

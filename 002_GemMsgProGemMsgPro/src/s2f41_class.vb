@@ -49,9 +49,9 @@ Friend Class s2f41_class
 
         ' The count of 3 matches the three DshPutTRCMD_INFO calls below.
         DshInitTRCMD_INFO(info, RC_CMD, 3)
-        DshPutTRCMD_INFO(info, PARA1, 16, DshStrLen(VALUE1), VALUE1)
-        DshPutTRCMD_INFO(info, PARA2, 16, DshStrLen(VALUE2), VALUE2)
-        DshPutTRCMD_INFO(info, PARA3, 16, DshStrLen(VALUE3), VALUE3)
+        DshPutTRCMD_INFO(info, PARA1, HSMS.ICODE_A, DshStrLen(VALUE1), VALUE1)
+        DshPutTRCMD_INFO(info, PARA2, HSMS.ICODE_A, DshStrLen(VALUE2), VALUE2)
+        DshPutTRCMD_INFO(info, PARA3, HSMS.ICODE_A, DshStrLen(VALUE3), VALUE3)
 
         dwRc = DSH_EncodeS2F41(buf, BUFF_SIZE, info, len)
 

@@ -56,7 +56,7 @@ Friend Class s2f45_class
         DshInitTLIMIT_LIST(list_info, LIMIT_COUNT)
         ' The ID count matches the three DshPutTLIMIT_INFO calls. The same 8303 reappears in the
         ' S2F46 reply.
-        DshInitTLIMIT_INFO(info, 8303, 42, 1, LIMIT_1_ID_COUNT)
+        DshInitTLIMIT_INFO(info, 8303, HSMS.ICODE_U2, 1, LIMIT_1_ID_COUNT)
 
         ' The upper value is passed before the lower one.
         DshPutTLIMIT_INFO(info, LIMIT_1_ID_1, comm_lib.copy_int_to_ptr(UpperBuf, LMTID_1_1_UPPER), comm_lib.copy_int_to_ptr(LowerBuf, LMTID_1_1_LOWER))
@@ -67,7 +67,7 @@ Friend Class s2f45_class
         DshPutTLIMIT_LIST(list_info, info)
         ' info is reused for the second variable, so it is freed before being initialised again.
         DshFreeTLIMIT_INFO(info)
-        DshInitTLIMIT_INFO(info, 8305, 44, 1, LIMIT_2_ID_COUNT)
+        DshInitTLIMIT_INFO(info, 8305, HSMS.ICODE_U4, 1, LIMIT_2_ID_COUNT)
 
         DshPutTLIMIT_INFO(info, LIMIT_2_ID_1, comm_lib.copy_int_to_ptr(UpperBuf, LMTID_2_1_UPPER), comm_lib.copy_int_to_ptr(LowerBuf, LMTID_2_1_LOWER))
         DshPutTLIMIT_LIST(list_info, info)

@@ -195,7 +195,7 @@ Class s2f47_class
 
         ' Init takes minimum then maximum (15, 100 here). The last argument is the number of
         ' limits that follow.
-        [LIB].DshInitTLIMIT_RSP_INFO(rinfo, 8303, "℃", 42, comm_lib.copy_int_to_ptr(pMinValue, LIMIT_1_MIN), _
+        [LIB].DshInitTLIMIT_RSP_INFO(rinfo, 8303, "℃", HSMS.ICODE_U2, comm_lib.copy_int_to_ptr(pMinValue, LIMIT_1_MIN), _
                                     comm_lib.copy_int_to_ptr(pMaxValue, LIMIT_1_MAX), LIMIT_1_ID_COUNT)
 
         ' Put takes the limit ID, then the upper value, then the lower value. This is the reverse
@@ -215,7 +215,7 @@ Class s2f47_class
         [LIB].DshFreeTLIMIT_RSP_INFO(rinfo)
 
         ' This is Limit-Count=1 VID=8305
-        [LIB].DshInitTLIMIT_RSP_INFO(rinfo, 8305, "℃", 42, comm_lib.copy_int_to_ptr(pMinValue, LIMIT_2_MIN), _
+        [LIB].DshInitTLIMIT_RSP_INFO(rinfo, 8305, "℃", HSMS.ICODE_U2, comm_lib.copy_int_to_ptr(pMinValue, LIMIT_2_MIN), _
                                     comm_lib.copy_int_to_ptr(pMaxValue, LIMIT_2_MAX), LIMIT_2_ID_COUNT)
 
         [LIB].DshPutTLIMIT_RSP_INFO(rinfo, LIMIT_2_ID_1, comm_lib.copy_int_to_ptr(pMaxValue, LMTID_2_1_UPPER), _

@@ -50,8 +50,8 @@ Class s2f49_class
         ' follow.
         [LIB].DshInitTERCMD_INFO(tercmd_info, OBJ_SPEC, RCMD, 2)
         ' The value length comes from DshStrLen on the same string that is passed as the value.
-        [LIB].DshPutTERCMD_INFO_PARA(tercmd_info, CP_NAME_1, 16, [LIB].DshStrLen(CP_VAL_1), CP_VAL_1)
-        [LIB].DshPutTERCMD_INFO_PARA(tercmd_info, CP_NAME_2, 16, [LIB].DshStrLen(CP_VAL_2), CP_VAL_2)
+        [LIB].DshPutTERCMD_INFO_PARA(tercmd_info, CP_NAME_1, HSMS.ICODE_A, [LIB].DshStrLen(CP_VAL_1), CP_VAL_1)
+        [LIB].DshPutTERCMD_INFO_PARA(tercmd_info, CP_NAME_2, HSMS.ICODE_A, [LIB].DshStrLen(CP_VAL_2), CP_VAL_2)
 
         ' Encode the S2F49 message
         ret = API.DSH_EncodeS2F49(wbuf, BUFF_SIZE, tercmd_info, len)

@@ -46,7 +46,7 @@ Class s3f23_class
         comm_lib.set_dshmsg(smsg, 3, 23, 1, bp, BUFF_SIZE)
 
         [LIB].DshInitTPORTG_INFO(info, ACTION, PGROUP, PARA_COUNT)
-        [LIB].DshPutTPORTG_INFO(info, PARA_NAME, 16, [LIB].DshGetStrByteSize(PARA_VAL), PARA_VAL)
+        [LIB].DshPutTPORTG_INFO(info, PARA_NAME, HSMS.ICODE_A, [LIB].DshGetStrByteSize(PARA_VAL), PARA_VAL)
 
         rtn = API.DSH_EncodeS3F23(bp, BUFF_SIZE, info, bpsize)
 

@@ -42,7 +42,7 @@ Class s3f25_class
         comm_lib.set_dshmsg(smsg, 3, 25, 1, bp, BUFF_SIZE)
 
         [LIB].DshInitTPORT_INFO(info, ACTION, PORT_NO, PARA_COUNT)
-        [LIB].DshPutTPORT_INFO(info, PARA_NAME, 16, [LIB].DshGetStrByteSize(PARA_VAL), PARA_VAL)
+        [LIB].DshPutTPORT_INFO(info, PARA_NAME, HSMS.ICODE_A, [LIB].DshGetStrByteSize(PARA_VAL), PARA_VAL)
 
         rtn = API.DSH_EncodeS3F25(bp, BUFF_SIZE, info, bpsize)
 

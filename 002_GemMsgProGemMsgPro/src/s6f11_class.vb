@@ -113,7 +113,7 @@ Class s6f11_class
         Call [LIB].DshInitTS6F11_RP_INFO(rp_info, 100, 2)
 
         CLOCK = DateTime.Now.ToString("yyyyMMddHHmmssff")
-        Call [LIB].DshInitTS6F11_V_INFO(v_info, 8192, 16, [LIB].DshStrLen(CLOCK), CLOCK)
+        Call [LIB].DshInitTS6F11_V_INFO(v_info, 8192, HSMS.ICODE_A, [LIB].DshStrLen(CLOCK), CLOCK)
         Call [LIB].DshPutTS6F11_RP_INFO(rp_info, v_info)
         Call [LIB].DshFreeTS6F11_V_INFO(v_info)
 

@@ -38,14 +38,14 @@ Class s6f1_class
         ' or removed.
         Call DshInitTTRACE_DATA(info, TRID, SMPLIN, STIME, SV_COUNT)
         Call copy_int_to_ptr(p_val, SV_VAL_1)
-        Call DshInitTTRACE_SV(s, 42, 1, p_val)
+        Call DshInitTTRACE_SV(s, HSMS.ICODE_U2, 1, p_val)
         Call DshPutTTRACE_DATA(info, s)
         ' s is freed after each put and initialized again, so the same structure can carry the
         ' second SV.
         Call DshFreeTTRACE_SV(s)
         '-------------------------------------
         Call copy_int_to_ptr(p_val, SV_VAL_2)
-        Call DshInitTTRACE_SV(s, 41, 1, p_val)
+        Call DshInitTTRACE_SV(s, HSMS.ICODE_U1, 1, p_val)
         Call DshPutTTRACE_DATA(info, s)
         Call DshFreeTTRACE_SV(s)
         '-------------------------------------

@@ -55,18 +55,18 @@ Class s7f23_class
         '-------------------------
         Call DshInitTS7F23_INFO(info, PPID, MDLN, SOFTREV, 2)
         '-------------------------
-        Call DshInitTFPP_CCODE(ccode, 16, CCODE1, 2)
-        Call DshPutTFPP_CCODE(ccode, 16, PARA11)
+        Call DshInitTFPP_CCODE(ccode, HSMS.ICODE_A, CCODE1, 2)
+        Call DshPutTFPP_CCODE(ccode, HSMS.ICODE_A, PARA11)
         Call copy_int_to_ptr(p_val, CInt(PARA12))
-        Call DshPutTFPP_CCODE(ccode, 44, p_val)
+        Call DshPutTFPP_CCODE(ccode, HSMS.ICODE_U4, p_val)
         Call DshPutTS7F23_INFO(info, ccode)
         ' ccode is freed after it is put and initialized again for CCODE2.
         Call DshFreeTFPP_CCODE(ccode)
         '-------------------------
-        Call DshInitTFPP_CCODE(ccode, 16, CCODE2, 2)
-        Call DshPutTFPP_CCODE(ccode, 16, PARA21)
+        Call DshInitTFPP_CCODE(ccode, HSMS.ICODE_A, CCODE2, 2)
+        Call DshPutTFPP_CCODE(ccode, HSMS.ICODE_A, PARA21)
         Call copy_int_to_ptr(p_val, CInt(PARA22))
-        Call DshPutTFPP_CCODE(ccode, 44, p_val)
+        Call DshPutTFPP_CCODE(ccode, HSMS.ICODE_U4, p_val)
         Call DshPutTS7F23_INFO(info, ccode)
         Call DshFreeTFPP_CCODE(ccode)
         '-------------------------

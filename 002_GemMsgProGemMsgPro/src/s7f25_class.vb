@@ -135,24 +135,24 @@ Friend Class s7f25_class
         Call DshInitTS7F23_INFO(info, PPID, MDLN, SOFTREV, 2)
 
         ' 1st CCODE ( 2 PARAMTERs: 1st = ascii / 2nd = unsigned long )
-        Call DshInitTFPP_CCODE(ccode, 16, CCODE1, 2)         ' 16 = ascii
+        Call DshInitTFPP_CCODE(ccode, HSMS.ICODE_A, CCODE1, 2) ' 16 = ascii
         'PARAMETER
-        Call DshPutTFPP_CCODE(ccode, 16, PARA11)             ' para type  = ascii
+        Call DshPutTFPP_CCODE(ccode, HSMS.ICODE_A, PARA11)   ' para type  = ascii
         ' Format 44 values are passed by pointer, so the UInt32 is copied into unmanaged memory
         ' first.
         Call copy_int_to_ptr(t_ptr, PARA12)                  ' para       = 1234
-        Call DshPutTFPP_CCODE(ccode, 44, t_ptr)              '  44 = unsigned long
+        Call DshPutTFPP_CCODE(ccode, HSMS.ICODE_U4, t_ptr)   '  44 = unsigned long
         ' Put into info before the free, so ccode can be initialized again for the second entry.
         Call DshPutTS7F23_INFO(info, ccode)
 
         Call DshFreeTFPP_CCODE(ccode)
 
         ' 2nd CCODE ( 2 PARAMETERs: 1st = ascii / 2nd = unsigned long )
-        Call DshInitTFPP_CCODE(ccode, 16, CCODE2, 2)
+        Call DshInitTFPP_CCODE(ccode, HSMS.ICODE_A, CCODE2, 2)
         'PARAMETER
-        Call DshPutTFPP_CCODE(ccode, 16, PARA21)
+        Call DshPutTFPP_CCODE(ccode, HSMS.ICODE_A, PARA21)
         Call copy_int_to_ptr(t_ptr, PARA22)
-        Call DshPutTFPP_CCODE(ccode, 44, t_ptr)
+        Call DshPutTFPP_CCODE(ccode, HSMS.ICODE_U4, t_ptr)
         Call DshPutTS7F23_INFO(info, ccode)
 
         Call DshFreeTFPP_CCODE(ccode)

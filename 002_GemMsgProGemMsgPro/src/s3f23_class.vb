@@ -80,14 +80,14 @@ Class s3f23_class
         Dim bp        As IntPtr
         Dim rtn_dec   As Integer
         Dim info      As TCACT_ERR_INFO
-        Dim err_info  As TPORTG_INFO
+        Dim req_info  As TPORTG_INFO
         Dim bpsize    As Integer
 
         bpsize = 0
-        err_info = New TPORTG_INFO
-        rtn_dec = API.DSH_DecodeS3F23(smsg.buffer, smsg.length, err_info)
+        req_info = New TPORTG_INFO
+        rtn_dec = API.DSH_DecodeS3F23(smsg.buffer, smsg.length, req_info)
         If rtn_dec = 0 Then
-            disp_S3F23("S3F23 rcvd", err_info)
+            disp_S3F23("S3F23 rcvd", req_info)
             rsp_caack = CAACK
         Else
             formMain.OutLog("----- S3F23 rcvd")
@@ -115,7 +115,7 @@ Class s3f23_class
 
         System.Runtime.InteropServices.Marshal.FreeCoTaskMem(bp)
         [LIB].DshFreeTCACT_ERR_INFO(info)
-        [LIB].DshFreeTPORTG_INFO(err_info)
+        [LIB].DshFreeTPORTG_INFO(req_info)
 
         recv_req = rtn
     End Function

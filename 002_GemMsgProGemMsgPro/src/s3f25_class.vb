@@ -78,21 +78,21 @@ Class s3f25_class
         Dim bp        As IntPtr
         Dim rtn_dec   As Integer
         Dim info      As TCACT_ERR_INFO
-        Dim err_info  As TPORT_INFO
+        Dim req_info  As TPORT_INFO
         Dim bpsize    As Integer
 
         bpsize = 0
-        err_info = New TPORT_INFO
-        rtn_dec = API.DSH_DecodeS3F25(smsg.buffer, smsg.length, err_info)
+        req_info = New TPORT_INFO
+        rtn_dec = API.DSH_DecodeS3F25(smsg.buffer, smsg.length, req_info)
         If rtn_dec = 0 Then
-            disp_S3F25("S3F25 rcvd", err_info)
+            disp_S3F25("S3F25 rcvd", req_info)
             rsp_caack = CAACK
         Else
             formMain.OutLog("----- S3F25 rcvd")
             formMain.OutLog("      DSH_DecodeS3F25() error")
             rsp_caack = CANAK
         End If
-        [LIB].DshFreeTPORT_INFO(err_info)
+        [LIB].DshFreeTPORT_INFO(req_info)
 
         info = New TCACT_ERR_INFO
         Dim rsp_smsg As New DSHMSG

@@ -73,15 +73,15 @@ Class s3f27_class
         Dim bp        As IntPtr
         Dim rtn_dec   As Integer
         Dim info      As TACCESS_ERR_INFO
-        Dim err_info  As TACCESS_INFO
+        Dim req_info  As TACCESS_INFO
         Dim bpsize    As Integer
 
         bpsize = 0
-        err_info = New TACCESS_INFO
-        rtn_dec = API.DSH_DecodeS3F27(smsg.buffer, smsg.length, err_info)
+        req_info = New TACCESS_INFO
+        rtn_dec = API.DSH_DecodeS3F27(smsg.buffer, smsg.length, req_info)
 
         If rtn_dec = 0 Then
-            disp_S3F27("S3F27 rcvd", err_info)
+            disp_S3F27("S3F27 rcvd", req_info)
             rsp_caack = CAACK
         Else
             formMain.OutLog("----- S3F27 rcvd")
@@ -97,7 +97,7 @@ Class s3f27_class
 
         ' The reply is initialised from the decoded request with room for one error entry, which
         ' is filled next for PTID_1.
-        [LIB].DshInitTACCESS_ERR_INFO(info, err_info, rsp_caack, 1)
+        [LIB].DshInitTACCESS_ERR_INFO(info, req_info, rsp_caack, 1)
         [LIB].DshPutTACCESS_ERR_INFO_Ext(info, PTID_1, ERR_CODE, ERR_TEXT)
         API.DSH_EncodeS3F28(bp, BUFF_SIZE, info, bpsize)
 
@@ -109,7 +109,7 @@ Class s3f27_class
         System.Runtime.InteropServices.Marshal.FreeCoTaskMem(bp)
         [LIB].DshFreeTACCESS_ERR_INFO(info)
         If rtn_dec = 0 Then
-            [LIB].DshFreeTACCESS_INFO(err_info)
+            [LIB].DshFreeTACCESS_INFO(req_info)
         End If
 
         recv_req = rtn

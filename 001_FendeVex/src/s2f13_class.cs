@@ -125,8 +125,7 @@ namespace FendeVex
 			if(ei == 0) {
 				disp_v_value_list("S2F14 rcvd", ref v_list);
 				LIB.DshFreeTV_VALUE_LIST(ref v_list);
-			} else
- formMain.OutLog("----- S2F14 rcvd ei = " + ei);
+			} else formMain.OutLog("----- S2F14 rcvd ei = " + ei);
 
 			return ei;
 		}

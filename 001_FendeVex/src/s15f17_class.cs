@@ -142,7 +142,7 @@ namespace FendeVex
             IntPtr buffp = Marshal.AllocCoTaskMem(BUFF_SIZE);
             comm_lib.set_dshmsg(ref rmsg, 15, 18, 0, buffp, BUFF_SIZE);
 
-            LIB.DshInitTRCP_S15F18_INFO(ref erinfo, 1, 2, RCPBODY, 0, 8, 2);
+            LIB.DshInitTRCP_S15F18_INFO(ref erinfo, 1, 2, RCPBODY, 0, rm, 2);
 
             LIB.DshPutTRCP_S15F18_M_SECNM_INFO(ref erinfo, RCPSECNAME_1, 2);
             LIB.DshPutTRCP_M_SECNM_ATTR(ref erinfo, PARA_ATTR_11, HSMS.ICODE_A, LIB.DshStrLen(PARA_DATA_11), PARA_DATA_11);

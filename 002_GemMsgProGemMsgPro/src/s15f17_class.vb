@@ -126,7 +126,7 @@ Class s15f17_class
         ' The reply uses function 18, with 0 in place of the request flag.
         set_dshmsg(rsmsg, 15, 18, 0, rbuff, BUFF_SIZE)
 
-        DshInitTRCP_S15F18_INFO(erinfo, 1, 2, RCPBODY, 0, 8, 2)
+        DshInitTRCP_S15F18_INFO(erinfo, 1, 2, RCPBODY, 0, ack, 2)
 
         ' Each section is declared with an attribute count of 2 and followed by exactly two
         ' attribute calls. Those calls attach to the section added most recently, so keep the

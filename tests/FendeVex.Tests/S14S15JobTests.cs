@@ -64,10 +64,10 @@ namespace FendeVex.Tests
             new[] { "----- S15F17 rcvd", "objspec     = RCP100", "rcpseccode  = 1", "----- S15F18 sent", "q_count   = 1",
                     "rcpbody   = RCPBODY100020003000", "r_count   = 0", "m_count   = 2", "rcpseqnum  = RCPSEC_100", "1. atrid    = RCPPARA_1",
                     "attrdata = PARAVAL-10000", "2. atrid    = RCPPARA_2", "attrdata = PARAVAL-20000", "rcpseqnum  = RCPSEC_200",
-                    "2. atrid    = RCPPARA_4", "attrdata = PARAVAL-40000", "rmack     = 8", "err_count = 2", "2. errcode  = 7", "errtext  = ERR_TEXT9" },
+                    "2. atrid    = RCPPARA_4", "attrdata = PARAVAL-40000", "rmack     = 0", "err_count = 2", "2. errcode  = 7", "errtext  = ERR_TEXT9" },
             new[] { "----- S15F18 rcvd", "q_count   = 1", "rcpbody   = RCPBODY100020003000", "r_count   = 0", "m_count   = 2",
                     "rcpseqnum  = RCPSEC_100", "attrdata = PARAVAL-10000", "attrdata = PARAVAL-20000", "rcpseqnum  = RCPSEC_200",
-                    "2. atrid    = RCPPARA_4", "attrdata = PARAVAL-40000", "rmack     = 8", "err_count = 2", "1. errcode  = 6",
+                    "2. atrid    = RCPPARA_4", "attrdata = PARAVAL-40000", "rmack     = 0", "err_count = 2", "1. errcode  = 6",
                     "errtext  = ERR_TEXT6", "2. errcode  = 7", "errtext  = ERR_TEXT9" })]
         public void ButtonSendsAndBothLogsShowMessageAndReply(string button, string[] sent, string[] peer, string[] reply)
         {

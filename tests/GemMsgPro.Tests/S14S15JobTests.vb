@@ -66,11 +66,11 @@ Public Class S14S15JobTests
         New String() {"----- S15F17 rcvd", "objspec     = RCP100", "rcpseccode  = 1", "----- S15F18 sent", "q_count   = 1",
                       "rcpbody   = RCPBODY100020003000", "r_count   = 0", "m_count   = 2", "rcpseqnum  = RCPSEC_100", "1. atrid    = RCPPARA_1",
                       "attrdata = PARAVAL-10000", "2. atrid    = RCPPARA_2", "attrdata = PARAVAL-20000", "rcpseqnum  = RCPSEC_200",
-                      "2. atrid    = RCPPARA_4", "attrdata = PARAVAL-40000", "rmack     = 8", "err_count = 2", "2. errcode  = 7",
+                      "2. atrid    = RCPPARA_4", "attrdata = PARAVAL-40000", "rmack     = 0", "err_count = 2", "2. errcode  = 7",
                       "errtext  = ERR_TEXT9"},
         New String() {"----- S15F18 rcvd", "q_count   = 1", "rcpbody   = RCPBODY100020003000", "r_count   = 0", "s_count   = 2",
                       "rcpseqnum  = RCPSEC_100", "attrdata = PARAVAL-10000", "attrdata = PARAVAL-20000", "rcpseqnum  = RCPSEC_200",
-                      "2. atrid    = RCPPARA_4", "attrdata = PARAVAL-40000", "rmack     = 8", "err_count = 2", "1. errcode  = 6",
+                      "2. atrid    = RCPPARA_4", "attrdata = PARAVAL-40000", "rmack     = 0", "err_count = 2", "1. errcode  = 6",
                       "errtext  = ERR_TEXT6", "2. errcode  = 7", "errtext  = ERR_TEXT9"})>
     Public Sub ButtonSendsAndBothLogsShowMessageAndReply(ByVal button As String, ByVal sent As String(), ByVal peer As String(), ByVal reply As String())
         f.Job(button, sent, peer, reply)

@@ -143,7 +143,7 @@ namespace FendeVex {
             
             formMain.OutLog("----- " + title);
             IntPtr[] prj_list = new IntPtr[list.prj_count];
-            Marshal.Copy(list.prj_list, prj_list, 0, list.prj_count);
+            if(list.prj_count > 0) Marshal.Copy(list.prj_list, prj_list, 0, list.prj_count);
 
             for(i = 0; i < list.prj_count; i++) {
                 INFO.TPRJ_INFO prj_info =(INFO.TPRJ_INFO)Marshal.PtrToStructure(prj_list[i], typeof(INFO.TPRJ_INFO));

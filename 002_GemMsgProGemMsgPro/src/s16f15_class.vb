@@ -210,9 +210,9 @@ Class s16f15_class
 
 		formMain.OutLog(Convert.ToString("----- ") & title)
 
-		' With prj_count 0 this is an empty array, and the loop below does not run.
+		' With prj_count 0 this is an empty array, nothing is copied, and the loop below does not run.
 		Dim prj_ary(list.prj_count - 1) As IntPtr
-		Marshal.Copy(list.prj_list, prj_ary, 0, list.prj_count)
+		If (list.prj_count > 0) Then Marshal.Copy(list.prj_list, prj_ary, 0, list.prj_count)
 		For ix_prj = 0 To list.prj_count - 1
 
 			Dim prj_info As TPRJ_INFO = CType(Marshal.PtrToStructure(prj_ary(ix_prj), GetType(TPRJ_INFO)), TPRJ_INFO)

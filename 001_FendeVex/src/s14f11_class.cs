@@ -272,9 +272,9 @@ namespace FendeVex
 
                                     formMain.OutLog("          ctrl rule count= " + cs.ctrl_rule_count.ToString());
                                     prd = new IntPtr[cs.ctrl_rule_count];
-                                    Marshal.Copy(cs.ctrl_rule_list, prd, 0, cs.ctrl_rule_count);
                                     if (cs.ctrl_rule_count > 0)
                                     {
+                                        Marshal.Copy(cs.ctrl_rule_list, prd, 0, cs.ctrl_rule_count);
                                         for (k = 0; k < cs.ctrl_rule_count; k++)
                                         {
                                             cr = (INFO.TCTRL_RULE)Marshal.PtrToStructure(prd[k], typeof(INFO.TCTRL_RULE));

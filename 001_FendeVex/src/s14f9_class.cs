@@ -345,11 +345,11 @@ namespace FendeVex
 
                                                                 // copy to pointer
                                                                 ptcrule = new IntPtr[ctrl_spec.ctrl_rule_count];
-                                                                Marshal.Copy(ctrl_spec.ctrl_rule_list,
-                                                                             ptcrule,
-                                                                             0,
-                                                                             ctrl_spec.ctrl_rule_count);
                                                                 if (ctrl_spec.ctrl_rule_count > 0) {
+                                                                        Marshal.Copy(ctrl_spec.ctrl_rule_list,
+                                                                                     ptcrule,
+                                                                                     0,
+                                                                                     ctrl_spec.ctrl_rule_count);
                                                                         for (i2 = 0; i2 < ctrl_spec.ctrl_rule_count; i2++) {
                                                                                 // copy to struct
                                                                                 ctrl_rule = (INFO.TCTRL_RULE)Marshal.PtrToStructure(

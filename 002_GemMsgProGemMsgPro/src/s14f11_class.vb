@@ -260,8 +260,8 @@ Friend Class s14f11_class
                 formMain.OutLog("        " & (k + 1).ToString() & ". prjob = " & Marshal.PtrToStringAnsi(ctrlspec.prjobid))
                 formMain.OutLog("          ctrl rule count= " & ctrlspec.ctrl_rule_count.ToString())
                 Dim ctrlrule As IntPtr() = New IntPtr(ctrlspec.ctrl_rule_count - 1) {}
-                Marshal.Copy(ctrlspec.ctrl_rule_list, ctrlrule, 0, ctrlspec.ctrl_rule_count)
                 If ctrlspec.ctrl_rule_count > 0 Then
+                  Marshal.Copy(ctrlspec.ctrl_rule_list, ctrlrule, 0, ctrlspec.ctrl_rule_count)
                   For m = 0 To ctrlspec.ctrl_rule_count - 1
                     tctrlrule = DirectCast(Marshal.PtrToStructure(ctrlrule(m), GetType(TCTRL_RULE)), TCTRL_RULE)
                     formMain.OutLog("            " & (m + 1).ToString() & ". name   = " & Marshal.PtrToStringAnsi(tctrlrule.name))

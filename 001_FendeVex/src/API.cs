@@ -4,6 +4,7 @@ using API = FendeVex.API;
 using System;
 using System.Windows.Forms;
 using System.Runtime.InteropServices;
+using System.Text;
 
 namespace FendeVex
 {
@@ -67,7 +68,7 @@ namespace FendeVex
 			DSH_DecodeS1F2_FromEQ (IntPtr buffer, int msg_len, IntPtr mdln, IntPtr softrev);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS1F2_FromEQ@16", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS1F2_FromEQ (IntPtr buffer, int msg_len, string mdln, string softrev);
+			DSH_DecodeS1F2_FromEQ (IntPtr buffer, int msg_len, StringBuilder mdln, StringBuilder softrev);
 
 		// EncodeS1F3
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS1F3@20", CharSet = CharSet.Ansi)]
@@ -149,7 +150,7 @@ namespace FendeVex
 			DSH_DecodeS1F13_FromEQ (IntPtr buffer, int msg_len, IntPtr mdln, IntPtr softrev);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS1F13_FromEQ@16", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS1F13_FromEQ (IntPtr buffer, int msg_len, IntPtr mdln, string softrev);
+			DSH_DecodeS1F13_FromEQ (IntPtr buffer, int msg_len, IntPtr mdln, StringBuilder softrev);
 
 		// EncodeS1F14_ToHost
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS1F14_ToHost@24", CharSet = CharSet.Ansi)]
@@ -175,7 +176,7 @@ namespace FendeVex
 			DSH_DecodeS1F14_FromEQ (IntPtr buffer, int msg_len, ref int ack, IntPtr mdln, IntPtr softrev);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS1F14_FromEQ@20", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS1F14_FromEQ (IntPtr buffer, int msg_len, ref int ack, string mdln, string softrev);
+			DSH_DecodeS1F14_FromEQ (IntPtr buffer, int msg_len, ref int ack, StringBuilder mdln, StringBuilder softrev);
 
 		// EncodeS1F15
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS1F15@12", CharSet = CharSet.Ansi)]
@@ -321,7 +322,7 @@ namespace FendeVex
 			DSH_DecodeS2F31 (IntPtr buffer, int msg_len, IntPtr datime);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS2F31@12", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS2F31 (IntPtr buffer, int msg_len, string datime);
+			DSH_DecodeS2F31 (IntPtr buffer, int msg_len, StringBuilder datime);
 
 		// EncodeS2F32
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS2F32@16", CharSet = CharSet.Ansi)]
@@ -753,7 +754,7 @@ namespace FendeVex
 			DSH_DecodeS7F1 (IntPtr buffer, int msg_len, IntPtr ppid, ref UInt32 length);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS7F1@16", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS7F1 (IntPtr buffer, int msg_len, string ppid, ref UInt32 length);
+			DSH_DecodeS7F1 (IntPtr buffer, int msg_len, StringBuilder ppid, ref UInt32 length);
 
 		// EncodeS7F2
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS7F2@16", CharSet = CharSet.Ansi)]
@@ -779,7 +780,7 @@ namespace FendeVex
 			DSH_DecodeS7F3 (IntPtr buffer, int msg_len, IntPtr ppid, IntPtr ppbody);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS7F3@16", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS7F3 (IntPtr buffer, int msg_len, string ppid, string ppbody);
+			DSH_DecodeS7F3 (IntPtr buffer, int msg_len, StringBuilder ppid, StringBuilder ppbody);
 
 		// EncodeS7F3Ext
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS7F3Ext@16", CharSet = CharSet.Ansi)]
@@ -815,7 +816,7 @@ namespace FendeVex
 			DSH_DecodeS7F5 (IntPtr buffer, int msg_len, IntPtr ppid);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS7F5@12", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS7F5 (IntPtr buffer, int msg_len, string ppid);
+			DSH_DecodeS7F5 (IntPtr buffer, int msg_len, StringBuilder ppid);
 
 		// EncodeS7F6
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS7F6@20", CharSet = CharSet.Ansi)]
@@ -831,7 +832,7 @@ namespace FendeVex
 			DSH_DecodeS7F6 (IntPtr buffer, int msg_len, IntPtr ppid, IntPtr ppbody);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS7F6@16", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS7F6 (IntPtr buffer, int msg_len, string ppid, string ppbody);
+			DSH_DecodeS7F6 (IntPtr buffer, int msg_len, StringBuilder ppid, StringBuilder ppbody);
 
 		// EncodeS7F6Ext
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS7F6Ext@16", CharSet = CharSet.Ansi)]
@@ -917,7 +918,7 @@ namespace FendeVex
 			DSH_DecodeS7F25 (IntPtr buffer, int msg_len, IntPtr ppid);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS7F25@12", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS7F25 (IntPtr buffer, int msg_len, string ppid);
+			DSH_DecodeS7F25 (IntPtr buffer, int msg_len, StringBuilder ppid);
 
 		// EncodeS7F26
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS7F26@16", CharSet = CharSet.Ansi)]
@@ -983,7 +984,7 @@ namespace FendeVex
 			DSH_DecodeS10F1 (IntPtr buffer, int msg_len, ref int tid, IntPtr text, int text_len);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS10F1@20", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS10F1 (IntPtr buffer, int msg_len, ref int tid, string text, int text_len);
+			DSH_DecodeS10F1 (IntPtr buffer, int msg_len, ref int tid, StringBuilder text, int text_len);
 
 		// EncodeS10F2
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS10F2@16", CharSet = CharSet.Ansi)]
@@ -1009,7 +1010,7 @@ namespace FendeVex
 			DSH_DecodeS10F3 (IntPtr buffer, int msg_len, ref int tid, IntPtr text, int text_len);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS10F3@20", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS10F3 (IntPtr buffer, int msg_len, ref int tid, string text, int text_len);
+			DSH_DecodeS10F3 (IntPtr buffer, int msg_len, ref int tid, StringBuilder text, int text_len);
 
 		// EncodeS10F4
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS10F4@16", CharSet = CharSet.Ansi)]
@@ -1097,7 +1098,7 @@ namespace FendeVex
 			DSH_DecodeS15F3Ext (IntPtr buffer, int msg_len, IntPtr rmnsspec, ref int rmnscmd);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS15F3Ext@16", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS15F3Ext (IntPtr buffer, int msg_len, string rmnsspec, ref int rmnscmd);
+			DSH_DecodeS15F3Ext (IntPtr buffer, int msg_len, StringBuilder rmnsspec, ref int rmnscmd);
 
 		// DecodeS15F3
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS15F3@12", CharSet = CharSet.Ansi)]
@@ -1138,7 +1139,7 @@ namespace FendeVex
 			DSH_DecodeS15F5Ext (IntPtr buffer, int msg_len, IntPtr rmnsspec, IntPtr rmnewns);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS15F5Ext@16", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS15F5Ext (IntPtr buffer, int msg_len, string rmnsspec, string rmnewns);
+			DSH_DecodeS15F5Ext (IntPtr buffer, int msg_len, StringBuilder rmnsspec, StringBuilder rmnewns);
 
 		// EncodeS15F6
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS15F6@16", CharSet = CharSet.Ansi)]
@@ -1164,7 +1165,7 @@ namespace FendeVex
 			DSH_DecodeS15F7 (IntPtr buffer, int msg_len, IntPtr objspec);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS15F7@12", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS15F7 (IntPtr buffer, int msg_len, string objspec);
+			DSH_DecodeS15F7 (IntPtr buffer, int msg_len, StringBuilder objspec);
 
 		// EncodeS15F8
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS15F8@16", CharSet = CharSet.Ansi)]
@@ -1190,7 +1191,7 @@ namespace FendeVex
 			DSH_DecodeS15F9 (IntPtr buffer, int msg_len, IntPtr rcpspec);
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_DecodeS15F9@12", CharSet = CharSet.Ansi)]
 		public static extern int
-			DSH_DecodeS15F9 (IntPtr buffer, int msg_len, string rcpspec);
+			DSH_DecodeS15F9 (IntPtr buffer, int msg_len, StringBuilder rcpspec);
 
 		// EncodeS15F10
 		[DllImport("SyvoLinMsgPro.dll", EntryPoint = "_DSH_EncodeS15F10@16", CharSet = CharSet.Ansi)]

@@ -1,5 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
+using System.Text;
 
 namespace FendeVex
 {
@@ -172,7 +173,7 @@ public static extern int D_GetItem(ref DSHMSG msg,int icode,ref float data,int s
 public static extern int D_GetItem(ref DSHMSG msg,int icode,ref double data,int size);
 
 [DllImport("dshdr2.dll",EntryPoint="_D_GetItem@16",CharSet=CharSet.Ansi)]
-public static extern int D_GetItem(ref DSHMSG msg,int icode,String data,int size);
+public static extern int D_GetItem(ref DSHMSG msg,int icode,StringBuilder data,int size);
 
 [DllImport("dshdr2.dll",EntryPoint="_D_GetItem@16",CharSet=CharSet.Ansi)]
 public static extern int D_GetItem(ref DSHMSG msg,int icode,IntPtr data,int size);

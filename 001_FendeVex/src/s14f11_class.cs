@@ -89,6 +89,7 @@ namespace FendeVex
 
             Marshal.FreeCoTaskMem(rmsg);
             LIB.DshFreeTOBJ_ERR_INFO(ref erinfo);
+            LIB.DshFreeTCJ_INFO(ref tcjinfo);
 
             return ret;
         }

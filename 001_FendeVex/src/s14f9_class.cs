@@ -108,6 +108,7 @@ namespace FendeVex
                         // free mem
                         Marshal.FreeCoTaskMem(ptmsg);
                         LIB.DshFreeTOBJ_ERR_INFO(ref erinfo);
+                        LIB.DshFreeTCJ_INFO(ref info);
                         
 						return i;
                 }

@@ -89,6 +89,7 @@ Friend Class s14f11_class
     ' \JA release message
     Marshal.FreeCoTaskMem(rpytext)
     [LIB].DshFreeTOBJ_ERR_INFO(erinfo)
+    [LIB].DshFreeTCJ_INFO(info)
 
     Return rtn
   End Function

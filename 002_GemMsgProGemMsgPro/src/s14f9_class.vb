@@ -90,6 +90,7 @@ Friend Class s14f9_class
     ' \JA release message
     Marshal.FreeCoTaskMem(rpytext)
     [LIB].DshFreeTOBJ_ERR_INFO(erinfo)
+    [LIB].DshFreeTCJ_INFO(info)
 
     Return rtn
   End Function

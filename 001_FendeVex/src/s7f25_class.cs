@@ -108,7 +108,9 @@ namespace FendeVex
             LIB.DshFreeTS7F23_INFO(ref s7f23);
 
             Marshal.FreeCoTaskMem(ppid);
+            Marshal.FreeCoTaskMem(mdln);
             Marshal.FreeCoTaskMem(outBuff);
+            Marshal.FreeCoTaskMem(int_ptr);
 
             return i;
         }
@@ -170,6 +172,7 @@ namespace FendeVex
                         }
                     }
                 }
+                Marshal.FreeCoTaskMem(vs);
             }
         }
     }

@@ -169,9 +169,11 @@ Friend Class s7f25_class
         '*** free S7F26 info
         Call DshFreeTS7F23_INFO(info)
 
-        ' ppid_ptr and sbody are released after the reply has been sent and displayed.
+        ' ppid_ptr, rbody, sbody and t_ptr are released after the reply has been sent and displayed.
         Marshal.FreeCoTaskMem(ppid_ptr)
+        Marshal.FreeCoTaskMem(rbody)
         Marshal.FreeCoTaskMem(sbody)
+        Marshal.FreeCoTaskMem(t_ptr)
 
         ' Returns the result of D_SendResponse.
         Return rtv
@@ -261,6 +263,7 @@ Friend Class s7f25_class
                     Next
                 End If
             Next
+            Marshal.FreeCoTaskMem(text_ptr)
         End If
     End Sub
 
